@@ -1,0 +1,71 @@
+Imports System.Windows.Forms
+Imports System.Xml.Serialization
+
+''' <summary>
+''' Scene presets for the audio-video group, saved under ShowRepository.MUSICSHOWAV with the
+''' .AVConfig.xml suffix.
+''' </summary>
+<XmlRoot("AVConfig")>
+Public Class AVConfig
+    Inherits ixdevio.ConfigBase(Of AVConfig)
+    ''' <summary>
+    ''' The number of placeholder scenes created for a new config.
+    ''' </summary>
+    Public Const Entries = 8
+    Public Const XMLHEADER = "AVConfig"
+    Public Const XMLSuffix = ".AVConfig.xml"
+    Sub New()
+    End Sub
+    <XmlIgnore>
+    Public Overrides ReadOnly Property Status As djslMessages
+        Get
+            Dim msgs = MyBase.Status()
+            msgs.StoreTitled("Entries", Entries.ToString, "Status")
+            Return msgs
+        End Get
+    End Property
+    ''' <summary>
+    ''' These initializers run only after the base constructor returns, so InitializeNew cannot read
+    ''' TargetFolder or TargetSuffix.
+    ''' </summary>
+    Protected Overrides ReadOnly Property TargetFolder As String = ShowRepository.MUSICSHOWAV
+    Protected Overrides ReadOnly Property TargetSuffix As String = XMLSuffix
+    ''' <summary>
+    ''' Called from the base constructor. It fills Entries placeholders with names such as 'entry 3
+    ''' not set'.
+    ''' </summary>
+    Protected Overrides Sub InitializeNew()
+        For i = 1 To Entries
+            Dim elem = New Scenes.ScenesEntry With {.EntityName = $"entry {i.ToString} not set", .Elapsed = i}
+            Me.SceneList.Scenes.Scene_Update(elem)
+        Next
+
+    End Sub
+    Public Overrides Function Validate(validatetype As eValidateType) As Boolean
+        Dim messages = Me.djslMessages.ValidationMessages(Me.GetType.Name, "Validate")
+        Dim Valid As Boolean = False
+        Select Case validatetype
+            Case eValidateType.Shallow
+                Valid = MyBase.Validate(eValidateType.Shallow)
+                If Valid = False Then
+                    messages.StoreSep("Shallow Validation Failed", "Validate")
+                    ' Copied before the Clear below, which would otherwise discard the base
+                    ' class's messages.
+                    messages.Store(Me.djslMessages)
+                End If
+            Case eValidateType.Deep
+                Valid = MyBase.Validate(eValidateType.Deep)
+                If Valid = False Then
+                    messages.StoreSep("Deep Validation Failed", "Validate")
+                    messages.Store(Me.djslMessages)
+                End If
+        End Select
+        If Valid = False Then
+            Me.djslMessages.Clear()
+            Me.djslMessages.Store(messages)
+        End If
+        Return Valid
+    End Function
+
+
+End Class

@@ -1,0 +1,71 @@
+Imports System.Windows.Forms
+Imports System.Xml.Serialization
+
+''' <summary>
+''' Scene presets for the Helios group, saved under ShowRepository.MUSICSHOWHELIOS with the
+''' .HeliosConfig.xml suffix.
+''' </summary>
+<XmlRoot("HeliosConfig")>
+Public Class HeliosConfig
+    Inherits ixdevio.ConfigBase(Of HeliosConfig)
+    ''' <summary>
+    ''' The number of placeholder scenes created for a new config.
+    ''' </summary>
+    Public Const Entries = 8
+    Public Const XMLHEADER = "HeliosConfig"
+    Public Const XMLSuffix = ".HeliosConfig.xml"
+    Sub New()
+    End Sub
+
+
+    <XmlIgnore>
+    Public Overrides ReadOnly Property Status As djslMessages
+        Get
+            Dim msgs = MyBase.Status
+            msgs.StoreTitled("Entries", Entries.ToString, "Status")
+            Return msgs
+        End Get
+    End Property
+
+    ''' <summary>
+    ''' These initializers run only after the base constructor returns, so InitializeNew cannot read
+    ''' TargetFolder or TargetSuffix.
+    ''' </summary>
+    Protected Overrides ReadOnly Property TargetFolder As String = ShowRepository.MUSICSHOWHELIOS
+    Protected Overrides ReadOnly Property TargetSuffix As String = XMLSuffix
+    ''' <summary>
+    ''' Called from the base constructor to fill the placeholder scenes.
+    ''' </summary>
+    Protected Overrides Sub InitializeNew()
+        For i = 1 To Entries
+            Dim elem = New Scenes.ScenesEntry With {.EntityName = $"entry {i.ToString} not set", .Elapsed = i}
+            Me.SceneList.Scenes.Scene_Update(elem)
+        Next
+
+    End Sub
+
+    Public Overrides Function Validate(validatetype As eValidateType) As Boolean
+        Dim messages = Me.djslMessages.ValidationMessages(Me.GetType.Name, "Validate")
+        Dim Valid As Boolean = False
+        Select Case validatetype
+            Case eValidateType.Shallow
+                Valid = MyBase.Validate(eValidateType.Shallow)
+                If Valid = False Then
+                    messages.StoreSep("Shallow Validation Failed", "Validate")
+                    messages.Store(Me.djslMessages)
+                End If
+            Case eValidateType.Deep
+                Valid = MyBase.Validate(eValidateType.Deep)
+                If Valid = False Then
+                    messages.StoreSep("Deep Validation Failed", "Validate")
+                    messages.Store(Me.djslMessages)
+                End If
+        End Select
+        If Valid = False Then
+            Me.djslMessages.Clear()
+        End If
+        Return Valid
+    End Function
+
+
+End Class

@@ -1,0 +1,58 @@
+''' <summary>
+''' Client bound to a parent form. The form's window handle is given to the service connection.
+''' </summary>
+Public Class djslClient_DMX
+    Inherits djslComm_DMX
+
+    Private _parentForm As Form
+
+    Public Sub New(parentForm As Form, Optional clientSuffix As String = "", Optional diagmode As eDiagMode = eDiagMode.dmNormal, Optional realtimelogging As Boolean = False)
+        MyBase.New(diagmode, realtimelogging)
+
+        _parentForm = parentForm
+        InitializeClient(clientSuffix)
+
+    End Sub
+
+    ''' <summary>
+    ''' The client name is the assembly name, with "_suffix" added when a suffix is given. For
+    ''' example, assembly Show with suffix 2 gives Show_2.
+    ''' </summary>
+    Private Sub InitializeClient(suffix As String)
+        Dim name = My.Application.Info.AssemblyName
+
+        If Not String.IsNullOrEmpty(suffix) Then
+            name = $"{name}_{suffix}"
+        End If
+
+        ' Reading Handle creates the form's window if needed, which BeginInvoke below
+        ' requires.
+        Initialize(_parentForm.Handle, name)
+
+        ' Startup events are flushed later, from the form's message loop, after construction.
+        _parentForm.BeginInvoke(Sub() FlushStartupEvents())
+
+    End Sub
+
+    Public Sub Term()
+        ' The app-off request is sent before Close, while the connection is still open.
+        Request_Command_AppOff(False)
+        Close()
+    End Sub
+
+    Public Overloads ReadOnly Property Status As djslMessages
+        Get
+            Dim status_msg_stack = StatusMessages()
+            status_msg_stack.Source = Me.GetType.Name
+
+            status_msg_stack.StoreSep(Me.GetType.Name, "Status")
+            status_msg_stack.StoreTitled("ParentForm", _parentForm.Name, "Status")
+
+            status_msg_stack.Store(MyBase.Status)
+
+            Return status_msg_stack
+
+        End Get
+    End Property
+
+End Class

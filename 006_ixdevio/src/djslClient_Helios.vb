@@ -1,0 +1,61 @@
+''' <summary>
+''' Client bound to a parent form. The form's window handle is given to the service connection.
+''' </summary>
+Public Class djslClient_Helios
+    Inherits djslComm_Helios
+
+    Private _parentForm As Form
+
+    Public Sub New(parentForm As Form, Optional clientSuffix As String = "", Optional diagmode As eDiagMode = eDiagMode.dmNormal, Optional realtimelogging As Boolean = False)
+        MyBase.New(diagmode, realtimelogging)
+
+        _parentForm = parentForm
+        InitializeClient(clientSuffix)
+
+    End Sub
+
+    ''' <summary>
+    ''' The client name is the assembly name, with "_suffix" added when a suffix is given. For
+    ''' example, assembly Show with suffix 2 gives Show_2.
+    ''' </summary>
+    Private Sub InitializeClient(suffix As String)
+        Dim name = My.Application.Info.AssemblyName
+
+        If Not String.IsNullOrEmpty(suffix) Then
+            name = $"{name}_{suffix}"
+        End If
+
+        ' Reading Handle creates the form's window if needed, which BeginInvoke below
+        ' requires.
+        Initialize(_parentForm.Handle, name)
+
+        ' Startup events are flushed later, from the form's message loop, once the constructor
+        ' has returned.
+        _parentForm.BeginInvoke(Sub() FlushStartupEvents())
+
+    End Sub
+
+    Public Sub Term()
+        Close()
+    End Sub
+
+    ''' <summary>
+    ''' Shadows the base Status. It adds a header with the type and parent form name, then the
+    ''' base entries.
+    ''' </summary>
+    Public Overloads ReadOnly Property Status As djslMessages
+        Get
+            Dim status_msg_stack = StatusMessages()
+            status_msg_stack.Source = Me.GetType.Name
+
+            status_msg_stack.StoreSep(Me.GetType.Name, "Status")
+            status_msg_stack.StoreTitled("ParentForm", _parentForm.Name, "Status")
+
+            status_msg_stack.Store(MyBase.Status)
+
+            Return status_msg_stack
+
+        End Get
+    End Property
+
+End Class

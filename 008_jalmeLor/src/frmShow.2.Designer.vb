@@ -1,0 +1,55 @@
+Partial Class frmShow
+    Inherits System.Windows.Forms.Form
+
+    Friend WithEvents btnscenesload As Button
+    Friend WithEvents btnscenesnext As Button
+    Friend WithEvents Labelstate As Label
+    Friend WithEvents btnscenesprev As Button
+    Friend WithEvents btnsongload As Button
+    Friend WithEvents Timer_Song As Timer
+    Friend WithEvents GroupBoxScenes As GroupBox
+    Friend WithEvents GroupBoxSong As GroupBox
+    Friend WithEvents GroupBoxSetList As GroupBox
+    Friend WithEvents btnsetnext As Button
+    Friend WithEvents btnsetprev As Button
+    Friend WithEvents btnsetload As Button
+    Friend WithEvents LabelElapsedh As Label
+    Friend WithEvents LabelElapsed As Label
+    Friend WithEvents GroupBoxScene As GroupBox
+    Friend WithEvents lblscenefile As Label
+    Friend WithEvents btnsceneload As Button
+    Friend WithEvents songlabel As Label
+    Friend WithEvents sceneslabel As Label
+    Friend WithEvents songslabel As Label
+    Friend WithEvents Timer_SetList_Delay As Timer
+    Friend WithEvents Timer_Elapsed As Timer
+    Friend WithEvents songlength As Label
+    Friend WithEvents songinfo As Label
+    Friend WithEvents VScrollBar As VScrollBar
+    Friend WithEvents btndmxoff As Button
+    Friend WithEvents UcSceneList1 As syviFen.ucSceneList
+    Friend WithEvents btnsongStop As Button
+    Friend WithEvents btnsongRestart As Button
+    Friend WithEvents btnsongResume As Button
+    Friend WithEvents btnsongPlay As Button
+    Friend WithEvents Timer_Song_PostDelay As Timer
+    Friend WithEvents ToolTip1 As ToolTip
+    Friend WithEvents Timer_Song_StartDelay As Timer
+    Friend WithEvents PictureBox As syviFen.custompicturebox
+    Friend WithEvents UcSet1 As syviFen.ucSet
+    Friend WithEvents gbverbose As GroupBox
+    Friend WithEvents Buttonlogv As Button
+    Friend WithEvents Buttonheliosv As Button
+    Friend WithEvents Buttondmxv As Button
+    Friend WithEvents Buttonchordv As Button
+    Friend WithEvents Buttonsheetv As Button
+    Friend WithEvents Buttoncountdownv As Button
+    Friend WithEvents Buttonswitchv As Button
+    Friend WithEvents Buttonavv As Button
+    Friend WithEvents LabelLog As Label
+    Friend WithEvents Label7 As Label
+    Friend WithEvents Label6 As Label
+    Friend WithEvents Label5 As Label
+    Friend WithEvents Label4 As Label
+    Friend WithEvents Label3 As Label
+End Class
