@@ -17,7 +17,7 @@ Public Class AVConfig
     Sub New()
     End Sub
     <XmlIgnore>
-    Public Overrides ReadOnly Property Status As djslMessages
+    Public Overrides ReadOnly Property Status As lorvitroMessages
         Get
             Dim msgs = MyBase.Status()
             msgs.StoreTitled("Entries", Entries.ToString, "Status")
@@ -42,7 +42,7 @@ Public Class AVConfig
 
     End Sub
     Public Overrides Function Validate(validatetype As eValidateType) As Boolean
-        Dim messages = Me.djslMessages.ValidationMessages(Me.GetType.Name, "Validate")
+        Dim messages = Me.lorvitroMessages.ValidationMessages(Me.GetType.Name, "Validate")
         Dim Valid As Boolean = False
         Select Case validatetype
             Case eValidateType.Shallow
@@ -51,18 +51,18 @@ Public Class AVConfig
                     messages.StoreSep("Shallow Validation Failed", "Validate")
                     ' Copied before the Clear below, which would otherwise discard the base
                     ' class's messages.
-                    messages.Store(Me.djslMessages)
+                    messages.Store(Me.lorvitroMessages)
                 End If
             Case eValidateType.Deep
                 Valid = MyBase.Validate(eValidateType.Deep)
                 If Valid = False Then
                     messages.StoreSep("Deep Validation Failed", "Validate")
-                    messages.Store(Me.djslMessages)
+                    messages.Store(Me.lorvitroMessages)
                 End If
         End Select
         If Valid = False Then
-            Me.djslMessages.Clear()
-            Me.djslMessages.Store(messages)
+            Me.lorvitroMessages.Clear()
+            Me.lorvitroMessages.Store(messages)
         End If
         Return Valid
     End Function

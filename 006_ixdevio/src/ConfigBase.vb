@@ -6,7 +6,7 @@ Imports System.Xml.Serialization
 ''' own type as T.
 ''' </summary>
 Public MustInherit Class ConfigBase(Of T As {ConfigBase(Of T), New})
-    Inherits djslXMLBase
+    Inherits lorvitroXMLBase
     Public Const XMLHeader = ""
     Public Const XMLSuffix = ""
     Protected MustOverride ReadOnly Property TargetFolder As String
@@ -32,7 +32,7 @@ Public MustInherit Class ConfigBase(Of T As {ConfigBase(Of T), New})
     End Sub
 
     <XmlIgnore>
-    Public Overrides ReadOnly Property Status As djslMessages
+    Public Overrides ReadOnly Property Status As lorvitroMessages
         Get
 
             Dim msgs = Me.StatusMessages(Me.GetType.Name)
@@ -81,7 +81,7 @@ Public MustInherit Class ConfigBase(Of T As {ConfigBase(Of T), New})
     ''' Validate the object
     ''' </summary>
     Public Overrides Function Validate(validatetype As eValidateType) As Boolean
-        Dim messages = Me.djslMessages.ValidationMessages(Me.GetType.Name, "Validate")
+        Dim messages = Me.lorvitroMessages.ValidationMessages(Me.GetType.Name, "Validate")
         Dim Valid As Boolean = False
         Select Case validatetype
             Case eValidateType.Shallow
@@ -89,17 +89,17 @@ Public MustInherit Class ConfigBase(Of T As {ConfigBase(Of T), New})
                 Valid = Me.SceneList.Validate(eValidateType.Shallow)
                 If Valid = False Then
                     messages.StoreSep("Shallow Validation Failed", "Validate")
-                    messages.Store(Me.SceneList.djslMessages)
+                    messages.Store(Me.SceneList.lorvitroMessages)
                 End If
             Case eValidateType.Deep
                 Valid = Me.SceneList.Validate(eValidateType.Deep)
                 If Valid = False Then
                     messages.StoreSep("Deep Validation Failed", "Validate")
-                    messages.Store(Me.SceneList.djslMessages)
+                    messages.Store(Me.SceneList.lorvitroMessages)
                 End If
         End Select
         If Valid = False Then
-            Me.djslMessages.Clear()
+            Me.lorvitroMessages.Clear()
             Me.Store(messages)
         End If
         Return Valid

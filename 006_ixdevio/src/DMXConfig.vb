@@ -22,7 +22,7 @@ Public Class DMXConfig
 #End Region
 
     <XmlIgnore>
-    Public Overrides ReadOnly Property Status As djslMessages
+    Public Overrides ReadOnly Property Status As lorvitroMessages
         Get
             Dim msgs = MyBase.Status
             msgs.StoreTitled("Entries", Entries.ToString, "Status")
@@ -43,7 +43,7 @@ Public Class DMXConfig
         Next
     End Sub
     ''' <summary>
-    ''' Passes straight through to the base, leaving djslMessages as the base validation set them.
+    ''' Passes straight through to the base, leaving lorvitroMessages as the base validation set them.
     ''' </summary>
     Public Overrides Function Validate(validatetype As eValidateType) As Boolean
         Dim valid = False

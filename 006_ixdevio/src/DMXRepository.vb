@@ -20,7 +20,7 @@ Public Class DMXRepository
             For dmxaddress As Integer = 0 To DMXBuffer.Length - 1
 
                 device = ShowRepository.Current.GetDMXDeviceByChannel(dmxaddress + 1)
-                If device.DeviceType = Device.eDeviceType.Unassigned Then
+                If device.DeviceType = Device.eDeviceType.unsupported Then
                     sdevLast = "UNASSIGNED"
                 Else
                     sdevLast = device.EntityName & " address(" & device.DeviceAddress.ToString & ") channels(" & device.Channels.ChannelCount.ToString & ")"
@@ -33,7 +33,7 @@ Public Class DMXRepository
                     sdev = ""
                 End If
 
-                If device.DeviceType = Device.eDeviceType.Unassigned Then
+                If device.DeviceType = Device.eDeviceType.unsupported Then
                     ' Unassigned slots show the 0-based buffer index, not the 1-based DMX
                     ' address.
                     command = "abschannel(" & dmxaddress.ToString("00") & ") value(" & DMXBuffer(dmxaddress).ToString("000") & ")"
@@ -321,7 +321,7 @@ Public Class DMXRepository
             Public Sub New()
 
                 prg = New Dictionary(Of String, DMXSDEntry)
-                For Each prgentry As ShowRepository.ShowEntry In ShowRepository.Current.GetEntries(ShowRepository.eEntryType.DMXSDPRG, "")
+                For Each prgentry As ShowRepository.ShowEntry In ShowRepository.Current.GetGroup(ShowRepository.eEntryType.DMXSDPRG, "")
                     Using textfieldparser As New FileIO.TextFieldParser(prgentry.FullPath)
                         Dim target As clsILDA.ILDATarget
                         With textfieldparser
@@ -653,14 +653,14 @@ ByRef statusMessage As String
         Public Function GetPendingFileNames() As List(Of String)
             Return ShowRepository.Current.GetEntityNames(
     ShowRepository.eEntryType.DMXSDPending,
-    sorted:=True,
+    refresh:=True,
     New LogicalStringComparer
 )
         End Function
         Public Function GetValidatedFileNames() As List(Of String)
             Return ShowRepository.Current.GetEntityNames(
     ShowRepository.eEntryType.DMXSDValidated,
-    sorted:=True,
+    refresh:=True,
     New LogicalStringComparer
 )
         End Function
@@ -1027,7 +1027,7 @@ ByRef statusMessage As String
 
             ' 2. Load or initialize DMXSDEntry for each ILDA file
             Dim se As DMXSDEntry
-            Dim shentries = ShowRepository.Current.GetEntries(type, "")
+            Dim shentries = ShowRepository.Current.GetGroup(type, "")
             ' SDEntries stays empty here because both BuildSDEntries overloads clear it first.
             If shentries Is Nothing Then Exit Sub
             For Each entry As ShowRepository.ShowEntry In shentries

@@ -440,6 +440,25 @@ Partial Public Class ENTTEC : Inherits lorvitroBase : Implements IDisposable
 
   End Sub
 
+  ''' <summary>
+  ''' Reads type, id, queues, modem status and bit mode from the driver for each open device.
+  ''' </summary>
+  Private Sub DevicesUpdate()
+    For Each d As FTDevice In _devices.Values
+      If d.ftHandle = IntPtr.Zero Then Continue For
+      Dim ftType, id, modem As Integer
+      Dim mode As Byte
+      If FT_GetDeviceInfo(d.ftHandle, ftType, id, New Byte(15) {}, New Byte(63) {}, IntPtr.Zero) = 0 Then
+        d.Type = DirectCast(ftType, DeviceType).ToString
+        d.ID = id
+        d.VidPid = id.ToString("X8")
+      End If
+      _lastApiResult = FT_GetStatus(d.ftHandle, d.RxQBytes, d.TxQBytes, d.Estatus)
+      If FT_GetModemStatus(d.ftHandle, modem) = 0 Then d.MStatus = DirectCast(modem, ModemStatus)
+      If FT_GetBitMode(d.ftHandle, mode) = 0 Then d.BitMode = DirectCast(CInt(mode), BitMode)
+    Next
+  End Sub
+
   Public Sub Open(deviceIndex As Integer, wThread As Boolean)
 
     'step 1 check for device exists

@@ -1,6 +1,6 @@
 Imports System.Text
 
-Imports WinEnviron
+Imports ixdevio.WinEnviron
 
 Imports HidLibrary
 

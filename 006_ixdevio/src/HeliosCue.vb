@@ -98,7 +98,7 @@ Public Class HeliosCue : Inherits ShowCue
         If Not String.IsNullOrEmpty(ConfigFile) Then
           If Not ShowRepository.Current.ExistsHeliosEntry(ConfigFile) Then
             result = False
-            messages.Store($"Helios config file '{ConfigFile}' failed shallow validation, does not exist.", lorvitroMessage.eSeverity.msError, $"Validate")
+            messages.Store($"Helios config file '{ConfigFile}' failed shallow validation, does not exist.", lorvitroMessages.lorvitroMessage.eSeverity.msError, $"Validate")
           End If
         End If
 

@@ -7,7 +7,7 @@ Imports System.Xml.Serialization
 ''' Scenes of one show, keyed by elapsed time. The marker keys and the slots entry share the same
 ''' dictionary as the timed scenes.
 ''' </summary>
-<XmlRoot("Scenes")> Public Class Scenes : Inherits djslXMLBase
+<XmlRoot("Scenes")> Public Class Scenes : Inherits lorvitroXMLBase
      Public Const XMLHEADER As String = "Scenes"
      Public Enum eOrigin
           Undefined
@@ -19,7 +19,7 @@ Imports System.Xml.Serialization
      ''' A single point in the show. Elapsed is both its time and its dictionary key. Value holds a
      ''' delay length for delay entries.
      ''' </summary>
-     <XmlRoot("ScenesEntry")> Public Class ScenesEntry : Inherits djslXMLBase
+     <XmlRoot("ScenesEntry")> Public Class ScenesEntry : Inherits lorvitroXMLBase
           ''' <summary>
           ''' Key of the entry whose cues hold the device-to-slot assignment for the whole show. At
           ''' -3 it sorts ahead of every scene.
@@ -132,9 +132,9 @@ Imports System.Xml.Serialization
                     End Select
                End Get
           End Property
-          <XmlIgnore()> Public Overrides ReadOnly Property Status As djslMessages
+          <XmlIgnore()> Public Overrides ReadOnly Property Status As lorvitroMessages
                Get
-                    Dim messages As djslMessages
+                    Dim messages As lorvitroMessages
                     messages = StatusMessages(Me.GetType.Name)
                     messages.StoreSep($"{Me.GetType.Name} {ElapsedDisplay}", "Status")
                     messages.StoreTitled(NameOf(EntityName), EntityName, "Status")
@@ -224,7 +224,7 @@ Imports System.Xml.Serialization
                End If
           End Function
           Public Overrides Function Validate(validatetype As eValidateType) As Boolean
-               Dim validationmessages As New djslMessages(Me.GetType.Name)
+               Dim validationmessages As New lorvitroMessages(Me.GetType.Name)
                Dim isValid As Boolean = False
 
                Select Case validatetype
@@ -241,7 +241,7 @@ Imports System.Xml.Serialization
                               isValid = ShowCues.Validate(eValidateType.Shallow)
                               If Not isValid Then
                                    validationmessages.Store("Scene validation failed on shallow check.", "Validate")
-                                   validationmessages.Chain(ShowCues.djslMessages, "Validate")
+                                   validationmessages.Chain(ShowCues.lorvitroMessages, "Validate")
                               End If
                          End If
                     Case eValidateType.Deep
@@ -251,7 +251,7 @@ Imports System.Xml.Serialization
                               isValid = ShowCues.Validate(eValidateType.Deep)
                               If Not isValid Then
                                    validationmessages.Store("Scene validation failed on deep check.", "Validate")
-                                   validationmessages.Chain(ShowCues.djslMessages, "Validate")
+                                   validationmessages.Chain(ShowCues.lorvitroMessages, "Validate")
                               End If
                          End If
                End Select
@@ -259,8 +259,8 @@ Imports System.Xml.Serialization
                ' Messages are replaced only on failure; a passing check leaves earlier messages in
                ' place.
                If Not isValid Then
-                    Me.djslMessages.Clear()
-                    Me.djslMessages.Chain(validationmessages, "Validate")
+                    Me.lorvitroMessages.Clear()
+                    Me.lorvitroMessages.Chain(validationmessages, "Validate")
                End If
 
                Return isValid
@@ -350,9 +350,9 @@ Imports System.Xml.Serialization
           End Set
      End Property
 
-     <XmlIgnore> Public Overrides ReadOnly Property Status As djslMessages
+     <XmlIgnore> Public Overrides ReadOnly Property Status As lorvitroMessages
           Get
-               Dim messages As djslMessages
+               Dim messages As lorvitroMessages
 
                messages = StatusMessages(Me.GetType.Name)
                messages.StoreSep(Me.GetType.Name, "Status")
@@ -541,7 +541,7 @@ Imports System.Xml.Serialization
           Next
      End Sub
      Public Overrides Function Validate(validatetype As eValidateType) As Boolean
-          Dim validationmessages As New djslMessages(Me.GetType.Name)
+          Dim validationmessages As New lorvitroMessages(Me.GetType.Name)
           Dim isValid As Boolean = False
 
           Select Case validatetype
@@ -552,7 +552,7 @@ Imports System.Xml.Serialization
                          If Not scene.Value.Validate(eValidateType.Shallow) Then
                               isValid = False
                               validationmessages.Store($"Scene validation failed on shallow check for scene {scene.Key.ToString}.", "Validate")
-                              validationmessages.Chain(scene.Value.djslMessages, "Validate")
+                              validationmessages.Chain(scene.Value.lorvitroMessages, "Validate")
                          End If
                     Next
                     ' And, not AndAlso, so the slot check still runs and adds its messages after a
@@ -565,20 +565,20 @@ Imports System.Xml.Serialization
                          If Not scene.Value.Validate(eValidateType.Deep) Then
                               isValid = False
                               validationmessages.Store($"Scene validation failed on deep check for scene {scene.Key.ToString}.", "Validate")
-                              validationmessages.Chain(scene.Value.djslMessages, "Validate")
+                              validationmessages.Chain(scene.Value.lorvitroMessages, "Validate")
                          End If
                     Next
 
           End Select
 
           If Not isValid Then
-               Me.djslMessages.Clear()
-               Me.djslMessages.Chain(validationmessages, "Validate")
+               Me.lorvitroMessages.Clear()
+               Me.lorvitroMessages.Chain(validationmessages, "Validate")
           End If
 
           Return isValid
      End Function
-     Private Function Validate_Slots(validationstack As djslMessages) As Boolean
+     Private Function Validate_Slots(validationstack As lorvitroMessages) As Boolean
           Dim _isvalid As Boolean = True
 
           ' Without a slots entry no cue can be matched, so the check stops here with one message.

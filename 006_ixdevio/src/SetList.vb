@@ -7,7 +7,7 @@ Imports System.Xml.Serialization
 ''' </summary>
 <XmlRoot("SetList")>
 Public Class SetList
-    Inherits ixdevio.djslXMLBase
+    Inherits ixdevio.lorvitroXMLBase
     ''' <summary>
     ''' Name of the entity
     ''' </summary>
@@ -96,9 +96,9 @@ Public Class SetList
 #Region "Status"
 
     <XmlIgnore>
-    Public Overrides ReadOnly Property Status As djslMessages
+    Public Overrides ReadOnly Property Status As lorvitroMessages
         Get
-            Dim msgs = Me.djslMessages.StatusMessages(Me.GetType.Name, "Status")
+            Dim msgs = Me.lorvitroMessages.StatusMessages(Me.GetType.Name, "Status")
             msgs.StoreSep($"{Me.GetType().Name} {EntityName}", "Status")
             msgs.StoreTitled("entityname", EntityName, "Status")
             msgs.Store(MyBase.Status)
@@ -119,7 +119,7 @@ Public Class SetList
 
 #Region "Validate"
     ''' <summary>
-    ''' Collects failures from this object and every entry. On failure, djslMessages is replaced by
+    ''' Collects failures from this object and every entry. On failure, lorvitroMessages is replaced by
     ''' the collected list.
     ''' </summary>
     Public Overrides Function Validate(validatetype As eValidateType) As Boolean
@@ -128,28 +128,28 @@ Public Class SetList
         Select Case validatetype
             Case eValidateType.Shallow
                 Valid = True
-                If Valid AndAlso MyBase.Validate(eValidateType.Shallow) = False Then Valid = False : messages.Store(Me.djslMessages)
+                If Valid AndAlso MyBase.Validate(eValidateType.Shallow) = False Then Valid = False : messages.Store(Me.lorvitroMessages)
                 ' The loop does not stop at the first failure, so every failing entry contributes
                 ' its messages.
                 For Each kvp In SetListEntries
                     If kvp.Value.Validate(eValidateType.Shallow) = False Then
                         Valid = False
-                        messages.Store(kvp.Value.djslMessages)
+                        messages.Store(kvp.Value.lorvitroMessages)
                     End If
                 Next
             Case eValidateType.Deep
                 Valid = True
-                If Valid AndAlso MyBase.Validate(eValidateType.Deep) = False Then Valid = False : messages.Store(Me.djslMessages)
+                If Valid AndAlso MyBase.Validate(eValidateType.Deep) = False Then Valid = False : messages.Store(Me.lorvitroMessages)
                 For Each kvp In SetListEntries
                     If kvp.Value.Validate(eValidateType.Shallow) = False Then
                         Valid = False
-                        messages.Store(kvp.Value.djslMessages)
+                        messages.Store(kvp.Value.lorvitroMessages)
                     End If
                 Next
         End Select
         If Valid = False Then
-            Me.djslMessages.Clear()
-            Me.djslMessages.Store(messages)
+            Me.lorvitroMessages.Clear()
+            Me.lorvitroMessages.Store(messages)
         End If
         Return Valid
     End Function
@@ -174,7 +174,7 @@ Public Class SetList
     ''' </summary>
     <XmlRoot("SetListEntry")>
     Public Class SetListEntry
-        Inherits djslXMLBase
+        Inherits lorvitroXMLBase
 
         Dim _NextDelay As [Decimal]
         Dim _Order As Integer
@@ -387,7 +387,7 @@ Public Class SetList
 #Region "Status"
 
         <XmlIgnore()>
-        Public Overrides ReadOnly Property Status() As djslMessages
+        Public Overrides ReadOnly Property Status() As lorvitroMessages
             Get
                 Dim msgs = Me.StatusMessages(Me.GetType.Name)
                 msgs.StoreSep($"{Me.GetType().Name} {Order}", "Status")
@@ -410,14 +410,14 @@ Public Class SetList
             Select Case validatetype
                 Case eValidateType.Shallow
                     Valid = True
-                    If Valid AndAlso MyBase.Validate(eValidateType.Shallow) = False Then Valid = False : messages.Store(Me.djslMessages)
-                    If ShowRepository.Current.ExistsSongEntry(Me.SongFile) = False Then Valid = False : messages.Store($"Song '{Me.SongFile}' does not exist.", ixdevio.djslMessages.djslMessage.eSeverity.msError, "Validate")
+                    If Valid AndAlso MyBase.Validate(eValidateType.Shallow) = False Then Valid = False : messages.Store(Me.lorvitroMessages)
+                    If ShowRepository.Current.ExistsSongEntry(Me.SongFile) = False Then Valid = False : messages.Store($"Song '{Me.SongFile}' does not exist.", ixdevio.lorvitroMessages.lorvitroMessage.eSeverity.msError, "Validate")
                 Case eValidateType.Deep
                     Valid = True
             End Select
             If Valid = False Then
-                Me.djslMessages.Clear()
-                Me.djslMessages.Store(messages)
+                Me.lorvitroMessages.Clear()
+                Me.lorvitroMessages.Store(messages)
             End If
             Return Valid
         End Function

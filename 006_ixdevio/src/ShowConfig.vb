@@ -23,7 +23,7 @@ Public Class ShowConfig
     Public Property HeliosSupport As Boolean = True
 #End Region
     <XmlIgnore>
-    Public Overrides ReadOnly Property Status As djslMessages
+    Public Overrides ReadOnly Property Status As lorvitroMessages
         Get
             Dim msgs = MyBase.Status()
             msgs.StoreTitled("Entries", Entries.ToString, "Status")
@@ -48,24 +48,24 @@ Public Class ShowConfig
     End Sub
 
     Public Overrides Function Validate(validatetype As eValidateType) As Boolean
-        Dim messages = Me.djslMessages.ValidationMessages(Me.GetType.Name, "Validate")
+        Dim messages = Me.lorvitroMessages.ValidationMessages(Me.GetType.Name, "Validate")
         Dim Valid As Boolean = False
         Select Case validatetype
             Case eValidateType.Shallow
                 Valid = MyBase.Validate(eValidateType.Shallow)
                 If Valid = False Then
                     messages.StoreSep("Shallow Validation Failed", "Validate")
-                    messages.Store(Me.djslMessages)
+                    messages.Store(Me.lorvitroMessages)
                 End If
             Case eValidateType.Deep
                 Valid = MyBase.Validate(eValidateType.Deep)
                 If Valid = False Then
                     messages.StoreSep("Deep Validation Failed", "Validate")
-                    messages.Store(Me.djslMessages)
+                    messages.Store(Me.lorvitroMessages)
                 End If
         End Select
         If Valid = False Then
-            Me.djslMessages.Clear()
+            Me.lorvitroMessages.Clear()
         End If
         Return Valid
     End Function

@@ -1,4 +1,4 @@
-Imports WinEnviron.Ports
+Imports ixdevio.WinEnviron.Ports
 Public Class ShowRepository
     Inherits lorvitroBase
 

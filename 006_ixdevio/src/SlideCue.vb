@@ -122,7 +122,7 @@ Public Class SlideCue : Inherits ShowCue
           ' The file is looked up among the slideshow entries of the library.
           If Not ShowRepository.Current.ExistsSlideShowEntry(File) Then
             result = False
-            messages.Store($"Still image file '{File}' failed shallow validation, does not exist.", lorvitroMessage.eSeverity.msError, $"Validate")
+            messages.Store($"Still image file '{File}' failed shallow validation, does not exist.", lorvitroMessages.lorvitroMessage.eSeverity.msError, $"Validate")
           End If
         End If
         ' The layout is validated only in the shallow pass, and its messages join the gathered

@@ -138,7 +138,7 @@ Public Class StillCue : Inherits ShowCue
           ' skips the check.
           If Not ShowRepository.Current.ExistsStillImageEntry(File) Then
             result = False
-            messages.Store($"Still image file '{File}' failed shallow validation, does not exist.", lorvitroMessage.eSeverity.msError, $"Validate")
+            messages.Store($"Still image file '{File}' failed shallow validation, does not exist.", lorvitroMessages.lorvitroMessage.eSeverity.msError, $"Validate")
           End If
         End If
         ' The layout is validated only in the shallow pass, and its messages join the gathered

@@ -16,7 +16,7 @@ Public Class SwitchConfig
     Public Const XMLSuffix = ".SwitchConfig.xml"
 
     <XmlIgnore>
-    Public Overrides ReadOnly Property Status As djslMessages
+    Public Overrides ReadOnly Property Status As lorvitroMessages
         Get
             Dim msgs = MyBase.Status()
             msgs.StoreTitled("Entries", Entries.ToString, "Status")
@@ -37,24 +37,24 @@ Public Class SwitchConfig
         Next
     End Sub
     Public Overrides Function Validate(validatetype As eValidateType) As Boolean
-        Dim messages = Me.djslMessages.ValidationMessages(Me.GetType.Name, "Validate")
+        Dim messages = Me.lorvitroMessages.ValidationMessages(Me.GetType.Name, "Validate")
         Dim Valid As Boolean = False
         Select Case validatetype
             Case eValidateType.Shallow
                 Valid = MyBase.Validate(eValidateType.Shallow)
                 If Valid = False Then
                     messages.StoreSep("Shallow Validation Failed", "Validate")
-                    messages.Store(Me.djslMessages)
+                    messages.Store(Me.lorvitroMessages)
                 End If
             Case eValidateType.Deep
                 Valid = MyBase.Validate(eValidateType.Deep)
                 If Valid = False Then
                     messages.StoreSep("Deep Validation Failed", "Validate")
-                    messages.Store(Me.djslMessages)
+                    messages.Store(Me.lorvitroMessages)
                 End If
         End Select
         If Valid = False Then
-            Me.djslMessages.Clear()
+            Me.lorvitroMessages.Clear()
         End If
         Return Valid
     End Function

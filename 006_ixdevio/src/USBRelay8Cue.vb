@@ -277,9 +277,9 @@ Public Class USBRelay8Cue
         End Select
     End Function
 
-    <XmlIgnore()> Public Overrides ReadOnly Property Status() As djslMessages
+    <XmlIgnore()> Public Overrides ReadOnly Property Status() As lorvitroMessages
         Get
-            Dim m As djslMessages = MyBase.Status
+            Dim m As lorvitroMessages = MyBase.Status
             ' Uses CommandString, so the switch entry is empty when Action is not Show.
             m.StoreTitled("Switches", Me.CommandString, "Status")
             Return m
@@ -291,7 +291,7 @@ Public Class USBRelay8Cue
     ''' they are. Deep always passes, and any other type returns False.
     ''' </summary>
     Public Overrides Function Validate(ByVal validatetype As eValidateType) As Boolean
-        Dim msgs As djslMessages = Me.ValidationMessages(Me.GetType.Name)
+        Dim msgs As lorvitroMessages = Me.ValidationMessages(Me.GetType.Name)
         Dim result As Boolean = False
         Select Case validatetype
             Case eValidateType.Shallow
@@ -300,15 +300,15 @@ Public Class USBRelay8Cue
                     result = False
                     ' The base messages are gathered into msgs here so they are carried over after
                     ' the clear below.
-                    msgs.Store(Me.djslMessages)
+                    msgs.Store(Me.lorvitroMessages)
                 End If
             Case eValidateType.Deep
                 result = True
             Case Else
         End Select
         If Not result Then
-            Me.djslMessages.Clear()
-            Me.djslMessages.Store(msgs)
+            Me.lorvitroMessages.Clear()
+            Me.lorvitroMessages.Store(msgs)
         End If
         Return result
     End Function

@@ -98,9 +98,9 @@ Public Class WMPCue
         End Get
     End Property
 
-    <XmlIgnore()> Public Overrides ReadOnly Property Status() As djslMessages
+    <XmlIgnore()> Public Overrides ReadOnly Property Status() As lorvitroMessages
         Get
-            Dim m As djslMessages = MyBase.Status
+            Dim m As lorvitroMessages = MyBase.Status
             If Not String.IsNullOrEmpty(Me.File) Then m.StoreTitled("File", Me.File, "Status")
             ' A volume of 0 and an empty file are left out of the status.
             If Me.Volume <> 0 Then m.StoreTitled("Volume", Me.Volume.ToString(), "Status")
@@ -110,36 +110,36 @@ Public Class WMPCue
     End Property
 
     Public Overrides Function Validate(ByVal validatetype As eValidateType) As Boolean
-        Dim msgs As djslMessages = Me.ValidationMessages(Me.GetType.Name)
+        Dim msgs As lorvitroMessages = Me.ValidationMessages(Me.GetType.Name)
         Dim result As Boolean = False
         Select Case validatetype
             Case eValidateType.Shallow
                 result = True
                 If Not MyBase.Validate(eValidateType.Shallow) Then
                     result = False
-                    msgs.Store(Me.djslMessages)
+                    msgs.Store(Me.lorvitroMessages)
                 End If
                 ' An empty File skips the existence check, so a cue without a file can still pass
                 ' shallow validation.
                 If Not String.IsNullOrEmpty(Me.File) Then
                     If Not ShowRepository.Current.ExistsWMPVideoEntry(Me.File) Then
                         result = False
-                        msgs.Store($"WMP video file '{Me.File}' failed shallow validation, does not exist.", ixdevio.djslMessages.djslMessage.eSeverity.msError, "Validate")
+                        msgs.Store($"WMP video file '{Me.File}' failed shallow validation, does not exist.", ixdevio.lorvitroMessages.lorvitroMessage.eSeverity.msError, "Validate")
                     End If
                 End If
                 ' The layout is checked even after earlier failures, so all problems are reported
                 ' together.
                 If Not Me.Layout.Validate(eValidateType.Shallow) Then
                     result = False
-                    msgs.Store(Me.Layout.djslMessages)
+                    msgs.Store(Me.Layout.lorvitroMessages)
                 End If
             Case eValidateType.Deep
                 result = True
             Case Else
         End Select
         If Not result Then
-            Me.djslMessages.Clear()
-            Me.djslMessages.Store(msgs)
+            Me.lorvitroMessages.Clear()
+            Me.lorvitroMessages.Store(msgs)
         End If
         Return result
     End Function

@@ -4,7 +4,7 @@ Imports AForge.Video.DirectShow
 Imports System.Windows.Forms
 
 Public Class clsAFVideo
-    Inherits djslBase
+    Inherits lorvitroBase
 
 
 #Region "EventHandlers"
@@ -43,7 +43,7 @@ Public Class clsAFVideo
     ''' CallerMemberName fills callerMember with the name of the calling method for the log entry.
     ''' </summary>
     Protected Sub Raise_Event_VideoError(message As String, <System.Runtime.CompilerServices.CallerMemberName> Optional callerMember As String = "")
-        Push(message, djslMessage.eSeverity.msError, callerMember)
+        Push(message, lorvitroMessage.eSeverity.msError, callerMember)
         RaiseEvent VideoError(Me, message)
     End Sub
 
@@ -51,7 +51,7 @@ Public Class clsAFVideo
         ' When verbose is off, both the log entry and the event are suppressed. Errors are always
         ' logged and raised.
         If Me.verbose Then
-            Push(message, djslMessage.eSeverity.msTrace, callerMember)
+            Push(message, lorvitroMessage.eSeverity.msTrace, callerMember)
             RaiseEvent VideoMessage(Me, message)
         End If
     End Sub
@@ -96,17 +96,17 @@ Public Class clsAFVideo
     ''' <summary>
     ''' Returns the current status of the video output and the available DirectShow cameras
     ''' </summary>
-    Public Overrides ReadOnly Property ChildStatus As djslStack
+    Public ReadOnly Property ChildStatus As lorvitroStack
         Get
-            Dim result As New djslStack
+            Dim result As New lorvitroStack
             Const DELTA As Integer = 21
             result.PushStatus("VideoState", _videostate.ToString, DELTA)
             result.PushStatus("Verbose", Me.verbose.ToString, DELTA)
             result.PushStatus("OutputName", If(target IsNot Nothing, target.Name, "N/A"), DELTA)
             result.PushStatus("Device", If(camera IsNot Nothing, camera.Name, "N/A"), DELTA)
-            result.Push("< < < Available Cameras > > >", djslMessage.eSeverity.msInfo)
+            result.Push("< < < Available Cameras > > >", lorvitroMessage.eSeverity.msInfo)
             For Each c In AvailableCameras()
-                result.Push(c.Status, djslMessage.eSeverity.msInfo)
+                result.Push(c.cmbval, lorvitroMessage.eSeverity.msInfo)
             Next
             Return result
         End Get

@@ -430,7 +430,7 @@ Public Class clsILDA
                             ' TryParse sets formatCode to 0 when the column is not a byte. A
                             ' frame takes the format code held when its chunk fills, which is
                             ' the value from its last row.
-                            Byte.TryParse(parts(2), numInvariant, formatCode)
+                            Byte.TryParse(parts(2), Globalization.NumberStyles.Integer, numInvariant, formatCode)
                         End If
                         Dim xVal As Short = Short.Parse(parts(2 + offset), numInvariant)
                         Dim yVal As Short = Short.Parse(parts(3 + offset), numInvariant)
@@ -2409,7 +2409,7 @@ Public Class clsILDA
     Public NotInheritable Class IldaDefaultSettings
         Public Shared ReadOnly Property TroubleshootingRtfText As String
             Get
-                Dim sb As New Text.StringBuilder()
+                Dim sb As New System.Text.StringBuilder()
                 ' Standard RTF header for Word and WordPad
                 sb.AppendLine("{\rtf1\ansi\deff0{\fonttbl{\f0 Segoe UI;}}\fs20")
 

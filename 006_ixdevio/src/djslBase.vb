@@ -1,15 +1,15 @@
 Imports System.Runtime.CompilerServices
 Imports System.Xml.Serialization
-Imports ixdevio.djslMessages
-Imports ixdevio.djslMessages.djslMessage
+Imports ixdevio.lorvitroMessages
+Imports ixdevio.lorvitroMessages.lorvitroMessage
 
 ''' <summary>
 ''' Base for objects that keep their own diagnostic stack. Each instance gets a new stack tagged
-''' with the runtime type name, so derived classes report under their own name, not "djslBase".
+''' with the runtime type name, so derived classes report under their own name, not "lorvitroBase".
 ''' </summary>
-Public MustInherit Class djslBase
+Public MustInherit Class lorvitroBase
 
-    Private _messages As djslMessages
+    Private _messages As lorvitroMessages
     Private _source As String = String.Empty
 
     ''' <summary>
@@ -17,20 +17,20 @@ Public MustInherit Class djslBase
     ''' source and the caller's member name.
     ''' </summary>
     Public Function Create(text As String, severity As eSeverity,
-                         type As eMessageType, <CallerMemberName> Optional member As String = "") As djslMessage
+                         type As eMessageType, <CallerMemberName> Optional member As String = "") As lorvitroMessages.lorvitroMessage
 
         Dim content As New MessageContent(text, "", eMessageFormat.mfNone)
         Dim route As New MessageRoute(type, severity, eMessageTarget.mtNA)
         Dim origin As New MessageOrigin(_source, member)
-        Return djslMessages.Create(content, route, origin, member)
+        Return lorvitroMessages.Create(content, route, origin, member)
     End Function
 
-    Public Sub Store(message As djslMessage)
-        djslMessages.Chain(message, "Store")
+    Public Sub Store(message As lorvitroMessages.lorvitroMessage)
+        lorvitroMessages.Chain(message, "Store")
     End Sub
 
-    Public Sub Store(messages As djslMessages)
-        djslMessages.Chain(messages, "Store")
+    Public Sub Store(messages As lorvitroMessages)
+        lorvitroMessages.Chain(messages, "Store")
     End Sub
 
     Public Sub StoreSep(title As String, severity As eSeverity,
@@ -39,8 +39,8 @@ Public MustInherit Class djslBase
         Dim content As New MessageContent("", title, eMessageFormat.mfSeparator)
         Dim route As New MessageRoute(type, severity, target)
         Dim origin As New MessageOrigin(_source, member)
-        Dim message = djslMessages.Create(content, route, origin, member)
-        djslMessages.Chain(message, "StoreSep")
+        Dim message = lorvitroMessages.Create(content, route, origin, member)
+        lorvitroMessages.Chain(message, "StoreSep")
     End Sub
 
     Public Sub StoreTitled(title As String, value As String, severity As eSeverity,
@@ -49,8 +49,8 @@ Public MustInherit Class djslBase
         Dim content As New MessageContent(value, title, eMessageFormat.mfTitled)
         Dim route As New MessageRoute(type, severity, target)
         Dim origin As New MessageOrigin(_source, member)
-        Dim message = djslMessages.Create(content, route, origin, member)
-        djslMessages.Chain(message, "StoreTitled")
+        Dim message = lorvitroMessages.Create(content, route, origin, member)
+        lorvitroMessages.Chain(message, "StoreTitled")
     End Sub
 
     ''' <summary>
@@ -82,52 +82,52 @@ Public MustInherit Class djslBase
     ''' These helpers pass this object's source and the calling member's name to the stack's
     ''' category factory.
     ''' </summary>
-    Function StatusMessages(<CallerMemberName> Optional callerMember As String = "") As djslMessages
-        Return djslMessages.StatusMessages(_source, callerMember)
+    Function StatusMessages(<CallerMemberName> Optional callerMember As String = "") As lorvitroMessages
+        Return lorvitroMessages.StatusMessages(_source, callerMember)
     End Function
 
-    Function GeneralMessages(<CallerMemberName> Optional callerMember As String = "") As djslMessages
-        Return djslMessages.GeneralMessages(_source, callerMember)
+    Function GeneralMessages(<CallerMemberName> Optional callerMember As String = "") As lorvitroMessages
+        Return lorvitroMessages.GeneralMessages(_source, callerMember)
     End Function
 
-    Function XMLDiagMessages(<CallerMemberName> Optional callerMember As String = "") As djslMessages
-        Return djslMessages.XMLDiagMessages(_source, callerMember)
+    Function XMLDiagMessages(<CallerMemberName> Optional callerMember As String = "") As lorvitroMessages
+        Return lorvitroMessages.XMLDiagMessages(_source, callerMember)
     End Function
 
-    Function ValidationMessages(<CallerMemberName> Optional callerMember As String = "") As djslMessages
-        Return djslMessages.ValidationMessages(_source, callerMember)
+    Function ValidationMessages(<CallerMemberName> Optional callerMember As String = "") As lorvitroMessages
+        Return lorvitroMessages.ValidationMessages(_source, callerMember)
     End Function
 
-    Function LogMessages(<CallerMemberName> Optional callerMember As String = "") As djslMessages
-        Return djslMessages.LogMessages(_source, callerMember)
+    Function LogMessages(<CallerMemberName> Optional callerMember As String = "") As lorvitroMessages
+        Return lorvitroMessages.LogMessages(_source, callerMember)
     End Function
 
-    Function TraceMessages(<CallerMemberName> Optional callerMember As String = "") As djslMessages
-        Return djslMessages.TraceMessages(_source, callerMember)
+    Function TraceMessages(<CallerMemberName> Optional callerMember As String = "") As lorvitroMessages
+        Return lorvitroMessages.TraceMessages(_source, callerMember)
     End Function
 
 
-    Function VerboseMessages(<CallerMemberName> Optional callerMember As String = "") As djslMessages
-        Return djslMessages.VerboseMessages(_source, callerMember)
+    Function VerboseMessages(<CallerMemberName> Optional callerMember As String = "") As lorvitroMessages
+        Return lorvitroMessages.VerboseMessages(_source, callerMember)
     End Function
 
     ''' <summary>
     ''' This overwrites Origin.Procedure on the message passed in, so the caller's own object is
     ''' changed, not a copy.
     ''' </summary>
-    Public Sub Push(message As djslMessage, <CallerMemberName> Optional callerMember As String = "")
+    Public Sub Push(message As lorvitroMessages.lorvitroMessage, <CallerMemberName> Optional callerMember As String = "")
         message.Origin.Procedure = callerMember
-        djslMessages.Chain(message, "Push")
+        lorvitroMessages.Chain(message, "Push")
     End Sub
 
     ''' <summary>
     ''' With no severity or type given, the message is stored as Info/General.
     ''' </summary>
     Public Sub Push(messageText As String, Optional severity As eSeverity = eSeverity.msInfo, Optional type As eMessageType = eMessageType.General, <CallerMemberName> Optional callerMember As String = "")
-        djslMessages.Chain(Create(messageText, severity, type, callerMember), "Push")
+        lorvitroMessages.Chain(Create(messageText, severity, type, callerMember), "Push")
     End Sub
 
-    Public Sub Push(messages As djslMessages, Optional severity As eSeverity = eSeverity.msInfo, <CallerFilePath> Optional callerPath As String = "", <CallerMemberName> Optional callerMember As String = "")
+    Public Sub Push(messages As lorvitroMessages, Optional severity As eSeverity = eSeverity.msInfo, <CallerFilePath> Optional callerPath As String = "", <CallerMemberName> Optional callerMember As String = "")
         Store(messages)
     End Sub
 
@@ -136,7 +136,7 @@ Public MustInherit Class djslBase
     ''' objects.
     ''' </summary>
     <XmlIgnore()>
-    Public ReadOnly Property djslMessages As djslMessages
+    Public ReadOnly Property lorvitroMessages As lorvitroMessages
         Get
             Return _messages
         End Get
@@ -157,13 +157,13 @@ Public MustInherit Class djslBase
         ' _source must be set before the stack is created, because the stack is constructed
         ' with it.
         _source = Me.GetType.Name
-        _messages = New djslMessages(_source)
+        _messages = New lorvitroMessages(_source)
     End Sub
 
     <XmlIgnore()>
     Public ReadOnly Property ContainsErrors As Boolean
         Get
-            Return djslMessages.ContainsErrors
+            Return lorvitroMessages.ContainsErrors
         End Get
     End Property
 
@@ -179,13 +179,13 @@ Public MustInherit Class djslBase
     ''' comes back empty.
     ''' </summary>
     <XmlIgnore()>
-    Public Overridable ReadOnly Property Status As djslMessages
+    Public Overridable ReadOnly Property Status As lorvitroMessages
         Get
-            Dim status_msg_stack As New djslMessages(_source, eMessageType.Status)
+            Dim status_msg_stack As New lorvitroMessages(_source, eMessageType.Status)
 
-            If djslMessages.ContainsErrors Then
-                status_msg_stack.StoreTitled("Messages", djslMessages.AddCount.ToString, "Status")
-                status_msg_stack.StoreTitled("MessageErrors", djslMessages.ContainsErrors.ToString, "Status")
+            If lorvitroMessages.ContainsErrors Then
+                status_msg_stack.StoreTitled("Messages", lorvitroMessages.AddCount.ToString, "Status")
+                status_msg_stack.StoreTitled("MessageErrors", lorvitroMessages.ContainsErrors.ToString, "Status")
             End If
 
             Return status_msg_stack

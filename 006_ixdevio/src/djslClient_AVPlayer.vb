@@ -1,8 +1,8 @@
 ''' <summary>
 ''' Client bound to a parent form. The form's handle is given to the service connection.
 ''' </summary>
-Public Class djslClient_AVPlayer
-	Inherits djslComm_AVPlayer
+Public Class lorvitroClient_AVPlayer
+	Inherits lorvitroComm_AVPlayer
 
 	Private _parentForm As Form
 
@@ -37,7 +37,7 @@ Public Class djslClient_AVPlayer
 		Close()
 	End Sub
 
-	Public Overloads ReadOnly Property Status As djslMessages
+	Public Overloads ReadOnly Property Status As lorvitroMessages
 		Get
 			Dim status_msg_stack = StatusMessages()
 			status_msg_stack.Source = Me.GetType.Name

@@ -1,8 +1,8 @@
 ''' <summary>
 ''' Client bound to a parent form. The form's window handle is given to the service connection.
 ''' </summary>
-Public Class djslClient_Chord
-    Inherits djslComm_Chord
+Public Class lorvitroClient_Chord
+    Inherits lorvitroComm_Chord
 
     Private _parentForm As Form
 
@@ -43,7 +43,7 @@ Public Class djslClient_Chord
     ''' Shadows the base Status. It adds a header with the type and parent form name, then the
     ''' base entries.
     ''' </summary>
-    Public Overloads ReadOnly Property Status As djslMessages
+    Public Overloads ReadOnly Property Status As lorvitroMessages
         Get
             Dim status_msg_stack = StatusMessages()
             status_msg_stack.Source = Me.GetType.Name

@@ -1,8 +1,8 @@
 ''' <summary>
 ''' Client bound to a parent form. The form's window handle is given to the service connection.
 ''' </summary>
-Public Class djslClient_DMX
-    Inherits djslComm_DMX
+Public Class lorvitroClient_DMX
+    Inherits lorvitroComm_DMX
 
     Private _parentForm As Form
 
@@ -40,7 +40,7 @@ Public Class djslClient_DMX
         Close()
     End Sub
 
-    Public Overloads ReadOnly Property Status As djslMessages
+    Public Overloads ReadOnly Property Status As lorvitroMessages
         Get
             Dim status_msg_stack = StatusMessages()
             status_msg_stack.Source = Me.GetType.Name

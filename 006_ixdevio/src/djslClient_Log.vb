@@ -1,13 +1,13 @@
 Imports System.Text
-Imports ixdevio.djslMessages
-Imports ixdevio.djslMessages.djslMessage
+Imports ixdevio.lorvitroMessages
+Imports ixdevio.lorvitroMessages.lorvitroMessage
 
 ''' <summary>
 ''' Logging client for a parent form. Any error reported by the logger shows a dialog, offers a
 ''' CSV dump and then closes the parent form.
 ''' </summary>
-Public Class djslClient_Log
-    Inherits djslComm_Log
+Public Class lorvitroClient_Log
+    Inherits lorvitroComm_Log
 
     Private _parentForm As Form
 
@@ -46,9 +46,9 @@ Public Class djslClient_Log
     ''' <summary>
     ''' Only msError messages trigger this path. A stack with no errors is ignored.
     ''' </summary>
-    Private Sub logger_Messages_handler(stack As djslMessages) Handles MyBase.Messages
+    Private Sub logger_Messages_handler(stack As lorvitroMessages) Handles MyBase.Messages
 
-        Dim error_stack = stack.GetMessagesBySeverity(djslMessage.eSeverity.msError)
+        Dim error_stack = stack.GetMessagesBySeverity(lorvitroMessages.lorvitroMessage.eSeverity.msError)
 
         If error_stack.Count > 0 Then
             Dim msg As New StringBuilder()
@@ -62,7 +62,7 @@ Public Class djslClient_Log
                     Exit For
                 End If
 
-                msg.AppendLine($"- {message.Content.ToFormat(djslMessage.ePresentationFormat.pfMessage, 0)}")
+                msg.AppendLine($"- {message.Content.ToFormat(lorvitroMessages.lorvitroMessage.ePresentationFormat.pfMessage, 0)}")
                 errorCount += 1
             Next
 
@@ -99,7 +99,7 @@ Public Class djslClient_Log
     ''' <summary>
     ''' Overwrites Source and Procedure on the message passed in.
     ''' </summary>
-    Public Sub Logit(message As djslMessage, <Runtime.CompilerServices.CallerMemberName> Optional member As String = "")
+    Public Sub Logit(message As lorvitroMessages.lorvitroMessage, <Runtime.CompilerServices.CallerMemberName> Optional member As String = "")
         message.Origin.Source = _parentForm.Name
         message.Origin.Procedure = member
         Request_Msg(message)
@@ -110,7 +110,7 @@ Public Class djslClient_Log
         Dim route As New MessageRoute(eMessageType.Log, severity, eMessageTarget.mtNA)
         Dim origin As New MessageOrigin(_parentForm.Name, member)
 
-        Request_Msg(New djslMessage(content, route, origin))
+        Request_Msg(New lorvitroMessages.lorvitroMessage(content, route, origin))
 
     End Sub
 
@@ -118,7 +118,7 @@ Public Class djslClient_Log
     ''' Every message in the stack is changed in place. Its severity, source and procedure are
     ''' replaced by the values given here.
     ''' </summary>
-    Public Sub Logit(stack As djslMessages, Optional severity As eSeverity = eSeverity.msInfo, <Runtime.CompilerServices.CallerMemberName> Optional member As String = "")
+    Public Sub Logit(stack As lorvitroMessages, Optional severity As eSeverity = eSeverity.msInfo, <Runtime.CompilerServices.CallerMemberName> Optional member As String = "")
         For Each message In stack
             message.Route.Severity = severity
             message.Origin.Source = _parentForm.Name
@@ -133,7 +133,7 @@ Public Class djslClient_Log
         Close()
     End Sub
 
-    Public Overloads ReadOnly Property Status As djslMessages
+    Public Overloads ReadOnly Property Status As lorvitroMessages
         Get
             Dim status_msg_stack = StatusMessages()
             status_msg_stack.Source = Me.GetType.Name

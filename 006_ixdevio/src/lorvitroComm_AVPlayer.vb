@@ -54,7 +54,7 @@ Public Class lorvitroComm_AVPlayer
         If [true] = packet("rqCameras") Then
             Dim rq As New rqCameras
             rq.FromXmlString(packet.AppXML)
-            If rq.XMLState = eXmlState.DeserializedSuccess Then
+            If rq.XMLState = lorvitroXMLBase.eXmlState.DeserializedSuccess Then
                 RaiseEvent comm_cameras_request(rq, packet.SourcePartner.Name)
             Else
                 Dim msg As lorvitroMessages = LogMessages("NonStandardRequest")

@@ -121,7 +121,7 @@ Public Class lorvitroComm_Chord
         If [true] = packet("rqChord") Then
             Dim rq As New rqChord
             rq.FromXmlString(packet.AppXML)
-            If rq.XMLState = eXmlState.DeserializedSuccess Then
+            If rq.XMLState = lorvitroXMLBase.eXmlState.DeserializedSuccess Then
                 RaiseEvent comm_chord_request(rq, packet.SourcePartner.Name)
             Else
                 Dim msg As lorvitroMessages = LogMessages("NonStandardRequest")

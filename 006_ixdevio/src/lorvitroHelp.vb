@@ -321,10 +321,10 @@ Public Class lorvitroHelp
 
 
 #Region "class status"
-    Public Overrides ReadOnly Property ChildStatus() As lorvitroStack
+    Public ReadOnly Property ChildStatus() As lorvitroStack
         Get
             Dim returnStack As New lorvitroStack
-            returnStack.PushSep("djslhelp", lorvitroStack.eSepType.maj)
+            returnStack.PushSep("lorvitroHelp", lorvitroStack.eSepType.maj)
             returnStack.PushStatus("Title", helpForm.Text, 21)
             Return returnStack
         End Get

@@ -284,7 +284,7 @@ Public Class lorvitroIPC
         Get
             Dim workType As eIPCType = eIPCType.ptPipe ' Default
 
-            If Environment.CommandLine.Contains("/IPCTYPE:", StringComparison.OrdinalIgnoreCase) Then
+            If Environment.CommandLine.IndexOf("/IPCTYPE:", StringComparison.OrdinalIgnoreCase) >= 0 Then
                 Dim args As String() = Split(Environment.CommandLine, " ")
                 For Each arg In args
                     If arg.ToUpper.StartsWith("/IPCTYPE:") Then
@@ -1410,7 +1410,7 @@ Public Class lorvitroIPC
             Catch ex As IOException
                 ' This catch block will handle IO errors that might occur during the pipe communication.
                 ' For example, if the client tries to write to a closed pipe.
-                If ex.Message.Contains("Pipe is broken", StringComparison.OrdinalIgnoreCase) Then
+                If ex.Message.IndexOf("Pipe is broken", StringComparison.OrdinalIgnoreCase) >= 0 Then
                     Raise_Message("The pipe connection was broken by the server.", True)
                 Else
                     Raise_Message("An I/O error occurred: " & ex.Message, True)

@@ -31,7 +31,7 @@ Public Class lorvitroXML
     Public Shadows ReadOnly Property Status As lorvitroMessages
         Get
             Dim _objstatus As lorvitroMessages = StatusMessages("Status")
-            _objstatus.StoreSep("djslxml", "Status")
+            _objstatus.StoreSep("lorvitroXML", "Status")
             Return _objstatus
         End Get
     End Property

@@ -1,0 +1,36 @@
+Imports ixdevio
+Imports Xunit
+
+''' <summary>
+''' The show repository writes entries into the show folder and a new repository reads them back.
+''' </summary>
+Public Class RepositoryTests
+
+    <Fact>
+    Public Sub SongAndSetListRoundTripThroughANewRepository()
+        Dim name As String = "test_" & Guid.NewGuid().ToString("N").Substring(0, 8)
+        Dim repo As New ShowRepository()
+
+        Dim songEntry = repo.NewSongEntry()
+        Dim song = songEntry.GetTypedObject(Of Song)()
+        song.EntityName = name
+        song.Length = 42.5
+        Assert.True(repo.Commit(songEntry))
+
+        Dim setEntry = repo.NewSetListEntry()
+        Dim setlist = setEntry.GetTypedObject(Of SetList)()
+        setlist.EntityName = name
+        setlist.SetListEntries.Add(1, New SetList.SetListEntry With {.Order = 1, .SongFile = name})
+        Assert.True(repo.Commit(setEntry))
+
+        Try
+            Dim reread As New ShowRepository()
+            Assert.Equal(42.5, reread.GetSong(name).Length)
+            Assert.Equal(name, reread.GetSetList(name).SetListEntries.Values.Single().SongFile)
+        Finally
+            IO.File.Delete(songEntry.FullPath)
+            IO.File.Delete(setEntry.FullPath)
+        End Try
+    End Sub
+
+End Class
