@@ -10,7 +10,7 @@ Public Class frmChord
         Try
             ' Using disposes the dialog after it closes. A load failure is shown in a message box
             ' instead of being thrown.
-            Using helpForm As djslHelp = djslHelp.FromFile("Music Show - Help", "Log Help.htm", Me.GetType)
+            Using helpForm As lorvitroHelp = lorvitroHelp.FromFile("Music Show - Help", "Log Help.htm", Me.GetType)
                 helpForm.ShowDialog()
             End Using
         Catch ex As Exception
@@ -42,22 +42,22 @@ Public Class frmChord
     End Sub
 
 #Region "logger"
-    Public WithEvents logger As djslClient_Log
+    Public WithEvents logger As lorvitroClient_Log
 
     Private Sub logger_init(Optional ByVal clientname As String = "",
-                            Optional ByVal diagmode As djslComm.eDiagMode = djslComm.eDiagMode.none,
+                            Optional ByVal diagmode As lorvitroComm.eDiagMode = lorvitroComm.eDiagMode.dmNormal,
                             Optional ByVal realtimelogging As Boolean = False)
 
         AddHandler Application.ThreadException, AddressOf Global_ThreadException_Handler
         AddHandler AppDomain.CurrentDomain.UnhandledException, AddressOf Global_UnhandledException_Handler
 
-        logger = New djslClient_Log(Me, clientname, diagmode, realtimelogging, True, Nothing)
+        logger = New lorvitroClient_Log(Me, clientname, diagmode, realtimelogging, Nothing)
         logger.FlushStartupEvents()
     End Sub
 
     '!!legacy pattern. see djslComm_Log (transition)
     <Obsolete("Legacy raw response handler. Transition to comm_message_response or comm_command_response when raiseTypedEvents is True.")>
-    Private Sub logger_Response_handler(ByVal packet As djslIPC.Packet) Handles logger.Response
+    Private Sub logger_Response_handler(ByVal packet As lorvitroIPC.Packet)
     End Sub
 
     Private Sub logger_Term()
@@ -72,28 +72,24 @@ Public Class frmChord
         End Try
     End Sub
 
-    Public Sub logit(ByVal message As djslMessage,
+    Public Sub logit(ByVal message As lorvitroMessages.lorvitroMessage,
                      Optional ByVal responsereq As Boolean = False)
 
         ' Messages are dropped without notice while logger is Nothing.
-        If Not logger Is Nothing Then logger.Logit(message, responsereq)
+        If Not logger Is Nothing Then logger.Logit(message)
 
     End Sub
     Public Sub logit(ByVal message As String,
-                     Optional ByVal severity As djslMessage.eSeverity = djslMessage.eSeverity.info,
+                     Optional ByVal severity As lorvitroMessages.lorvitroMessage.eSeverity = ixdevio.lorvitroMessages.lorvitroMessage.eSeverity.msInfo,
                      Optional ByVal responsereq As Boolean = False)
 
-        logit(New djslMessage(message, severity), responsereq)
+        If Not logger Is Nothing Then logger.Logit(message, severity)
 
     End Sub
-    Public Sub logit(ByVal stack As djslStack,
-                     Optional ByVal severity As djslMessage.eSeverity = djslMessage.eSeverity.info)
+    Public Sub logit(ByVal stack As lorvitroMessages,
+                     Optional ByVal severity As lorvitroMessages.lorvitroMessage.eSeverity = ixdevio.lorvitroMessages.lorvitroMessage.eSeverity.msInfo)
 
-        If Not stack Is Nothing Then
-            For Each item As djslMessage In stack.Messages
-                logit(item, False)
-            Next
-        End If
+        If Not stack Is Nothing AndAlso Not logger Is Nothing Then logger.Logit(stack, severity)
 
     End Sub
 #End Region
@@ -120,8 +116,8 @@ Public Class frmChord
     Private Sub Process_Global_Exception(ex As Exception, context As String)
         ' Log the error
         Dim message As String = String.Format("Unhandled Exception ({0}): {1}", context, ex.Message)
-        logit(New djslMessage(message, djslMessage.eSeverity.error), False)
-        logit(New djslMessage($"Global Exception Stack Trace: {ex.StackTrace}", djslMessage.eSeverity.error), False)
+        logit(message, ixdevio.lorvitroMessages.lorvitroMessage.eSeverity.msError, False)
+        logit($"Global Exception Stack Trace: {ex.StackTrace}", ixdevio.lorvitroMessages.lorvitroMessage.eSeverity.msError, False)
 
         ' Save buffered messages so we don't lose data in justcase monitoring
         If Not logger Is Nothing Then logger.Save_Messages()
@@ -134,15 +130,15 @@ Public Class frmChord
 #End Region
 
 #Region "djslComm Handlers"
-    Public WithEvents djslComm_Chord As djslComm_Chord
+    Public WithEvents djslComm_Chord As lorvitroComm_Chord
 
-    Private Sub comm_message(message As djslMessage) Handles djslComm_Chord.Message
+    Private Sub comm_message(message As lorvitroMessages) Handles djslComm_Chord.Messages
         Me.logit(message)
     End Sub
 
-    Private Sub comm_Init(Optional diagmode As djslComm.eDiagMode = djslComm.eDiagMode.none)
+    Private Sub comm_Init(Optional diagmode As lorvitroComm.eDiagMode = lorvitroComm.eDiagMode.dmNormal)
 
-        djslComm_Chord = New ixdevio.djslComm_Chord(diagmode, False, True)
+        djslComm_Chord = New ixdevio.lorvitroComm_Chord(diagmode, False)
         djslComm_Chord.Initialize()
     End Sub
     ''' <summary>
@@ -166,7 +162,7 @@ Public Class frmChord
     ''' A response text is built only when RespReq is set. It is sent after the command has been
     ''' handled, and it is also sent for unsupported commands.
     ''' </summary>
-    Private Sub comm_command_request(ByVal cmd As djslComm.rqCommand, ByVal senderName As String) Handles djslComm_Chord.comm_command_request
+    Private Sub comm_command_request(ByVal cmd As lorvitroComm.rqCommand, ByVal senderName As String) Handles djslComm_Chord.comm_command_request
 
         Dim response As String = ""
 
@@ -176,13 +172,13 @@ Public Class frmChord
         If cmd.RespReq Then response = "request command " & cmd.Command.ToString & " received"
 
         Select Case cmd.Command
-            Case djslComm.eStdCommand.exit : Service_Command_Exit()
-            Case djslComm.eStdCommand.status : Service_Command_Status()
-            Case djslComm.eStdCommand.reposition : Service_Command_Reposition()
-            Case djslComm.eStdCommand.ready : Service_Command_Ready()
-            Case djslComm.eStdCommand.controlmode : Service_Command_ControlMode()
-            Case djslComm.eStdCommand.minimize : Service_Command_Minimize()
-            Case Else : Me.logit("unsupported command received:" & cmd.Command.ToString, djslMessage.eSeverity.warn)
+            Case lorvitroComm.eStdCommand.cExit : Service_Command_Exit()
+            Case lorvitroComm.eStdCommand.cStatus : Service_Command_Status()
+            Case lorvitroComm.eStdCommand.cReposition : Service_Command_Reposition()
+            Case lorvitroComm.eStdCommand.cReady : Service_Command_Ready()
+            Case lorvitroComm.eStdCommand.cControlMode : Service_Command_ControlMode()
+            Case lorvitroComm.eStdCommand.cMinimize : Service_Command_Minimize()
+            Case Else : Me.logit("unsupported command received:" & cmd.Command.ToString, ixdevio.lorvitroMessages.lorvitroMessage.eSeverity.msWarn)
         End Select
 
 
@@ -190,14 +186,14 @@ Public Class frmChord
         SendResponse(response, senderName)
     End Sub
 
-    Private Sub comm_chord_request(ByVal chord As djslComm_Chord.rqChord, ByVal senderName As String) Handles djslComm_Chord.comm_chord_request
+    Private Sub comm_chord_request(ByVal chord As lorvitroComm_Chord.rqChord, ByVal senderName As String) Handles djslComm_Chord.comm_chord_request
         Service_Chord(chord)
     End Sub
     Private Sub SendResponse(ByVal responseText As String, ByVal senderName As String)
         ' An empty text means no response was requested, so nothing is sent.
         If Not String.IsNullOrEmpty(responseText) Then
             Me.logit("response requested from:" & senderName)
-            Me.djslComm_Chord.Respond_Message(New djslComm.rsMessage(responseText), senderName)
+            Me.djslComm_Chord.Respond_Message(New lorvitroComm.rsMessage(responseText), senderName)
         End If
     End Sub
 
@@ -263,27 +259,18 @@ Public Class frmChord
     Private Sub Service_Command_Status()
 
         ' The header alone is logged with a response request.
-        Me.logit("--Status--", djslMessage.eSeverity.info, True)
-        Dim _stack As djslStack = New djslStack
+        Me.logit("--Status--", ixdevio.lorvitroMessages.lorvitroMessage.eSeverity.msInfo, True)
+        Dim _stack As lorvitroMessages = New lorvitroMessages
 
-        _stack.PushStatus("version", My.Application.Info.Version.ToString, djslStack.eStatusOptions.usename Or djslStack.eStatusOptions.multiline Or djslStack.eStatusOptions.indent)
+        _stack.StoreTitled("version", My.Application.Info.Version.ToString)
         ' CR and LF are stripped so the build data logs on one line.
-        _stack.PushStatus("build", Trim(My.Resources.BuildData.Replace(vbCr, "").Replace(vbLf, "")),
-                          djslStack.eStatusOptions.usename Or
-                          djslStack.eStatusOptions.multiline Or
-                          djslStack.eStatusOptions.indent)
-        _stack.PushStatus("form", "position(" & Me.Location.ToString & ") current size(" & Me.Size.ToString & ")",
-            djslStack.eStatusOptions.usename Or
-            djslStack.eStatusOptions.multiline Or
-            djslStack.eStatusOptions.indent)
-        _stack.PushStatus("runtime", "framework description: " & RuntimeInformation.FrameworkDescription,
-                          djslStack.eStatusOptions.usename Or djslStack.eStatusOptions.multiline Or djslStack.eStatusOptions.indent)
+        _stack.StoreTitled("build", Trim(My.Resources.BuildData.Replace(vbCr, "").Replace(vbLf, "")))
+        _stack.StoreTitled("form", "position(" & Me.Location.ToString & ") current size(" & Me.Size.ToString & ")")
+        _stack.StoreTitled("runtime", "framework description: " & RuntimeInformation.FrameworkDescription)
 
         Service_Command_Status_special(_stack)
 
-        For Each item In _stack.Messages()
-            Me.logit(item.Message(djslMessage.eMessageFormat.forlog), djslMessage.eSeverity.info, False)
-        Next
+        Me.logit(_stack)
 
     End Sub
 
@@ -318,9 +305,9 @@ Public Class frmChord
         End With
 
     End Sub
-    Private Sub Service_Command_Status_special(ByVal stack As djslStack)
+    Private Sub Service_Command_Status_special(ByVal stack As lorvitroMessages)
 
-        stack.Push(Me.djslComm_Chord.Status, djslMessage.eSeverity.info)
+        stack.Store(Me.djslComm_Chord.Status)
 
     End Sub
 #End Region
@@ -392,18 +379,18 @@ Public Class frmChord
     Dim _pb1rect As Rectangle = New Rectangle
 
     ''' <summary>
-    ''' action is a set of flags. clear, draw, scroll and scroll_reverse are tested with And, so
-    ''' they can be combined, and they run in this order. Scroll runs last because it needs the new
-    ''' image height and _length. scroll_stop and scroll_start are compared with =, so they act only
-    ''' when sent alone. scroll_start turns the timer back on without resetting the position or end
-    ''' time, so the next tick turns it off again if the end time has passed.
+    ''' action is a set of flags. a_Reset (clear), a_Load (draw), a_Play and a_Restart (scroll) are
+    ''' tested with And, so they can be combined, and they run in this order. Scroll runs last
+    ''' because it needs the new image height and _length. a_Stop and a_Resume are compared with =,
+    ''' so they act only when sent alone. a_Resume turns the timer back on without resetting the
+    ''' position or end time, so the next tick turns it off again if the end time has passed.
     ''' </summary>
-    Private Sub Service_Chord(ByVal rqchord As djslComm_Chord.rqChord)
+    Private Sub Service_Chord(ByVal rqchord As lorvitroComm_Chord.rqChord)
 
         Me.logit("request chord:" & rqchord.DisplayString)
 
         'initialize the bubble
-        If rqchord.action And djslComm_Chord.eChordAction.clear Then
+        If rqchord.action And lorvitroComm_Chord.eChordAction.a_Reset Then
             ' The blank image is sized from _pb1rect, and pb1 goes back to the top.
             Dim _fresh_bitmap As New Bitmap(Me._pb1rect.Size.Width, Me._pb1rect.Size.Height)
             Dim _graphics As Graphics = Graphics.FromImage(_fresh_bitmap)
@@ -416,12 +403,12 @@ Public Class frmChord
         End If
 
 
-        'stop scrolling if scroll_stop is requested
-        If rqchord.action = djslComm_Chord.eChordAction.scroll_stop Then Timer_Scroll.Enabled = False
+        'stop scrolling if a_Stop is requested
+        If rqchord.action = lorvitroComm_Chord.eChordAction.a_Stop Then Timer_Scroll.Enabled = False
 
 
         'draw
-        If rqchord.action And djslComm_Chord.eChordAction.draw Then
+        If rqchord.action And lorvitroComm_Chord.eChordAction.a_Load Then
 
             '[scalar for solid chord] + 2 seconds added for premargine and postmargin. interpretation change
             _length = rqchord.Length + 2D
@@ -511,12 +498,12 @@ Public Class frmChord
 
 
         'scrolling is a timed repetitive task so it needs its own task
-        If (rqchord.action And djslComm_Chord.eChordAction.scroll) Or (rqchord.action And djslComm_Chord.eChordAction.scroll_reverse) Then Scroll(True)
+        If (rqchord.action And lorvitroComm_Chord.eChordAction.a_Play) Or (rqchord.action And lorvitroComm_Chord.eChordAction.a_Restart) Then Scroll(True)
 
         '-------------------------------------------------------
         '   its been at least a second since we left draw 
         '-------------------------------------------------------
-        If rqchord.action = djslComm_Chord.eChordAction.scroll_start Then Timer_Scroll.Enabled = True
+        If rqchord.action = lorvitroComm_Chord.eChordAction.a_Resume Then Timer_Scroll.Enabled = True
 
     End Sub
 
@@ -554,7 +541,7 @@ Public Class frmChord
         '   we are done scrolling
         '-----------------------------------------
         If Now >= n_endtime Then
-            ' Also reached on the first tick after a scroll_start that comes after the end time.
+            ' Also reached on the first tick after an a_Resume that comes after the end time.
             Me.logit("timer off")
             Timer_Scroll.Enabled = False
             Exit Sub '--\/

@@ -60,20 +60,20 @@ Public Class frmSheet
 #Region "logging"
     Public WithEvents logger As lorvitroClient_Log
 
-    Private Sub logger_init(Optional ByVal clientname As String = "", Optional diagmode As lorvitroComm.eDiagMode = lorvitroComm.eDiagMode.normal, Optional ByVal realtimelogging As Boolean = False)
+    Private Sub logger_init(Optional ByVal clientname As String = "", Optional diagmode As lorvitroComm.eDiagMode = lorvitroComm.eDiagMode.dmNormal, Optional ByVal realtimelogging As Boolean = False)
 
         ' The handlers are added before the logger exists. Until the logger is created, logit does
         ' nothing.
         AddHandler Application.ThreadException, AddressOf Global_ThreadException_Handler
         AddHandler AppDomain.CurrentDomain.UnhandledException, AddressOf Global_UnhandledException_Handler
 
-        logger = New lorvitroClient_Log(Me, clientname, diagmode, realtimelogging, True, Nothing)
+        logger = New lorvitroClient_Log(Me, clientname, diagmode, realtimelogging, Nothing)
 
         logger.FlushStartupEvents()
     End Sub
 
     <Obsolete("Legacy raw response handler. Transition to comm_message_response or comm_command_response when raiseTypedEvents is True.")>
-    Private Sub logger_Response_handler(packet As ixdevio.lorvitroIPC.Packet) Handles logger.Response
+    Private Sub logger_Response_handler(packet As ixdevio.lorvitroIPC.Packet)
     End Sub
 
     Private Sub logger_Term()
@@ -88,21 +88,21 @@ Public Class frmSheet
         End Try
     End Sub
 
-    Public Overloads Sub logit(message As lorvitroMessage, Optional responsereq As Boolean = False)
+    Public Overloads Sub logit(message As lorvitroMessages.lorvitroMessage, Optional responsereq As Boolean = False)
         If logger IsNot Nothing Then
-            logger.Logit(message, responsereq)
+            logger.Logit(message)
         End If
     End Sub
 
-    Public Overloads Sub logit(message As String, Optional severity As lorvitroMessage.eSeverity = lorvitroMessage.eSeverity.Information, Optional responsereq As Boolean = False)
-        logit(New lorvitroMessage(message, severity), responsereq)
+    Public Overloads Sub logit(message As String, Optional severity As lorvitroMessages.lorvitroMessage.eSeverity = ixdevio.lorvitroMessages.lorvitroMessage.eSeverity.msInfo, Optional responsereq As Boolean = False)
+        If logger IsNot Nothing Then
+            logger.Logit(message, severity)
+        End If
     End Sub
 
-    Public Overloads Sub logit(stack As lorvitroStack, Optional severity As lorvitroMessage.eSeverity = lorvitroMessage.eSeverity.Information)
-        If stack IsNot Nothing Then
-            For Each msg In stack.Messages(False)
-                logit(msg, False)
-            Next
+    Public Overloads Sub logit(stack As lorvitroMessages, Optional severity As lorvitroMessages.lorvitroMessage.eSeverity = ixdevio.lorvitroMessages.lorvitroMessage.eSeverity.msInfo)
+        If stack IsNot Nothing AndAlso logger IsNot Nothing Then
+            logger.Logit(stack, severity)
         End If
     End Sub
 
@@ -127,10 +127,10 @@ Public Class frmSheet
     Private Sub Process_Global_Exception(ex As Exception, context As String)
         ' 1. Log the error
         Dim errorMessage As String = String.Format("Unhandled Exception ({0}): {1}", context, ex.Message)
-        logit(New lorvitroMessage(errorMessage, lorvitroMessage.eSeverity.Error))
+        logit(errorMessage, ixdevio.lorvitroMessages.lorvitroMessage.eSeverity.msError)
 
         ' Log the full stack trace
-        logit(New lorvitroMessage(String.Format("Global Exception Stack Trace: {0}", ex.StackTrace), lorvitroMessage.eSeverity.Error))
+        logit(String.Format("Global Exception Stack Trace: {0}", ex.StackTrace), ixdevio.lorvitroMessages.lorvitroMessage.eSeverity.msError)
 
         ' 2. Final log write
         If logger IsNot Nothing Then
@@ -150,12 +150,12 @@ Public Class frmSheet
 #Region "comm"
     Public WithEvents djslcomm_sheet As lorvitroComm_Sheet
 
-    Private Sub comm_message(message As lorvitroMessage) Handles djslcomm_sheet.Message
+    Private Sub comm_message(message As lorvitroMessages) Handles djslcomm_sheet.Messages
         logit(message)
     End Sub
-    Private Sub comm_Init(Optional diagmode As lorvitroComm.eDiagMode = lorvitroComm.eDiagMode.normal)
+    Private Sub comm_Init(Optional diagmode As lorvitroComm.eDiagMode = lorvitroComm.eDiagMode.dmNormal)
 
-        djslcomm_sheet = New lorvitroComm_Sheet(diagmode, False, True)
+        djslcomm_sheet = New lorvitroComm_Sheet(diagmode, False)
 
         djslcomm_sheet.Initialize()
 
@@ -178,28 +178,28 @@ Public Class frmSheet
     Private Sub comm_command_request(cmd As lorvitroComm.rqCommand, senderName As String) Handles djslcomm_sheet.comm_command_request
         Dim responsetext As String = ""
 
-        logit("typed command request received from:" & senderName, lorvitroMessage.eSeverity.Information)
-        logit(cmd.DisplayString, lorvitroMessage.eSeverity.Information)
+        logit("typed command request received from:" & senderName, ixdevio.lorvitroMessages.lorvitroMessage.eSeverity.msInfo)
+        logit(cmd.DisplayString, ixdevio.lorvitroMessages.lorvitroMessage.eSeverity.msInfo)
 
         If cmd.RespReq Then
             responsetext = "request command " & cmd.Command.ToString & " received"
         End If
 
         Select Case cmd.Command
-            Case lorvitroComm.eStdCommand.close
+            Case lorvitroComm.eStdCommand.cExit
                 Service_Command_Exit()
-            Case lorvitroComm.eStdCommand.status
+            Case lorvitroComm.eStdCommand.cStatus
                 Service_Command_Status()
-            Case lorvitroComm.eStdCommand.reposition
+            Case lorvitroComm.eStdCommand.cReposition
                 Service_Command_Reposition()
-            Case lorvitroComm.eStdCommand.ready
+            Case lorvitroComm.eStdCommand.cReady
                 Service_Command_Ready()
-            Case lorvitroComm.eStdCommand.controlmode
+            Case lorvitroComm.eStdCommand.cControlMode
                 Service_Command_ControlMode()
-            Case lorvitroComm.eStdCommand.minimize
+            Case lorvitroComm.eStdCommand.cMinimize
                 Service_Command_Minimize()
             Case Else
-                logit("unsupported command received:" & cmd.Command.ToString, lorvitroMessage.eSeverity.Warning)
+                logit("unsupported command received:" & cmd.Command.ToString, ixdevio.lorvitroMessages.lorvitroMessage.eSeverity.msWarn)
         End Select
 
         SendResponse(responsetext, senderName)
@@ -316,22 +316,20 @@ Public Class frmSheet
     End Sub
 
     Private Sub Service_Command_Status()
-        logit("--Status--", lorvitroMessage.eSeverity.Information, True)
+        logit("--Status--", ixdevio.lorvitroMessages.lorvitroMessage.eSeverity.msInfo, True)
 
-        Dim sta As New lorvitroStack
+        Dim sta As New lorvitroMessages
 
-        sta.PushStatus("version", My.Application.Info.Version.ToString, lorvitroStack.eSeverity.Success)
+        sta.StoreTitled("version", My.Application.Info.Version.ToString)
         ' Line breaks are removed so the build data logs as one line.
-        sta.PushStatus("build", Trim(My.Resources.BuildData.Replace(vbCr, "").Replace(vbLf, "")), lorvitroStack.eSeverity.Success)
-        sta.PushStatus("form", "position(" & Me.Location.ToString & ") current size(" & Me.Size.ToString & ")", lorvitroStack.eSeverity.Success)
+        sta.StoreTitled("build", Trim(My.Resources.BuildData.Replace(vbCr, "").Replace(vbLf, "")))
+        sta.StoreTitled("form", "position(" & Me.Location.ToString & ") current size(" & Me.Size.ToString & ")")
 
-        sta.PushStatus("runtime", "framework description: " & RuntimeInformation.FrameworkDescription, lorvitroStack.eSeverity.Success)
+        sta.StoreTitled("runtime", "framework description: " & RuntimeInformation.FrameworkDescription)
 
         Service_Command_Status_special(sta)
 
-        For Each msg In sta.Messages(False)
-            logit(msg.Message)
-        Next
+        logit(sta)
     End Sub
 
     Private Sub [Exit]()
@@ -359,8 +357,8 @@ Public Class frmSheet
         End With
     End Sub
 
-    Private Sub Service_Command_Status_special(stack As lorvitroStack)
-        stack.Push(djslcomm_sheet.Status, lorvitroMessage.eSeverity.Information)
+    Private Sub Service_Command_Status_special(stack As lorvitroMessages)
+        stack.Store(djslcomm_sheet.Status)
     End Sub
 
 #End Region ' Service Commands
@@ -473,9 +471,9 @@ Public Class frmSheet
     Private Sub Service_Sheet(rqsheet As rqSheet)
         logit("request sheet:" & rqsheet.DisplayString)
 
-        ' Unload and halt match only when the action is exactly that value, not when they are
+        ' Reset (clear) and stop match only when the action is exactly that value, not when they are
         ' combined with other flags.
-        If rqsheet.action = eSheetAction.unload Then
+        If rqsheet.action = eSheetAction.a_Reset Then
             ' The blank bitmap has the size of the field captured at load. The fill uses the form
             ' size and is clipped to the bitmap.
             Dim newbitmap As Bitmap = New Bitmap(_pb1rect.Size.Width, _pb1rect.Size.Height)
@@ -487,13 +485,13 @@ Public Class frmSheet
             pb1.Top = 0
         End If
 
-        If rqsheet.action = eSheetAction.halt Then
+        If rqsheet.action = eSheetAction.a_Stop Then
             timer_scroll.Enabled = False
         End If
 
-        ' Load, scroll and resume are tested bitwise, so combined actions work. Load runs before
+        ' Load, play/restart (scroll) and resume are tested bitwise, so combined actions work. Load runs before
         ' scroll so ScrollIt sees the new image and _ready.
-        If (rqsheet.action And eSheetAction.load) <> 0 Then
+        If (rqsheet.action And eSheetAction.a_Load) <> 0 Then
 
             _sheet = rqsheet.Sheet
             _length = rqsheet.Length
@@ -507,12 +505,12 @@ Public Class frmSheet
             logit("loaded pb1 height:" & pb1.Height.ToString)
         End If
 
-        If ((rqsheet.action And eSheetAction.loadandscroll) Or
-            (rqsheet.action And eSheetAction.scroll)) <> 0 Then
+        If ((rqsheet.action And eSheetAction.a_Restart) Or
+            (rqsheet.action And eSheetAction.a_Play)) <> 0 Then
             ScrollIt(True)
         End If
 
-        If (rqsheet.action And eSheetAction.resume) <> 0 Then
+        If (rqsheet.action And eSheetAction.a_Resume) <> 0 Then
             timer_scroll.Enabled = True
         End If
     End Sub
