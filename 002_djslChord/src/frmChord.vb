@@ -349,12 +349,6 @@ Public Class frmChord
         If Not Me.djslComm_Chord.Client_Launched Then Service_Command_ControlMode()
 
         pb1.SizeMode = PictureBoxSizeMode.StretchImage
-        ' _pb1rect records pb1 as it stands here. The blank image from clear and the layout from
-        ' Reposition both come from it.
-        With _pb1rect
-            .Location = pb1.Location
-            .Size = pb1.Size
-        End With
         Me.djslComm_Chord.SetVerboseButtonState(Buttonv, False)
 
     End Sub
@@ -369,6 +363,12 @@ Public Class frmChord
         ' Captured after the location is restored. Reposition puts this size back after Ready has
         ' changed the border.
         Me._originalsize = Me.Size
+        ' _pb1rect records pb1 as the designer placed it, before control mode's Reposition reads
+        ' it. The blank image from clear and the layout from Reposition both come from it.
+        With _pb1rect
+            .Location = pb1.Location
+            .Size = pb1.Size
+        End With
     End Sub
 
 #End Region
