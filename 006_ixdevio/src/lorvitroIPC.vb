@@ -504,7 +504,7 @@ Public Class lorvitroIPC
         ' its MyRole.Name, which is built the same way. Name stays unprefixed because process
         ' lookups match against it.
         MyRole = New Partner(eRole.Client, $"{shmprefix}{clientname}_{servername}_resp", clientname, "na", ihandle, Process.GetCurrentProcess().Id)
-        Server = New Partner(eRole.Server, $"{shmprefix}{servername}", servername, My.Application.Info.DirectoryPath & "\" & servername & ".exe", IntPtr.Zero, 0)
+        Server = New Partner(eRole.Server, $"{shmprefix}{servername}", servername, Path.Combine(My.Application.Info.DirectoryPath, servername & ".exe"), IntPtr.Zero, 0)
 
         Raise_Message("role:" & RoleString() & " ipctype:" & _ipcType.ToString, lorvitroMessages.lorvitroMessage.eSeverity.msInfo, lorvitroMessages.lorvitroMessage.eMessageType.Verbose)
 
@@ -609,7 +609,7 @@ Public Class lorvitroIPC
         End If
 
         ' if we got this far, pid is wrong, let check get handle of name
-        Dim procs1 As Process() = Process.GetProcessesByName(partner.Name)
+        Dim procs1 As Process() = ProcessesByName(partner.Name)
         If procs1.Length > 0 Then
             partner.Pid = procs1(0).Id
             ' needs to clean house here as well, by disposing the other handles we created in vain.
@@ -625,6 +625,22 @@ Public Class lorvitroIPC
         Return isActive
     End Function
 
+
+    ''' <summary>
+    ''' Processes whose program name is name, ignoring case. Under Mono every managed program is
+    ''' named "mono", so there the name is taken from the .exe on its command line. A process
+    ''' that exits while being read is skipped.
+    ''' </summary>
+    Private Shared Function ProcessesByName(name As String) As Process()
+        Return Process.GetProcesses().Where(Function(proc)
+                                                Try
+                                                    If WinEnviron.isWindows Then Return String.Equals(proc.ProcessName, name, StringComparison.OrdinalIgnoreCase)
+                                                    Return File.ReadAllText($"/proc/{proc.Id}/cmdline").Split(Chr(0)).Any(Function(arg) arg.EndsWith(".exe", StringComparison.OrdinalIgnoreCase) AndAlso String.Equals(Path.GetFileNameWithoutExtension(arg), name, StringComparison.OrdinalIgnoreCase))
+                                                Catch
+                                                    Return False
+                                                End Try
+                                            End Function).ToArray()
+    End Function
 
     Private Function RoleString() As String
         Dim workstr As String = ""
@@ -700,9 +716,9 @@ Public Class lorvitroIPC
         ' Loop until the process is found or the timeout is reached
         While watch.ElapsedMilliseconds < timeoutMilliseconds
             ' Get the current processes
-            Dim processes As Process() = Process.GetProcesses()
+            Dim processes As Process() = ProcessesByName(Server.Name)
             For Each proc In processes
-                If String.Equals(proc.ProcessName, Server.Name, StringComparison.OrdinalIgnoreCase) Then
+                If Not proc.HasExited Then
                     ' Update the server properties
                     isActive = True
                     With Me.Server
@@ -739,7 +755,7 @@ Public Class lorvitroIPC
         ' Check if the application is already running
 
         Raise_Message("Checking if process '" & processName & "' is already running.", lorvitroMessages.lorvitroMessage.eSeverity.msInfo, lorvitroMessages.lorvitroMessage.eMessageType.Verbose)
-        Dim existingProcesses() As Process = Process.GetProcessesByName(processName)
+        Dim existingProcesses() As Process = ProcessesByName(processName)
         ' If a process with this name already exists, its pid is recorded and nothing is started.
         If existingProcesses.Length > 0 Then
             Raise_Message("Process is already active. No need to start.", lorvitroMessages.lorvitroMessage.eSeverity.msInfo, lorvitroMessages.lorvitroMessage.eMessageType.Verbose)
@@ -1233,6 +1249,7 @@ Public Class lorvitroIPC
         Private Sub DoWorkHandler(ByVal sender As Object, ByVal e As System.ComponentModel.DoWorkEventArgs)
             Dim packetstr As String
             Dim threadpipename As String = CStr(e.Argument)
+            Dim nextserver As NamedPipeServerStream = Nothing
 
             ' running and CancellationPending are both checked. Close clears running and also
             ' requests cancellation.
@@ -1240,10 +1257,14 @@ Public Class lorvitroIPC
                 Try
                     ' This creates one server instance per connection. A max instance count of -1
                     ' means the system allows any number of instances under this name. The flags
-                    ' in the outer loop are checked only after a connection ends.
-                    Using pipeserver = New NamedPipeServerStream(threadpipename, PipeDirection.[In], -1)
+                    ' in the outer loop are checked only after a connection ends. The next instance
+                    ' is made as soon as one connects, so the name never stops listening: a packet
+                    ' sent right behind another is kept for it instead of being dropped.
+                    Using pipeserver = If(nextserver, New NamedPipeServerStream(threadpipename, PipeDirection.[In], -1))
+                        nextserver = Nothing
                         worker.ReportProgress(0, "Waiting for client connection...")
                         pipeserver.WaitForConnection()
+                        nextserver = New NamedPipeServerStream(threadpipename, PipeDirection.[In], -1)
                         worker.ReportProgress(0, "Client connected.")
 
                         Using pipereader = New StreamReader(pipeserver, Encoding.Unicode)
@@ -1253,7 +1274,7 @@ Public Class lorvitroIPC
                                 ' disposes it, so each connection yields exactly one packet
                                 ' string.
                                 packetstr = pipereader.ReadToEnd
-                                If Not (packetstr Is Nothing) Then
+                                If packetstr <> "" Then
                                     worker.ReportProgress(1, packetstr)
                                 Else
                                     worker.ReportProgress(0, "Client disconnected.")
