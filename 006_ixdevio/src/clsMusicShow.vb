@@ -782,4 +782,8 @@ Partial Public Class clsMusicShow
         Slide = 4
         Camera = 8
     End Enum
+    ''' <summary>
+    ''' Where the log viewer saves its logs.
+    ''' </summary>
+    Public Shared ReadOnly MUSICSHOWLOGS As String = ShowRepository.MUSICSHOWSUPPORT & "Logs\"
 End Class

@@ -628,14 +628,15 @@ Public Class lorvitroIPC
 
     ''' <summary>
     ''' Processes whose program name is name, ignoring case. Under Mono every managed program is
-    ''' named "mono", so there the name is taken from the .exe on its command line. A process
-    ''' that exits while being read is skipped.
+    ''' named "mono", so there the name is taken from the .exe on its command line; given with
+    ''' its folder, that .exe must be in this program's folder, where partners are started from.
+    ''' A process that exits while being read is skipped.
     ''' </summary>
     Private Shared Function ProcessesByName(name As String) As Process()
         Return Process.GetProcesses().Where(Function(proc)
                                                 Try
                                                     If WinEnviron.isWindows Then Return String.Equals(proc.ProcessName, name, StringComparison.OrdinalIgnoreCase)
-                                                    Return File.ReadAllText($"/proc/{proc.Id}/cmdline").Split(Chr(0)).Any(Function(arg) arg.EndsWith(".exe", StringComparison.OrdinalIgnoreCase) AndAlso String.Equals(Path.GetFileNameWithoutExtension(arg), name, StringComparison.OrdinalIgnoreCase))
+                                                    Return File.ReadAllText($"/proc/{proc.Id}/cmdline").Split(Chr(0)).Any(Function(arg) arg.EndsWith(".exe", StringComparison.OrdinalIgnoreCase) AndAlso String.Equals(Path.GetFileNameWithoutExtension(arg), name, StringComparison.OrdinalIgnoreCase) AndAlso (Not Path.IsPathRooted(arg) OrElse Path.GetDirectoryName(arg) = My.Application.Info.DirectoryPath))
                                                 Catch
                                                     Return False
                                                 End Try
@@ -1417,8 +1418,9 @@ Public Class lorvitroIPC
 
                         ' Waits until the server has read every byte before the pipe is disposed.
                         ' A deregister is sent from Close, after which the client may exit right
-                        ' away.
-                        If packet.PacketType = lorvitroIPC.ePacketType.Deregister Then client.WaitForPipeDrain()
+                        ' away. Off Windows a pipe is a socket whose written bytes outlive the client,
+                        ' and WaitForPipeDrain is not supported there.
+                        If packet.PacketType = lorvitroIPC.ePacketType.Deregister AndAlso WinEnviron.isWindows Then client.WaitForPipeDrain()
 
                         Raise_Message("packet sent, writer bytes: " & totalBytes.ToString)
                     End Using

@@ -43,7 +43,7 @@ Friend Class frmrenneFen
         [Exit]()
     End Sub
     Private Sub Buttonhelp_Click(sender As Object, e As EventArgs) Handles Buttonhelp.Click
-        clsMusicShow.ShowHelp("Troubleshooting", "")
+        clsMusicShow.ShowHelp(clsMusicShow.eHelpSection.TroubleShooting)
     End Sub
     Private Sub ButtonH_Click(sender As Object, e As EventArgs) Handles ButtonH.Click
         Service_Command_Ready()
@@ -175,15 +175,15 @@ Friend Class frmrenneFen
             ' --- Build the string ---
             Dim sb As New StringBuilder
             For i = startIndex To endIndex
-                sb.AppendLine(filteredMessages(i).Message(lorvitroMessage.eMessageFormat.itemized))
+                sb.AppendLine(filteredMessages(i).Message(lorvitroMessage.eMessageFormat.mfFull))
             Next
 
             Clipboard.SetText(sb.ToString())
 
-            Logit($"Success: Copied {(endIndex - startIndex + 1).ToString} log messages to clipboard.", lorvitroMessage.eSeverity.Info)
+            Logit($"Success: Copied {(endIndex - startIndex + 1).ToString} log messages to clipboard.", lorvitroMessage.eSeverity.msInfo)
 
         Catch ex As Exception
-            Logit($"Failed copying logs to clipboard: {ex.Message}", lorvitroMessage.eSeverity.Error)
+            Logit($"Failed copying logs to clipboard: {ex.Message}", lorvitroMessage.eSeverity.msError)
         End Try
     End Sub
     Private Sub MenuCopyAll_Click(sender As Object, e As EventArgs)
@@ -191,17 +191,36 @@ Friend Class frmrenneFen
     End Sub
     ' Inter-Comm_Log object variables and constants
     Private WithEvents djslcomm_log As lorvitroComm_Log
-    Private Sub comm_error(message As lorvitroMessage) Handles djslcomm_log.Error
-        Logit("comm error: " & message.Message(lorvitroMessage.eMessageFormat.bodyonly), lorvitroMessage.eSeverity.Error)
+    Private Sub comm_error(message As ixdevio.lorvitroMessages.lorvitroMessage)
+        Logit("comm error: " & message.Content.Text, lorvitroMessage.eSeverity.msError)
     End Sub
-    Private Sub comm_Init(Optional diagmode As lorvitroComm.eDiagMode = lorvitroComm.eDiagMode.msgclient,
+    Private Sub comm_Init(Optional diagmode As lorvitroComm.eDiagMode = lorvitroComm.eDiagMode.dmNormal,
                    Optional realtime As Boolean = False)
-        djslcomm_log = New lorvitroComm_Log(diagmode, realtime, True)
+        djslcomm_log = New lorvitroComm_Log(diagmode, realtime)
         djslcomm_log.Initialize()
     End Sub
-    Private Sub comm_Message(message As lorvitroMessage) Handles djslcomm_log.Message
-        Service_Message(message)
+    ''' <summary>
+    ''' The comm raises its errors and its other messages together, as one stack.
+    ''' </summary>
+    Private Sub comm_Message(stack As ixdevio.lorvitroMessages) Handles djslcomm_log.Messages
+        For Each message In stack
+            If message.Route.Severity = ixdevio.lorvitroMessages.lorvitroMessage.eSeverity.msError Then comm_error(message) Else Service_Message(ToMessage(message))
+        Next
     End Sub
+    ''' <summary>
+    ''' The comm classes carry ixdevio.lorvitroMessages.lorvitroMessage; the viewer keeps lorvitroMessage.
+    ''' Verbose and Trace types take those severities, the rest map msError/msWarn/msInfo (0, 1, 2)
+    ''' to 1, 2, 4. Separators and titles keep their log text, a flower box its title.
+    ''' </summary>
+    Private Function ToMessage(m As ixdevio.lorvitroMessages.lorvitroMessage) As lorvitroMessage
+        Dim severity As lorvitroMessage.eSeverity = If(m.Route.MessageType = ixdevio.lorvitroMessages.lorvitroMessage.eMessageType.Trace, lorvitroMessage.eSeverity.msTrace,
+            If(m.Route.MessageType = ixdevio.lorvitroMessages.lorvitroMessage.eMessageType.Verbose, lorvitroMessage.eSeverity.msVerbose, CType(1 << m.Route.Severity, lorvitroMessage.eSeverity)))
+        Return New lorvitroMessage(If(m.AsFlowerBox, m.Content.Title, m.Content.ToFormat(ixdevio.lorvitroMessages.lorvitroMessage.ePresentationFormat.pfLog)), m.Origin.Source, m.Origin.Procedure, severity) With {
+            .AsFlowerBox = m.AsFlowerBox,
+            .Application = My.Application.Info.AssemblyName,
+            .TimeStampString = m.Content.TimeStamp.ToString("yyyy-MM-dd HH:mm:ss.fff"),
+            .Chain = m.Origin.Chain.Select(Function(c) New lorvitroMsgChain(c.Source, c.Procedure)).ToList()}
+    End Function
     Private Sub comm_NoClients() Handles djslcomm_log.NoClients
         Logit("no clients")
         Me.Close()
@@ -211,8 +230,8 @@ Friend Class frmrenneFen
             Logit("shutting down server comm")
             ' Server status lines are copied into the log before the link closes, so a save at
             ' close still includes them.
-            For Each m In djslcomm_log.Status.Messages(False)
-                Logit(m.Message(lorvitroMessage.eMessageFormat.bodyonly))
+            For Each m In djslcomm_log.Status
+                Logit(m.Content.ToFormat(ixdevio.lorvitroMessages.lorvitroMessage.ePresentationFormat.pfLog))
             Next
             djslcomm_log.Close()
             djslcomm_log = Nothing
@@ -224,23 +243,23 @@ Friend Class frmrenneFen
         ' the command has run.
         If cmd.RespReq Then respText = "request command " & cmd.Command.ToString & " received"
         Select Case cmd.Command
-            Case lorvitroComm.eStdCommand.exit
+            Case lorvitroComm.eStdCommand.cExit
                 Service_Command_Exit()
-            Case lorvitroComm.eStdCommand.requeststatus
+            Case lorvitroComm.eStdCommand.cStatus
                 Service_Command_Status()
-            Case lorvitroComm.eStdCommand.requestreposition
+            Case lorvitroComm.eStdCommand.cReposition
                 Service_Command_Reposition()
-            Case lorvitroComm.eStdCommand.requestready
+            Case lorvitroComm.eStdCommand.cReady
                 Service_Command_Ready()
-            Case lorvitroComm.eStdCommand.requestcontrolmode
+            Case lorvitroComm.eStdCommand.cControlMode
                 Service_Command_ControlMode()
-            Case lorvitroComm.eStdCommand.requestminimize
+            Case lorvitroComm.eStdCommand.cMinimize
                 Service_Command_Minimize()
             Case Else
                 Logit("unsupported standard command received from:" & senderName,
-                      lorvitroMessage.eSeverity.Warn)
+                      lorvitroMessage.eSeverity.msWarn)
                 Logit("unsupported command:" & cmd.Command.ToString,
-                      lorvitroMessage.eSeverity.Warn)
+                      lorvitroMessage.eSeverity.msWarn)
         End Select
         SendResponse(respText, senderName)
     End Sub
@@ -250,15 +269,14 @@ Friend Class frmrenneFen
         Dim respText As String = If(config.RespReq, "rqconfig received", "")
         SendResponse(respText, senderName)
     End Sub
-    Private Sub comm_message_request(msg As rqMsg, senderName As String) Handles djslcomm_log.comm_message_request
+    Private Sub comm_message_request(msg As rqMessage, senderName As String) Handles djslcomm_log.comm_message_request
         If msg.Message IsNot Nothing Then
             ' The Application is replaced by the sender's link name, so the source filter matches
-            ' on who sent the message.
-            msg.Message.Application = senderName
-            Service_Message(msg.Message)
+            ' on who sent the message. An rqMessage asks for no response.
+            Dim message As lorvitroMessage = ToMessage(msg.Message)
+            message.Application = senderName
+            Service_Message(message)
         End If
-        Dim respText As String = If(msg.RespReq, "msg received", "")
-        SendResponse(respText, senderName)
     End Sub
     Private Sub SendResponse(responseText As String, senderName As String)
         If Not String.IsNullOrEmpty(responseText) Then
@@ -353,7 +371,7 @@ Friend Class frmrenneFen
         Service_Command_Status_special(s)
 
         For Each m In s.Messages(False)
-            Logit(m.Message(lorvitroMessage.eMessageFormat.bodyonly))
+            Logit(m.Message(lorvitroMessage.eMessageFormat.mfMessage))
         Next
     End Sub
     Private Sub [Exit]()
@@ -368,15 +386,15 @@ Friend Class frmrenneFen
     End Sub
     Private Sub Service_Command_Status_special(stack As lorvitroStack)
 
-        stack.PushSep("messages", lorvitroStack.eSepType.line)
+        stack.PushSep("messages", lorvitroStack.eSepType.min)
         stack.PushStatus("total messages", _messages.AddCount.ToString(), 21)
         stack.PushStatus("current size", _messages.QueuedCount.ToString, 21)
         stack.PushStatus("max size", _messages.MaxSize.ToString, 21)
         stack.PushStatus("truncated", _messages.Truncated.ToString, 21)
 
-        stack.Push(_config.Status, lorvitroMessage.eSeverity.Info)
+        stack.Push(_config.Status.All.Select(AddressOf ToMessage).ToList(), lorvitroMessage.eSeverity.msInfo)
 
-        stack.Push(djslcomm_log.Status, lorvitroMessage.eSeverity.Info)
+        stack.Push(djslcomm_log.Status.All.Select(AddressOf ToMessage).ToList(), lorvitroMessage.eSeverity.msInfo)
 
     End Sub
     Private Sub AppendPrefixColumns(msg As lorvitroMessage, isSelected As Boolean)
@@ -405,7 +423,7 @@ Friend Class frmrenneFen
             If msg.AsFlowerBox Then
 
                 Dim msgText = ""
-                Dim msgStr As String = msg.Message(lorvitroMessage.eMessageFormat.bodyonly)
+                Dim msgStr As String = msg.Message(lorvitroMessage.eMessageFormat.mfMessage)
                 Dim msgLen As Integer = msgStr.Length
 
                 Dim multiplier As Integer = 3
@@ -447,8 +465,8 @@ Friend Class frmrenneFen
 
             Else
 
-                Dim hasextracontent = HasExtraContent(msg)
-                Dim displayText As String = If(msg.Message(lorvitroMessage.eMessageFormat.bodyonly), "")
+                Dim hasextracontent = Me.HasExtraContent(msg)
+                Dim displayText As String = If(msg.Message(lorvitroMessage.eMessageFormat.mfMessage), "")
                 ' Messages with extra content show on one line, cut to APILOGMAXLEN. A
                 ' 200-character body shows as 122 characters plus "...", and a double-click opens
                 ' the full message.
@@ -510,8 +528,8 @@ Friend Class frmrenneFen
             End If
         Else
             ' Case 2: Simple "contains" filter (no wildcard at the end)
-            If sourceName.Contains(filterText, StringComparison.OrdinalIgnoreCase) OrElse
-               appName.Contains(filterText, StringComparison.OrdinalIgnoreCase) Then
+            If sourceName.IndexOf(filterText, StringComparison.OrdinalIgnoreCase) >= 0 OrElse
+               appName.IndexOf(filterText, StringComparison.OrdinalIgnoreCase) >= 0 Then
                 filterMatch = True
             End If
         End If
@@ -653,11 +671,11 @@ Friend Class frmrenneFen
         If state = True Then
             state = False
             thisButton.ForeColor = Color.White
-            _severityfilter -= lorvitroMessage.eSeverity.Error
+            _severityfilter -= lorvitroMessage.eSeverity.msError
         Else
             state = True
             thisButton.ForeColor = Color.Black
-            _severityfilter += lorvitroMessage.eSeverity.Error
+            _severityfilter += lorvitroMessage.eSeverity.msError
         End If
 
         applog_Refresh()
@@ -669,11 +687,11 @@ Friend Class frmrenneFen
         If state = True Then
             state = False
             thisButton.ForeColor = Color.White
-            _severityfilter -= lorvitroMessage.eSeverity.Info
+            _severityfilter -= lorvitroMessage.eSeverity.msInfo
         Else
             state = True
             thisButton.ForeColor = Color.Black
-            _severityfilter += lorvitroMessage.eSeverity.Info
+            _severityfilter += lorvitroMessage.eSeverity.msInfo
         End If
 
         applog_Refresh()
@@ -709,11 +727,11 @@ Friend Class frmrenneFen
         If state = True Then
             state = False
             thisButton.ForeColor = Color.White
-            _severityfilter -= lorvitroMessage.eSeverity.Verbose
+            _severityfilter -= lorvitroMessage.eSeverity.msVerbose
         Else
             state = True
             thisButton.ForeColor = Color.Black
-            _severityfilter += lorvitroMessage.eSeverity.Verbose
+            _severityfilter += lorvitroMessage.eSeverity.msVerbose
         End If
 
         applog_Refresh()
@@ -725,22 +743,22 @@ Friend Class frmrenneFen
         If state = True Then
             state = False
             thisButton.ForeColor = Color.White
-            _severityfilter -= lorvitroMessage.eSeverity.Warn
+            _severityfilter -= lorvitroMessage.eSeverity.msWarn
         Else
             state = True
             thisButton.ForeColor = Color.Black
-            _severityfilter += lorvitroMessage.eSeverity.Warn
+            _severityfilter += lorvitroMessage.eSeverity.msWarn
         End If
 
         applog_Refresh()
     End Sub
     Private Function ContainsXML(message As lorvitroMessage) As Boolean
         If message Is Nothing OrElse
-            String.IsNullOrEmpty(message.Message(lorvitroMessage.eMessageFormat.bodyonly)) Then
+            String.IsNullOrEmpty(message.Message(lorvitroMessage.eMessageFormat.mfMessage)) Then
             Return False
         End If
 
-        Return message.Message(lorvitroMessage.eMessageFormat.bodyonly).Contains("<?xml", StringComparison.OrdinalIgnoreCase)
+        Return message.Message(lorvitroMessage.eMessageFormat.mfMessage).IndexOf("<?xml", StringComparison.OrdinalIgnoreCase) >= 0
     End Function
     Private Sub Display_ToWinConsole(message As lorvitroMessage)
         ' Send the message to the child console.
@@ -776,8 +794,8 @@ Friend Class frmrenneFen
 
                 ' AndAlso binds tighter than OrElse. This prompts on SaveOnError with an error, on
                 ' SaveOnDemand with any message, or on any verbose message whatever the save type.
-                If .SaveType = eSaveType.SaveOnError AndAlso _containserror OrElse
-                   (.SaveType = eSaveType.SaveOnDemand AndAlso _Any OrElse _containsverbose) Then
+                If .SaveType = eSaveType.Prompt_If_Error AndAlso _containserror OrElse
+                   (.SaveType = eSaveType.Prompt_If_Any AndAlso _Any OrElse _containsverbose) Then
                     Using New clsCenteredMsgBox(Me)
                         result = MessageBox.Show("Save log contents?",
                                         My.Application.Info.ProductName,
@@ -785,8 +803,8 @@ Friend Class frmrenneFen
                     End Using
                     If result = Windows.Forms.DialogResult.OK Then bsave = True
                 ' These two cases save without asking.
-                ElseIf .SaveType = eSaveType.AlwaysSave AndAlso _containserror OrElse
-                       .SaveType = eSaveType.SaveOnAny AndAlso _Any Then
+                ElseIf .SaveType = eSaveType.Force_If_Error AndAlso _containserror OrElse
+                       .SaveType = eSaveType.Force_If_Any AndAlso _Any Then
                     bsave = True
                 End If
 
@@ -813,7 +831,7 @@ Friend Class frmrenneFen
         _config = New rqConfig
 
         ' establish the comm link
-        comm_Init(lorvitroComm.eDiagMode.msgclient, realtime:=False)
+        comm_Init(lorvitroComm.eDiagMode.dmNormal, realtime:=False)
 
         ' hide the built-in scrollbars of the log
         applog.ScrollBars = RichTextBoxScrollBars.None
@@ -829,7 +847,7 @@ Friend Class frmrenneFen
         smenuclear = New ToolStripMenuItem("Clear Screen", Nothing, AddressOf Buttonclear_Click)
         smenu.Items.AddRange({smenucopy, smenusave, New ToolStripSeparator(), smenuclear})
         applog.ContextMenuStrip = smenu
-        ShowScrollBar(applog.Handle, SB_VERT, False)
+        If isWindows() Then ShowScrollBar(applog.Handle, SB_VERT, False)
 
         Form_Settings()
 
@@ -841,8 +859,8 @@ Friend Class frmrenneFen
             ' command to display the "controlmode"
             Service_Command_ControlMode()
             ' launch all messages by default
-            _config = New rqConfig With {.LogDest = eLogDest.display,
-                                        .SaveType = eSaveType.SaveOnDemand,
+            _config = New rqConfig With {.LogDest = eLogDest.lForm,
+                                        .SaveType = eSaveType.Prompt_If_Any,
                                         .Source = "local",
                                         .Speech = False,
                                         .RespReq = False}
@@ -892,7 +910,7 @@ Friend Class frmrenneFen
         Return (vscrollLog.Value + vscrollLog.LargeChange) >= vscrollLog.Maximum
     End Function
     Private Sub Logit(imsg As String,
-                Optional isev As lorvitroMessage.eSeverity = lorvitroMessage.eSeverity.Info,
+                Optional isev As lorvitroMessage.eSeverity = lorvitroMessage.eSeverity.msInfo,
                 Optional asflowerbox As Boolean = False,
                 Optional source As String = "",
                 <System.Runtime.CompilerServices.CallerFilePath> Optional callerPath As String = "",
@@ -928,7 +946,7 @@ Friend Class frmrenneFen
     Private Sub Service_Config(rqconfig As rqConfig)
 
         Logit("config request received from source/packet: " & rqconfig.Source & "/" & rqconfig.RequestSource,
-              lorvitroMessage.eSeverity.Info, , "Service_Config")
+              lorvitroMessage.eSeverity.msInfo, , "Service_Config")
 
         ' Update the source only if not already set
         If _config.Source = "" Then
@@ -938,7 +956,7 @@ Friend Class frmrenneFen
         ' Update speech only if requested
         If rqconfig.Speech Then
             Logit("config speech request received",
-                  lorvitroMessage.eSeverity.Info, , "Service_Config")
+                  lorvitroMessage.eSeverity.msInfo, , "Service_Config")
             _config.Speech = rqconfig.Speech
         End If
 
@@ -957,9 +975,9 @@ Friend Class frmrenneFen
         ' check for verbose or error state
         With message
             Select Case .Severity
-                Case lorvitroMessage.eSeverity.Error
+                Case lorvitroMessage.eSeverity.msError
                     _containserror = True
-                Case lorvitroMessage.eSeverity.Verbose, lorvitroMessage.eSeverity.Verboseplus
+                Case lorvitroMessage.eSeverity.msVerbose, lorvitroMessage.eSeverity.msTrace
                     _containsverbose = True
             End Select
         End With
@@ -970,7 +988,7 @@ Friend Class frmrenneFen
         ' The message was stored above regardless of pause or filters, so it still appears later
         ' when the filters change or the view resumes. The checks here only decide whether to
         ' redraw now.
-        If _config.LogDest.HasFlag(eLogDest.display) Then
+        If _config.LogDest.HasFlag(eLogDest.lForm) Then
             If appLog_Message(message) Then
                 AppLog_Add(message)
             End If
@@ -1052,7 +1070,7 @@ Friend Class frmrenneFen
 
         ' Redraw is off during the rebuild so the clear and the per-line appends don't flicker.
         ' The Finally turns it back on even if an append throws.
-        SendMessage(applog.Handle, WM_SETREDRAW, IntPtr.Zero, IntPtr.Zero)
+        If isWindows() Then SendMessage(applog.Handle, WM_SETREDRAW, IntPtr.Zero, IntPtr.Zero)
         Try
             ' Reset selection to a safe state before clearing
             applog.SelectionStart = 0
@@ -1079,13 +1097,13 @@ Friend Class frmrenneFen
                 messageAbsoluteIndex += 1
             Next
 
-            SendMessage(applog.Handle, EM_LINESCROLL, IntPtr.Zero, New IntPtr(-1000))
+            If isWindows() Then SendMessage(applog.Handle, EM_LINESCROLL, IntPtr.Zero, New IntPtr(-1000))
             applog.SelectionStart = 0
             applog.SelectionLength = 0
         Finally
             ' Hidden again after every rebuild so that vscrollLog stays the only vertical bar.
-            ShowScrollBar(applog.Handle, SB_VERT, False)
-            SendMessage(applog.Handle, WM_SETREDRAW, New IntPtr(1), IntPtr.Zero)
+            If isWindows() Then ShowScrollBar(applog.Handle, SB_VERT, False)
+            If isWindows() Then SendMessage(applog.Handle, WM_SETREDRAW, New IntPtr(1), IntPtr.Zero)
             ' Re-enabling redraw does not repaint by itself, so the invalidate forces the new text
             ' to show.
             applog.Invalidate()

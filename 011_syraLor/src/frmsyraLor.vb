@@ -8,7 +8,7 @@ Public Class frmsyraLor
     Public WithEvents logger As lorvitroClient_Log
 
     Private Sub logger_init(Optional ByVal clientname As String = "",
-                            Optional ByVal diagmode As lorvitroComm.eDiagMode = eDiagMode.nodiag,
+                            Optional ByVal diagmode As lorvitroComm.eDiagMode = eDiagMode.dmNormal,
                             Optional ByVal realtimelogging As Boolean = False)
 
         'global exception handlers (exception handler module)
@@ -41,20 +41,20 @@ Public Class frmsyraLor
     Public Sub logit(ByVal message As lorvitroMessages.lorvitroMessage, Optional responsereq As Boolean = False)
         ' Logging is silently skipped while there is no logger.
         If logger IsNot Nothing Then
-            logger.Logit(message, responsereq)
+            logger.Logit(message)
         End If
     End Sub
 
     Public Sub logit(ByVal message As String,
-                     Optional severity As lorvitroMessages.lorvitroMessage.eSeverity = lorvitroMessages.lorvitroMessage.eSeverity.information,
+                     Optional severity As lorvitroMessages.lorvitroMessage.eSeverity = ixdevio.lorvitroMessages.lorvitroMessage.eSeverity.msInfo,
                      Optional responsereq As Boolean = False)
         If logger IsNot Nothing Then
-            logger.Logit(message, severity, responsereq)
+            logger.Logit(message, severity)
         End If
     End Sub
 
     Public Sub logit(ByVal stack As lorvitroMessages,
-                     Optional severity As lorvitroMessages.lorvitroMessage.eSeverity = lorvitroMessages.lorvitroMessage.eSeverity.information)
+                     Optional severity As lorvitroMessages.lorvitroMessage.eSeverity = ixdevio.lorvitroMessages.lorvitroMessage.eSeverity.msInfo)
 
         If stack IsNot Nothing AndAlso logger IsNot Nothing Then
             logger.Logit(stack, severity)
@@ -84,10 +84,10 @@ Public Class frmsyraLor
 
         If logger IsNot Nothing Then
             ' Log detailed trace information
-            logger.Logit(errorMsg, ixdevio.lorvitroMessages.lorvitroMessage.eSeverity.severe)
+            logger.Logit(errorMsg, ixdevio.lorvitroMessages.lorvitroMessage.eSeverity.msError)
             ' Messages are saved before Environment.Exit because the process ends at once and
             ' nothing after it runs.
-            logger.Logit($"Global Exception Stack Trace: {ex.StackTrace}", ixdevio.lorvitroMessages.lorvitroMessage.eSeverity.severe)
+            logger.Logit($"Global Exception Stack Trace: {ex.StackTrace}", ixdevio.lorvitroMessages.lorvitroMessage.eSeverity.msError)
 
             ' Ensure all messages are saved before quitting
             logger.Save_Messages()
@@ -104,7 +104,7 @@ Public Class frmsyraLor
     End Sub
 
     Private Sub Buttonhelp_Click(sender As Object, e As EventArgs) Handles Buttonhelp.Click
-        clsMusicShow.ShowHelp(clsMusicShow.eHelpSection.clsCountDown)
+        clsMusicShow.ShowHelp(clsMusicShow.eHelpSection.CountDown)
 
     End Sub
 
@@ -140,7 +140,7 @@ Public Class frmsyraLor
         logit(stack)
     End Sub
 
-    Private Sub comm_Init(Optional ByVal diagmode As lorvitroComm.eDiagMode = eDiagMode.nodiag)
+    Private Sub comm_Init(Optional ByVal diagmode As lorvitroComm.eDiagMode = eDiagMode.dmNormal)
 
         djslcomm_countdown = New lorvitroComm_CountDown(diagmode, False)
         djslcomm_countdown.Initialize()
@@ -178,28 +178,28 @@ Public Class frmsyraLor
         End If
 
         Select Case cmd.Command
-            Case eStdCommand.exit
+            Case eStdCommand.cExit
                 Service_Command_Exit()
 
-            Case eStdCommand.status
+            Case eStdCommand.cStatus
                 Service_Command_Status()
 
-            Case eStdCommand.activate
+            Case eStdCommand.cReposition
                 Service_Command_Reposition()
 
-            Case eStdCommand.ready
+            Case eStdCommand.cReady
                 Service_Command_Ready()
 
-            Case eStdCommand.cntlmode
+            Case eStdCommand.cControlMode
                 Service_Command_ControlMode()
 
-            Case eStdCommand.minimize
+            Case eStdCommand.cMinimize
                 Service_Command_Minimize()
 
-            Case eStdCommand.synchronize
+            Case eStdCommand.cSynchronize
                 Service_Command_Synchronize(cmd.Parm)
 
-            Case eStdCommand.docommand
+            Case eStdCommand.cUser
                 ' Cases are tested in order, and the first matching prefix wins.
                 Select Case True
                     Case cmd.ParmCheck("COUNTDOWN:")
@@ -218,11 +218,11 @@ Public Class frmsyraLor
                         Service_UserCommand_Resume()
 
                     Case Else
-                        logit("unsupported user command received:" & cmd.Parm, severity:=lorvitroMessages.lorvitroMessage.eSeverity.warning)
+                        logit("unsupported user command received:" & cmd.Parm, severity:=ixdevio.lorvitroMessages.lorvitroMessage.eSeverity.msWarn)
                 End Select
 
             Case Else
-                logit("unsupported command received:" & cmd.Command.ToString, severity:=lorvitroMessages.lorvitroMessage.eSeverity.warning)
+                logit("unsupported command received:" & cmd.Command.ToString, severity:=ixdevio.lorvitroMessages.lorvitroMessage.eSeverity.msWarn)
         End Select
 
         SendResponse(responsetext, senderName)
@@ -321,7 +321,7 @@ Public Class frmsyraLor
 
     Private Sub Service_Command_Status()
 
-        logit("--Status--", severity:=lorvitroMessages.lorvitroMessage.eSeverity.information, responsereq:=True)
+        logit("--Status--", severity:=ixdevio.lorvitroMessages.lorvitroMessage.eSeverity.msInfo, responsereq:=True)
 
         Dim stack As New ixdevio.lorvitroMessages(Me.Name)
 
@@ -375,12 +375,12 @@ Public Class frmsyraLor
         parts = cmdparm.Split(","c)
 
         If parts.Length < 2 Then
-            logit($"synchronize invalid parms: {cmdparm}", severity:=lorvitroMessages.lorvitroMessage.eSeverity.warning)
+            logit($"synchronize invalid parms: {cmdparm}", severity:=ixdevio.lorvitroMessages.lorvitroMessage.eSeverity.msWarn)
             Return
         End If
 
         If Not Double.TryParse(parts(0).Trim, Globalization.NumberStyles.Float, Globalization.CultureInfo.InvariantCulture, partnerSeconds) OrElse Not DateTime.TryParseExact(parts(1).Trim, "o", Globalization.CultureInfo.InvariantCulture, Globalization.DateTimeStyles.RoundtripKind, partnerUtc) Then
-            logit($"synchronize parse failed: {cmdparm}", severity:=lorvitroMessages.lorvitroMessage.eSeverity.warning)
+            logit($"synchronize parse failed: {cmdparm}", severity:=ixdevio.lorvitroMessages.lorvitroMessage.eSeverity.msWarn)
             Return
         End If
 
@@ -435,7 +435,7 @@ Public Class frmsyraLor
             ' Before any COUNTDOWN or COUNTUP, or after a reset, there is no base to synchronise
             ' against.
             Case Else
-                logit($"synchronize ignored; inactive mode({_currentMode})", severity:=lorvitroMessages.lorvitroMessage.eSeverity.warning)
+                logit($"synchronize ignored; inactive mode({_currentMode})", severity:=ixdevio.lorvitroMessages.lorvitroMessage.eSeverity.msWarn)
                 Return
         End Select
 
