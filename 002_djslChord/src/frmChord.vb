@@ -283,8 +283,8 @@ Public Class frmChord
 #Region "special services"
 
     ''' <summary>
-    ''' pb1 is stretched to the full form size. The StretchImage mode set in Form_Load scales the
-    ''' image to fit.
+    ''' pb1 is moved to the form's top left corner. The AutoSize mode set in Form_Load keeps it at
+    ''' the chart's size.
     ''' </summary>
     Private Sub Service_Command_Ready_special()
         Me.Text = ""
@@ -348,7 +348,8 @@ Public Class frmChord
         'show widgets if no controlmode
         If Not Me.djslComm_Chord.Client_Launched Then Service_Command_ControlMode()
 
-        pb1.SizeMode = PictureBoxSizeMode.StretchImage
+        ' AutoSize lets pb1 grow to the chart's full height, so Scroll can move it up past the box.
+        pb1.SizeMode = PictureBoxSizeMode.AutoSize
         Me.djslComm_Chord.SetVerboseButtonState(Buttonv, False)
 
     End Sub
