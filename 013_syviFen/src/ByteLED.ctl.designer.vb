@@ -62,7 +62,7 @@ Partial Class ByteLED
         Me._shpled0.Margin = New System.Windows.Forms.Padding(6, 4, 6, 4)
         Me._shpled0.MouseClicked = False
         Me._shpled0.Name = "_shpled0"
-        Me._shpled0.Power = syviFen.ucButton.PowerType.pwrOFF
+        Me._shpled0.Power = 0
         Me._shpled0.Size = New System.Drawing.Size(16, 15)
         Me._shpled0.TabIndex = 1
         '
@@ -80,7 +80,7 @@ Partial Class ByteLED
         Me._shpled1.Margin = New System.Windows.Forms.Padding(6, 4, 6, 4)
         Me._shpled1.MouseClicked = False
         Me._shpled1.Name = "_shpled1"
-        Me._shpled1.Power = syviFen.ucButton.PowerType.pwrOFF
+        Me._shpled1.Power = 1
         Me._shpled1.Size = New System.Drawing.Size(16, 15)
         Me._shpled1.TabIndex = 2
         '
@@ -98,7 +98,7 @@ Partial Class ByteLED
         Me._shpled2.Margin = New System.Windows.Forms.Padding(6, 4, 6, 4)
         Me._shpled2.MouseClicked = False
         Me._shpled2.Name = "_shpled2"
-        Me._shpled2.Power = syviFen.ucButton.PowerType.pwrOFF
+        Me._shpled2.Power = 2
         Me._shpled2.Size = New System.Drawing.Size(16, 15)
         Me._shpled2.TabIndex = 3
         '
@@ -116,7 +116,7 @@ Partial Class ByteLED
         Me._shpled3.Margin = New System.Windows.Forms.Padding(6, 4, 6, 4)
         Me._shpled3.MouseClicked = False
         Me._shpled3.Name = "_shpled3"
-        Me._shpled3.Power = syviFen.ucButton.PowerType.pwrOFF
+        Me._shpled3.Power = 3
         Me._shpled3.Size = New System.Drawing.Size(16, 15)
         Me._shpled3.TabIndex = 4
         '
@@ -134,7 +134,7 @@ Partial Class ByteLED
         Me._shpled4.Margin = New System.Windows.Forms.Padding(6, 4, 6, 4)
         Me._shpled4.MouseClicked = False
         Me._shpled4.Name = "_shpled4"
-        Me._shpled4.Power = syviFen.ucButton.PowerType.pwrOFF
+        Me._shpled4.Power = 4
         Me._shpled4.Size = New System.Drawing.Size(16, 15)
         Me._shpled4.TabIndex = 5
         '
@@ -152,7 +152,7 @@ Partial Class ByteLED
         Me._shpled5.Margin = New System.Windows.Forms.Padding(6, 4, 6, 4)
         Me._shpled5.MouseClicked = False
         Me._shpled5.Name = "_shpled5"
-        Me._shpled5.Power = syviFen.ucButton.PowerType.pwrOFF
+        Me._shpled5.Power = 5
         Me._shpled5.Size = New System.Drawing.Size(16, 15)
         Me._shpled5.TabIndex = 6
         '
@@ -170,7 +170,7 @@ Partial Class ByteLED
         Me._shpled6.Margin = New System.Windows.Forms.Padding(6, 4, 6, 4)
         Me._shpled6.MouseClicked = False
         Me._shpled6.Name = "_shpled6"
-        Me._shpled6.Power = syviFen.ucButton.PowerType.pwrOFF
+        Me._shpled6.Power = 6
         Me._shpled6.Size = New System.Drawing.Size(16, 15)
         Me._shpled6.TabIndex = 7
         '
@@ -188,7 +188,7 @@ Partial Class ByteLED
         Me._shpled7.Margin = New System.Windows.Forms.Padding(6, 4, 6, 4)
         Me._shpled7.MouseClicked = False
         Me._shpled7.Name = "_shpled7"
-        Me._shpled7.Power = syviFen.ucButton.PowerType.pwrOFF
+        Me._shpled7.Power = 7
         Me._shpled7.Size = New System.Drawing.Size(16, 15)
         Me._shpled7.TabIndex = 8
         '

@@ -25,12 +25,12 @@ Public Class ucPreview
         reset()
         With showentry
             Select Case .EntryType
-                Case ShowRepository.eEntryType.eEffectEntry
+                Case ShowRepository.eEntryType.Helios
                     Dim thiseffect As clsILDA.Helios = CType(.LoadedObject, clsILDA.Helios)
                     Dim thisILDAEntry As ShowRepository.ShowEntry
                     ' Multiple and single ILDA targets are looked up through different repository
                     ' calls.
-                    If thiseffect.ILDATarget.ILDAType = clsILDA.ILDATarget.eILDAType.eMultiple Then
+                    If thiseffect.ILDATarget.ILDAType = clsILDA.ILDATarget.eILDAType.Multi Then
                         thisILDAEntry = ShowRepository.Current.GetILDAMultiEntry(thiseffect.ILDATarget.ILDAFile)
                     Else
                         thisILDAEntry = ShowRepository.Current.GetILDASingleEntry(thiseffect.ILDATarget.ILDAFile)
@@ -45,7 +45,7 @@ Public Class ucPreview
                         .SizeMode = PictureBoxSizeMode.Zoom
                         .Image = bm
                     End With
-                Case ShowRepository.eEntryType.eSlideShowEntry
+                Case ShowRepository.eEntryType.SlideShow
                     Dim thisss As clsSlideShowEngine.SlideShow = CType(.LoadedObject, clsSlideShowEngine.SlideShow)
                     ' A slide show is represented by the still of its first slide.
                     Dim thisSlide As clsSlideShowEngine.SlideShow.clsSlide = thisss.Slides(0)
@@ -55,7 +55,7 @@ Public Class ucPreview
                         .Load(thisStill.FullPath)
                     End With
 
-                Case ShowRepository.eEntryType.eScenesEntry
+                Case ShowRepository.eEntryType.StillImage
                     With Me.PictureBox
                         .SizeMode = PictureBoxSizeMode.Zoom
                         ' A scenes entry's own file is the image.

@@ -81,15 +81,15 @@ Partial Public Class ucScene
             ' Fixed scenes show "pre" and fallback scenes "post" instead of a time; all others
             ' show Elapsed.
             Select Case Me._scene.SceneType
-                Case Scenes.ScenesEntry.eSceneType.eFixed
+                Case Scenes.ScenesEntry.eSceneType.Pre
                     lblTime.Text = "pre"
-                Case Scenes.ScenesEntry.eSceneType.eFallback
+                Case Scenes.ScenesEntry.eSceneType.Post
                     lblTime.Text = "post"
                 Case Else
                     lblTime.Text = Me._scene.Elapsed.ToString
             End Select
             ' Only marker scenes switch btnLast on; other scene types leave its state as it was.
-            If Me._scene.SceneType = Scenes.ScenesEntry.eSceneType.eMarker Then
+            If Me._scene.SceneType = Scenes.ScenesEntry.eSceneType.[End] Then
                 btnLast.SetOn()
             End If
             ' Repaint now so the new time and marker state show immediately.

@@ -34,8 +34,8 @@ Public Class ucSceneList
     Public ReadOnly Property status() As ixdevio.lorvitroMessages
         Get
             Dim _msgroute As New lorvitroMessages.lorvitroMessage.MessageRoute(lorvitroMessages.lorvitroMessage.eMessageType.Status,
-                                                                       lorvitroMessages.lorvitroMessage.eSeverity.Informational,
-                                                                       lorvitroMessages.lorvitroMessage.eMessageTarget.unspecified)
+                                                                       lorvitroMessages.lorvitroMessage.eSeverity.msInfo,
+                                                                       lorvitroMessages.lorvitroMessage.eMessageTarget.mtNA)
             Dim _msgorigin As New lorvitroMessages.lorvitroMessage.MessageOrigin(MyBase.Name, "Status")
             Dim _msg As New lorvitroMessages(MyBase.Name, (New lorvitroMessages.MessageParams(_msgroute, _msgorigin)))
             _msg.Store("indextoelapsed", "status")
@@ -103,27 +103,27 @@ Public Class ucSceneList
                 _actions = _actions.TrimEnd(","c)
                 Select Case True
                     ' Undefined scenes add no row.
-                    Case _Scene.SceneType = Scenes.ScenesEntry.eSceneType.Undefined
-                    Case _Scene.SceneType = Scenes.ScenesEntry.eSceneType.PreRoll
+                    Case _Scene.SceneType = Scenes.ScenesEntry.eSceneType.Unknown
+                    Case _Scene.SceneType = Scenes.ScenesEntry.eSceneType.Pre
                         LoadScene(_Scene.Elapsed, "pre", _actions)
-                    Case _Scene.SceneType = Scenes.ScenesEntry.eSceneType.DelayPreRoll
+                    Case _Scene.SceneType = Scenes.ScenesEntry.eSceneType.DelayStart
                         ' Delay rows show the delay length from Value instead of the cue list.
                         Dim _timetext As String
                         clsMusicShow.ShowTime(_Scene.Value, _timetext)
                         LoadScene(_Scene.Elapsed, "delay", _timetext)
-                    Case _Scene.SceneType = Scenes.ScenesEntry.eSceneType.StartSong
+                    Case _Scene.SceneType = Scenes.ScenesEntry.eSceneType.Start
                         LoadScene(_Scene.Elapsed, "start", _actions)
-                    Case _Scene.SceneType = Scenes.ScenesEntry.eSceneType.TimeSignature
+                    Case _Scene.SceneType = Scenes.ScenesEntry.eSceneType.Interim
                         Dim _timesig As String
                         clsMusicShow.ShowTime(_Scene.Elapsed, _timesig)
                         LoadScene(_Scene.Elapsed, _timesig, _actions)
-                    Case _Scene.SceneType = Scenes.ScenesEntry.eSceneType.FinalEnd
+                    Case _Scene.SceneType = Scenes.ScenesEntry.eSceneType.[End]
                         LoadScene(_Scene.Elapsed, "end", _actions)
-                    Case _Scene.SceneType = Scenes.ScenesEntry.eSceneType.DelayEndRoll
+                    Case _Scene.SceneType = Scenes.ScenesEntry.eSceneType.DelayEnd
                         Dim _timetext As String
                         clsMusicShow.ShowTime(_Scene.Value, _timetext)
                         LoadScene(_Scene.Elapsed, "delay", _timetext)
-                    Case _Scene.SceneType = Scenes.ScenesEntry.eSceneType.EndRoll
+                    Case _Scene.SceneType = Scenes.ScenesEntry.eSceneType.Post
                         LoadScene(_Scene.Elapsed, "post", _actions)
                 End Select
             End If

@@ -78,7 +78,7 @@ Public Class ucSet
             _setListEntry = _entry.Value
             Dim _order As String = _setListEntry.Order.ToString()
             Dim _playaccordto As String
-            If _setListEntry.PlayCommand = SetList.SetListEntry.eSetListAction.Delay Then
+            If _setListEntry.PlayCommand = SetList.SetListEntry.eSetListAction.Timed Then
                 ' Example: a delay of 5 shows as "delay 05".
                 _playaccordto = "delay " & Format(_setListEntry.PlayDelay, "00")
             Else
@@ -88,7 +88,7 @@ Public Class ucSet
             ' With keys 1 to Count, the last entry fails this test and gets an empty Next column,
             ' since no song follows it.
             If _entry.Key < setlist.SetListEntries.Count Then
-                If _setListEntry.NextCommand = SetList.SetListEntry.eSetListAction.Delay Then
+                If _setListEntry.NextCommand = SetList.SetListEntry.eSetListAction.Timed Then
                     _nextaccordto = "delay " & Format(_setListEntry.NextDelay, "00")
                 Else
                     _nextaccordto = "manual"
@@ -132,8 +132,8 @@ Public Class ucSet
     Public ReadOnly Property status() As ixdevio.lorvitroMessages
         Get
             Dim _msgroute As New lorvitroMessages.lorvitroMessage.MessageRoute(lorvitroMessages.lorvitroMessage.eMessageType.Status,
-                                                                  lorvitroMessages.lorvitroMessage.eSeverity.Informational,
-                                                                  lorvitroMessages.lorvitroMessage.eMessageTarget.unspecified)
+                                                                  lorvitroMessages.lorvitroMessage.eSeverity.msInfo,
+                                                                  lorvitroMessages.lorvitroMessage.eMessageTarget.mtNA)
             Dim _msgorigin As New lorvitroMessages.lorvitroMessage.MessageOrigin(MyBase.Name, "Status")
             Dim _msg As New lorvitroMessages(MyBase.Name, (New lorvitroMessages.MessageParams(_msgroute, _msgorigin)))
             Dim _musicshow As New clsMusicShow
