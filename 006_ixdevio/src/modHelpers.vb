@@ -116,4 +116,81 @@ Public Module modHelpers
         Interaction.CreateObject("Shell.Application").Namespace(17).ParseName(letter).InvokeVerb("Eject")
     End Sub
 
+    ''' <summary>
+    ''' The kinds of number PromptForNumber asks for.
+    ''' </summary>
+    Public Enum eNumberType
+        [Integer]
+        HardwareDMX
+    End Enum
+
+    ''' <summary>
+    ''' Bytes from comma-separated values, as clsChannels.CommandString gives them ("0,255,12").
+    ''' </summary>
+    Public Function StringToBytes(value As String) As Byte()
+        Return value.Split(","c).Select(Function(v) CByte(Math.Min(255, Math.Max(0, CInt(Val(v)))))).ToArray()
+    End Function
+
+    ''' <summary>
+    ''' Asks for a text; the default when cancelled. With required, an empty answer is asked again.
+    ''' </summary>
+    Public Function PromptForString(prompt As String, title As String, defaultValue As String,
+                                    Optional owner As IWin32Window = Nothing, Optional required As Boolean = False) As String
+        Do
+            Using dialog As New Form With {.Text = title, .Width = 360, .Height = 140, .StartPosition = FormStartPosition.CenterParent,
+                                           .FormBorderStyle = FormBorderStyle.FixedDialog, .MinimizeBox = False, .MaximizeBox = False}
+                Dim label As New Label With {.Text = prompt, .Dock = DockStyle.Top}
+                Dim box As New TextBox With {.Text = defaultValue, .Dock = DockStyle.Top}
+                Dim ok As New Button With {.Text = "OK", .DialogResult = DialogResult.OK, .Dock = DockStyle.Bottom}
+                dialog.Controls.AddRange({box, label, ok})
+                dialog.AcceptButton = ok
+                If dialog.ShowDialog(owner) <> DialogResult.OK Then Return defaultValue
+                If Not required OrElse box.Text.Trim <> "" Then Return box.Text
+            End Using
+        Loop
+    End Function
+
+    ''' <summary>
+    ''' Asks for a whole number between minimum and maximum; the given value when cancelled.
+    ''' </summary>
+    Public Function PromptForNumber(prompt As String, title As String, value As Decimal, numbertype As eNumberType,
+                                    minimum As Decimal, maximum As Decimal, Optional owner As IWin32Window = Nothing) As Decimal
+        Using dialog As New Form With {.Text = title, .Width = 360, .Height = 140, .StartPosition = FormStartPosition.CenterParent,
+                                       .FormBorderStyle = FormBorderStyle.FixedDialog, .MinimizeBox = False, .MaximizeBox = False}
+            Dim label As New Label With {.Text = prompt, .Dock = DockStyle.Top}
+            Dim box As New NumericUpDown With {.Minimum = minimum, .Maximum = maximum, .Dock = DockStyle.Top,
+                                               .Value = Math.Min(maximum, Math.Max(minimum, value)), .Hexadecimal = False}
+            Dim ok As New Button With {.Text = "OK", .DialogResult = DialogResult.OK, .Dock = DockStyle.Bottom}
+            dialog.Controls.AddRange({box, label, ok})
+            dialog.AcceptButton = ok
+            If dialog.ShowDialog(owner) = DialogResult.OK Then Return box.Value
+            Return value
+        End Using
+    End Function
+
+    ''' <summary>
+    ''' Shows a list of names in a modal box, or emptyMessage when there are none.
+    ''' </summary>
+    Public Sub DisplayList(items As IEnumerable(Of String), title As String, promptLabel As String,
+                           Optional owner As IWin32Window = Nothing, Optional emptyMessage As String = "")
+        If items Is Nothing OrElse Not items.Any() Then
+            MessageBox.Show(owner, emptyMessage, title, MessageBoxButtons.OK, MessageBoxIcon.Information)
+            Return
+        End If
+        PromptForSelection(items, title, promptLabel, owner)
+    End Sub
+
+    ''' <summary>
+    ''' Gives the containers of a form (panels, group boxes, tab pages) the form's own colours.
+    ''' </summary>
+    Public Sub ApplyTheme(root As Control)
+        For Each child As Control In root.Controls
+            If TypeOf child Is Panel OrElse TypeOf child Is GroupBox OrElse TypeOf child Is TabPage Then
+                child.BackColor = root.BackColor
+                child.ForeColor = root.ForeColor
+            End If
+            ApplyTheme(child)
+        Next
+    End Sub
+
 End Module

@@ -110,7 +110,7 @@ Public Class frmCueDMX
 
     Private Sub Initialize_Board_Handlers()
         'create hover handlers for groupboxes in board
-        logit("initializing board handlers", ixdevio.lorvitroMessages.lorvitroMessage.eSeverity.info)
+        logit("initializing board handlers", ixdevio.lorvitroMessages.lorvitroMessage.eSeverity.msInfo)
         For Each ctrl As Control In gbboard.Controls
             If TypeOf ctrl Is GroupBox Then
                 Dim group As GroupBox = CType(ctrl, GroupBox)
@@ -157,12 +157,12 @@ Public Class frmCueDMX
     ''' <summary>
     ''' When the show does not support DMX, dmx stays Nothing.
     ''' </summary>
-    Public Sub dmx_init(Optional clientname As String = "", Optional diagmode As lorvitroComm.eDiagMode = ixdevio.lorvitroComm.eDiagMode.diagOff)
+    Public Sub dmx_init(Optional clientname As String = "", Optional diagmode As lorvitroComm.eDiagMode = ixdevio.lorvitroComm.eDiagMode.dmNormal)
         If ShowRepository.Current.SupportDMX Then
             'create the client object
             dmx = New lorvitroClient_DMX(Me, clientname, diagmode, False)
         Else
-            logit("DMX not supported by devices, DMX client not initialized", ixdevio.lorvitroMessages.lorvitroMessage.eSeverity.warn)
+            logit("DMX not supported by devices, DMX client not initialized", ixdevio.lorvitroMessages.lorvitroMessage.eSeverity.msWarn)
         End If
     End Sub
 
@@ -182,7 +182,7 @@ Public Class frmCueDMX
             Try
                 dmx.Term()
             Catch ex As Exception
-                logit($"Error during DMX teardown: {ex.Message}", ixdevio.lorvitroMessages.lorvitroMessage.eSeverity.err)
+                logit($"Error during DMX teardown: {ex.Message}", ixdevio.lorvitroMessages.lorvitroMessage.eSeverity.msError)
             End Try
         End If
     End Sub
@@ -203,8 +203,8 @@ Public Class frmCueDMX
     Private Sub Process_Global_Exception(ex As Exception, context As String)
         Dim message As String = $"Unhandled Exception ({context}): {ex.Message}"
         If logger IsNot Nothing Then
-            logger.Logit(message, ixdevio.lorvitroMessages.lorvitroMessage.eSeverity.err, "Process_Global_Exception")
-            logger.Logit($"Global Exception Stack Trace: {ex.StackTrace}", ixdevio.lorvitroMessages.lorvitroMessage.eSeverity.err, "Process_Global_Exception")
+            logger.Logit(message, ixdevio.lorvitroMessages.lorvitroMessage.eSeverity.msError, "Process_Global_Exception")
+            logger.Logit($"Global Exception Stack Trace: {ex.StackTrace}", ixdevio.lorvitroMessages.lorvitroMessage.eSeverity.msError, "Process_Global_Exception")
             logger.Save_Messages()
         End If
         ' Any unhandled exception ends the process with exit code 1. Messages are saved first so
@@ -216,7 +216,7 @@ Public Class frmCueDMX
 
 #Region "rennefenger"
     Public WithEvents logger As ixdevio.lorvitroClient_Log
-    Private Sub logger_init(Optional clientname As String = "", Optional diagmode As lorvitroComm.eDiagMode = ixdevio.lorvitroComm.eDiagMode.diagOff, Optional realtimelogging As Boolean = False)
+    Private Sub logger_init(Optional clientname As String = "", Optional diagmode As lorvitroComm.eDiagMode = ixdevio.lorvitroComm.eDiagMode.dmNormal, Optional realtimelogging As Boolean = False)
         ' These handlers are process-wide, and they are added every time logger_init runs.
         AddHandler Application.ThreadException, AddressOf Global_ThreadException_Handler         ' UI thread exceptions
         AddHandler AppDomain.CurrentDomain.UnhandledException, AddressOf Global_UnhandledException_Handler    ' Non-UI thread exceptions
@@ -232,7 +232,7 @@ Public Class frmCueDMX
     ''' are ignored.
     ''' </summary>
     Private Sub logger_Term()
-        logit("terminating logger", ixdevio.lorvitroMessages.lorvitroMessage.eSeverity.info)
+        logit("terminating logger", ixdevio.lorvitroMessages.lorvitroMessage.eSeverity.msInfo)
         Try
             If logger IsNot Nothing Then
                 logger.Term()
@@ -248,11 +248,11 @@ Public Class frmCueDMX
         If logger IsNot Nothing Then logger.Logit(message, responsereq)
     End Sub
 
-    Public Sub logit(message As String, Optional severity As ixdevio.lorvitroMessages.lorvitroMessage.eSeverity = ixdeVio.lorvitroMessages.lorvitroMessage.eSeverity.info, Optional responsereq As Boolean = False)
+    Public Sub logit(message As String, Optional severity As ixdevio.lorvitroMessages.lorvitroMessage.eSeverity = ixdeVio.lorvitroMessages.lorvitroMessage.eSeverity.msInfo, Optional responsereq As Boolean = False)
         If logger IsNot Nothing Then logger.Logit(message, severity, responsereq)
     End Sub
 
-    Public Sub logit(stack As ixdevio.lorvitroMessages, Optional severity As ixdevio.lorvitroMessages.lorvitroMessage.eSeverity = ixdevio.lorvitroMessages.lorvitroMessage.eSeverity.info)
+    Public Sub logit(stack As ixdevio.lorvitroMessages, Optional severity As ixdevio.lorvitroMessages.lorvitroMessage.eSeverity = ixdevio.lorvitroMessages.lorvitroMessage.eSeverity.msInfo)
         If stack IsNot Nothing Then
             'want to control which messages are being logged and which ones arent
             If logger IsNot Nothing Then logger.Logit(stack, severity, "logit")
@@ -359,11 +359,11 @@ Public Class frmCueDMX
         Select Case True
             Case TypeOf devicecue Is DMXSDCue
                 Dim tmpcue As New DMXSDCue
-                tmpcue.Action = ShowCue.eCueAction.ClearCue
+                tmpcue.Action = ShowCue.eCueAction.Stop
                 ResultCue = tmpcue
             Case TypeOf devicecue Is DMXCue
                 Dim tmpcue As New DMXCue
-                tmpcue.Action = ShowCue.eCueAction.ClearCue
+                tmpcue.Action = ShowCue.eCueAction.Stop
                 ResultCue = tmpcue
         End Select
 
@@ -435,7 +435,7 @@ Public Class frmCueDMX
             ResultCue = newcue
         Else
             Dim newcue As New DMXSDCue
-            newcue.Action = ShowCue.eCueAction.DisplayILDAPoints
+            newcue.Action = ShowCue.eCueAction.Show
             newcue.DeviceName = devicecue.DeviceName 'the device that this cue applies to
             newcue.Slot = devicecue.Slot 'the slot in the scene
             ResultCue = newcue
@@ -481,7 +481,7 @@ Public Class frmCueDMX
 
 #Region "help/notify"
     Private Sub Buttonhelp_Click(sender As Object, e As EventArgs) Handles Buttonhelp.Click
-        clsMusicShow.ShowHelp(clsMusicShow.eHelpSection.cuedmx)
+        clsMusicShow.ShowHelp(clsMusicShow.eHelpSection.DMXCueEditor)
     End Sub
 
     Private Sub Buttons_Click(sender As Object, e As EventArgs) Handles Buttons.Click
@@ -639,20 +639,20 @@ Public Class frmCueDMX
 
         Dim fullpath As String
 
-        If dmxsdentry.ILDATarget.ILDAType = ILDATarget.eILDAType.ILDA Then
+        If dmxsdentry.ILDATarget.ILDAType = ILDATarget.eILDAType.[Single] Then
             fullpath = ShowRepository.Current.GetILDASingleEntry(dmxsdentry.ILDATarget.ILDAFile).FullPath
         End If
 
-        If dmxsdentry.ILDATarget.ILDAType = ILDATarget.eILDAType.ILDAMLT Then
+        If dmxsdentry.ILDATarget.ILDAType = ILDATarget.eILDAType.Multi Then
             fullpath = ShowRepository.Current.GetILDAMultiEntry(dmxsdentry.ILDATarget.ILDAFile).FullPath
         End If
 
         Select Case dmxsdentry.ILDATarget.ILDAType
-            Case ILDATarget.eILDAType.ILDA
+            Case ILDATarget.eILDAType.[Single]
                 fullpath = ShowRepository.Current.GetILDASingleEntry(dmxsdentry.ILDATarget.ILDAFile).FullPath
-            Case ILDATarget.eILDAType.ILDAMLT
+            Case ILDATarget.eILDAType.Multi
                 fullpath = ShowRepository.Current.GetILDAMultiEntry(dmxsdentry.ILDATarget.ILDAFile).FullPath
-            Case ILDATarget.eILDAType.DMXSD
+            Case ILDATarget.eILDAType.SDCard
                 fullpath = ShowRepository.Current.GetDMXSDCardEntry(dmxsdentry.ILDATarget.ILDAFile).FullPath
 
         End Select

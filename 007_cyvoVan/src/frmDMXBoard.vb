@@ -284,14 +284,14 @@ Public Class frmDMXBoard
             Dim sdCue = New DMXSDCue()
             sdCue.DeviceName = dev.EntityName
             sdCue.Slot = 1
-            sdCue.Action = ShowCue.eCueAction.DMX
+            sdCue.Action = ShowCue.eCueAction.Show
             sdCue.DMXString = csv
             cue = sdCue
         Else
             Dim dmxCue = New DMXCue()
             dmxCue.DeviceName = dev.EntityName
             dmxCue.Slot = 1
-            dmxCue.Action = ShowCue.eCueAction.DMX
+            dmxCue.Action = ShowCue.eCueAction.Show
             dmxCue.DMXString = csv
             cue = dmxCue
         End If
@@ -341,7 +341,7 @@ Public Class frmDMXBoard
     End Sub
 
     Private Sub ButtonHelp_Click(sender As Object, e As EventArgs) Handles ButtonHelp.Click
-        clsMusicShow.ShowHelp(clsMusicShow.eHelpSection.DMXUI)
+        clsMusicShow.ShowHelp(clsMusicShow.eHelpSection.DMX)
     End Sub
 
     Private Sub ConfigureModeButtons()

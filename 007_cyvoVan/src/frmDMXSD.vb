@@ -18,11 +18,11 @@ Public Class frmDMXSD
 
 #Region "dmx"
 
-    Sub dmx_init(Optional clientname As String = "", Optional diagmode As lorvitroComm.eDiagMode = lorvitroComm.eDiagMode.UI)
+    Sub dmx_init(Optional clientname As String = "", Optional diagmode As lorvitroComm.eDiagMode = lorvitroComm.eDiagMode.dmNormal)
         If ShowRepository.Current.SupportDMX Then
             dmx = New lorvitroClient_DMX(Me, clientname, diagmode, False)
         Else
-            logit("DMX not supported by devices, DMX client not initialized", lorvitroMessages.lorvitroMessage.eSeverity.Warning)
+            logit("DMX not supported by devices, DMX client not initialized", lorvitroMessages.lorvitroMessage.eSeverity.msWarn)
         End If
     End Sub
 
@@ -39,7 +39,7 @@ Public Class frmDMXSD
             Try
                 dmx.Term()
             Catch ex As Exception
-                logit($"Error during DMX teardown: {ex.Message}", lorvitroMessages.lorvitroMessage.eSeverity.critical)
+                logit($"Error during DMX teardown: {ex.Message}", lorvitroMessages.lorvitroMessage.eSeverity.msError)
             End Try
         End If
     End Sub
@@ -50,7 +50,7 @@ Public Class frmDMXSD
 
     Public WithEvents logger As lorvitroClient_Log
 
-    Private Sub logger_init(Optional clientname As String = "", Optional diagmode As lorvitroComm.eDiagMode = lorvitroComm.eDiagMode.UI, Optional realtimelogging As Boolean = False)
+    Private Sub logger_init(Optional clientname As String = "", Optional diagmode As lorvitroComm.eDiagMode = lorvitroComm.eDiagMode.dmNormal, Optional realtimelogging As Boolean = False)
         AddHandler Application.ThreadException, AddressOf Global_ThreadException_Handler
         AddHandler AppDomain.CurrentDomain.UnhandledException, AddressOf Global_UnhandledException_Handler
         logger = New lorvitroClient_Log(Me, clientname, diagmode, realtimelogging, Nothing)
@@ -72,13 +72,13 @@ Public Class frmDMXSD
         End If
     End Sub
 
-    Sub logit(message As String, Optional severity As lorvitroMessages.lorvitroMessage.eSeverity = lorvitroMessages.lorvitroMessage.eSeverity.Information, Optional responsereq As Boolean = False)
+    Sub logit(message As String, Optional severity As lorvitroMessages.lorvitroMessage.eSeverity = lorvitroMessages.lorvitroMessage.eSeverity.msInfo, Optional responsereq As Boolean = False)
         If logger IsNot Nothing Then
             logger.Logit(message, severity, responsereq.ToString)
         End If
     End Sub
 
-    Sub logit(stack As lorvitroMessages, Optional severity As lorvitroMessages.lorvitroMessage.eSeverity = lorvitroMessages.lorvitroMessage.eSeverity.Information)
+    Sub logit(stack As lorvitroMessages, Optional severity As lorvitroMessages.lorvitroMessage.eSeverity = lorvitroMessages.lorvitroMessage.eSeverity.msInfo)
         If stack Is Nothing OrElse logger Is Nothing Then Exit Sub
         logger.Logit(stack, severity, "logit")
     End Sub
@@ -100,8 +100,8 @@ Public Class frmDMXSD
     Private Sub Process_Global_Exception(ByVal ex As Exception, ByVal context As String)
         Dim message As String = $"Unhandled Exception ({context}): {ex.Message}"
         If logger IsNot Nothing Then
-            logger.Logit(message, lorvitroMessages.lorvitroMessage.eSeverity.critical, "Process_Global_Exception")
-            logger.Logit($"Global Exception Stack Trace: {ex.StackTrace}", lorvitroMessages.lorvitroMessage.eSeverity.critical, "Process_Global_Exception")
+            logger.Logit(message, lorvitroMessages.lorvitroMessage.eSeverity.msError, "Process_Global_Exception")
+            logger.Logit($"Global Exception Stack Trace: {ex.StackTrace}", lorvitroMessages.lorvitroMessage.eSeverity.msError, "Process_Global_Exception")
             logger.Save_Messages()
         End If
 
@@ -121,7 +121,7 @@ Public Class frmDMXSD
         If _activePreviewSource = ePreviewSource.SingleFrame AndAlso _activePreviewEntry IsNot Nothing Then
             Dim autclass As String = String.Empty
             Dim result = DMXRepository.Current.dmxsd.CopyToPending(_activePreviewEntry.FullPath, autclass)
-            logit(autclass, If(result, lorvitroMessages.lorvitroMessage.eSeverity.Information, lorvitroMessages.lorvitroMessage.eSeverity.Warning))
+            logit(autclass, If(result, lorvitroMessages.lorvitroMessage.eSeverity.msInfo, lorvitroMessages.lorvitroMessage.eSeverity.msWarn))
             If Not result Then
                 MessageBox.Show(Me, autclass, "Copy to Pending", MessageBoxButtons.OK, MessageBoxIcon.Warning)
             End If
@@ -129,7 +129,7 @@ Public Class frmDMXSD
     End Sub
 
     Private Sub Btnpreviewpend_Click(sender As Object, e As EventArgs) Handles btnpreviewpend.Click
-        ShowRepository.Current.RefreshGroup(ShowRepository.eEntryType.dmxsd_pending)
+        ShowRepository.Current.RefreshGroup(ShowRepository.eEntryType.DMXSDPending)
         Dim entry = ShowRepository.Current.PromptDMXSDPendingEntry(Me)
         If entry IsNot Nothing Then
             ShowPreview(entry, ePreviewSource.Pending)
@@ -160,7 +160,7 @@ Public Class frmDMXSD
             If answer = DialogResult.Yes Then
                 Dim autclass As String = String.Empty
                 Dim result = DMXRepository.Current.dmxsd.DeleteFromPending(_activePreviewEntry, autclass)
-                logit(autclass, If(result, lorvitroMessages.lorvitroMessage.eSeverity.Information, lorvitroMessages.lorvitroMessage.eSeverity.Warning))
+                logit(autclass, If(result, lorvitroMessages.lorvitroMessage.eSeverity.msInfo, lorvitroMessages.lorvitroMessage.eSeverity.msWarn))
                 If result Then
                     ShowPreview(Nothing, ePreviewSource.None)
                 Else
@@ -174,7 +174,7 @@ Public Class frmDMXSD
         If _activePreviewSource = ePreviewSource.Pending AndAlso _activePreviewEntry IsNot Nothing Then
             Dim autclass As String = String.Empty
             Dim result = DMXRepository.Current.dmxsd.MovePendingToValidated(_activePreviewEntry, autclass)
-            logit(autclass, If(result, lorvitroMessages.lorvitroMessage.eSeverity.Information, lorvitroMessages.lorvitroMessage.eSeverity.Warning))
+            logit(autclass, If(result, lorvitroMessages.lorvitroMessage.eSeverity.msInfo, lorvitroMessages.lorvitroMessage.eSeverity.msWarn))
             If result Then
                 ShowPreview(Nothing, ePreviewSource.None)
             Else
@@ -184,11 +184,11 @@ Public Class frmDMXSD
     End Sub
 
     Private Sub Btnbuildpend_Click(sender As Object, e As EventArgs) Handles btnbuildpend.Click
-        Build_SD(DMXRepository.clsDMXSD.eBuildType.Pending)
+        Build_SD(DMXRepository.clsDMXSD.eBuildType.btFromPending)
     End Sub
 
     Private Sub Btnpreviewvalid_Click(sender As Object, e As EventArgs) Handles btnpreviewvalid.Click
-        ShowRepository.Current.RefreshGroup(ShowRepository.eEntryType.dmxsd_validated)
+        ShowRepository.Current.RefreshGroup(ShowRepository.eEntryType.DMXSDValidated)
         Dim entry = ShowRepository.Current.PromptDMXSDValidatedEntry(Me)
         If entry IsNot Nothing Then
             ShowPreview(entry, ePreviewSource.Validated)
@@ -219,7 +219,7 @@ Public Class frmDMXSD
             If answer = DialogResult.Yes Then
                 Dim autclass As String = String.Empty
                 Dim result = DMXRepository.Current.dmxsd.DeleteFromValidated(_activePreviewEntry, autclass)
-                logit(autclass, If(result, lorvitroMessages.lorvitroMessage.eSeverity.Information, lorvitroMessages.lorvitroMessage.eSeverity.Critical))
+                logit(autclass, If(result, lorvitroMessages.lorvitroMessage.eSeverity.msInfo, lorvitroMessages.lorvitroMessage.eSeverity.msError))
                 If result Then
                     ShowPreview(Nothing, ePreviewSource.None)
                 Else
@@ -230,7 +230,7 @@ Public Class frmDMXSD
     End Sub
 
     Private Sub Btnbuildvalid_Click(sender As Object, e As EventArgs) Handles btnbuildvalid.Click
-        Build_SD(DMXRepository.clsDMXSD.eBuildType.Validated)
+        Build_SD(DMXRepository.clsDMXSD.eBuildType.btFromValidated)
     End Sub
 
     Private Sub BtnEnd_Click(sender As Object, e As EventArgs) Handles btnEnd.Click
@@ -276,14 +276,14 @@ Public Class frmDMXSD
                 ProgressBar.Visible = False
                 lblstatus.Visible = False
                 Dim answer = MessageBox.Show(Me,
-                                  $"Please insert the SD card labeled '{DMXRepository.clsDMXSD.targetLabel}' into your PC and click Retry.",
+                                  $"Please insert the SD card labeled '{DMXRepository.clsDMXSD.REQUIRED_SD_LABEL}' into your PC and click Retry.",
                                   "Target SD Card Required",
                                   MessageBoxButtons.RetryCancel,
                                   MessageBoxIcon.Warning)
 
                 If answer <> DialogResult.Retry Then
-                    logit($"SD build cancelled: SD card '{DMXRepository.clsDMXSD.targetLabel}' not found.",
-                          lorvitroMessages.lorvitroMessage.eSeverity.Warning)
+                    logit($"SD build cancelled: SD card '{DMXRepository.clsDMXSD.REQUIRED_SD_LABEL}' not found.",
+                          lorvitroMessages.lorvitroMessage.eSeverity.msWarn)
                     Return
                 End If
 
@@ -327,7 +327,7 @@ Public Class frmDMXSD
     Private Sub Dmxsd_Progress(percent As Integer, message As String)
         ProgressBar.Value = percent
         lblstatus.Text = message
-        logit($"Build ({percent}%): {message}", lorvitroMessages.lorvitroMessage.eSeverity.Information)
+        logit($"Build ({percent}%): {message}", lorvitroMessages.lorvitroMessage.eSeverity.msInfo)
         Application.DoEvents()
     End Sub
 
@@ -340,11 +340,11 @@ Public Class frmDMXSD
 
     Private Sub Form_Load(sender As Object, e As EventArgs) Handles MyBase.Load
 
-        logger_init("DMXSD", lorvitroComm.eDiagMode.UI)
+        logger_init("DMXSD", lorvitroComm.eDiagMode.dmNormal)
 
         showsupport = New ShowRepository()
 
-        dmx_init("DMXSD", lorvitroComm.eDiagMode.UI)
+        dmx_init("DMXSD", lorvitroComm.eDiagMode.dmNormal)
 
         Form_Settings()
 
@@ -381,19 +381,19 @@ Public Class frmDMXSD
         Dim dmxsdcue As New DMXSDCue
         dmxsdcue.Slot = 1
         dmxsdcue.DeviceName = device.EntityName
-        dmxsdcue.Action = ShowCue.eCueAction.SET
+        dmxsdcue.Action = ShowCue.eCueAction.Show
         dmxsdcue.DMXString = cuestring
 
         Dim show_dmx As New Scenes.ScenesEntry
         show_dmx.ShowCues.Devicecue_Update(dmxsdcue)
-        logit(show_dmx.Status, lorvitroMessages.lorvitroMessage.eSeverity.Warning)
+        logit(show_dmx.Status, lorvitroMessages.lorvitroMessage.eSeverity.msWarn)
         If dmx IsNot Nothing Then
             dmx.Request_Scene(show_dmx, False)
         Else
-            logit("DMX client not initialized, scene not sent", lorvitroMessages.lorvitroMessage.eSeverity.Warning)
+            logit("DMX client not initialized, scene not sent", lorvitroMessages.lorvitroMessage.eSeverity.msWarn)
         End If
 
-        logit("Done!", lorvitroMessages.lorvitroMessage.eSeverity.Warning)
+        logit("Done!", lorvitroMessages.lorvitroMessage.eSeverity.msWarn)
     End Sub
 
     Private Sub SetButtons()
