@@ -1,8 +1,6 @@
 ''' <summary>
-''' A form that edits one device cue and hands it back: ResultCue is the cue, ResultBytes the
-''' channel bytes it gives.
+''' A form that edits one device cue and hands it back as ResultCue.
 ''' </summary>
 Public Interface IDeviceCueEditor
     Property ResultCue As ShowCue
-    ReadOnly Property ResultBytes As Byte()
 End Interface

@@ -132,7 +132,7 @@ Public Module modHelpers
     End Function
 
     ''' <summary>
-    ''' Asks for a text; the default when cancelled. With required, an empty answer is asked again.
+    ''' Asks for a text; Nothing when cancelled. With required, an empty answer is asked again.
     ''' </summary>
     Public Function PromptForString(prompt As String, title As String, defaultValue As String,
                                     Optional owner As IWin32Window = Nothing, Optional required As Boolean = False) As String
@@ -144,7 +144,7 @@ Public Module modHelpers
                 Dim ok As New Button With {.Text = "OK", .DialogResult = DialogResult.OK, .Dock = DockStyle.Bottom}
                 dialog.Controls.AddRange({box, label, ok})
                 dialog.AcceptButton = ok
-                If dialog.ShowDialog(owner) <> DialogResult.OK Then Return defaultValue
+                If dialog.ShowDialog(owner) <> DialogResult.OK Then Return Nothing
                 If Not required OrElse box.Text.Trim <> "" Then Return box.Text
             End Using
         Loop
@@ -191,6 +191,160 @@ Public Module modHelpers
             End If
             ApplyTheme(child)
         Next
+    End Sub
+
+    ''' <summary>
+    ''' What a prompt gave back: the button that closed it, and the title and length typed in.
+    ''' </summary>
+    Public Class PromptResult
+        Public Property Result As DialogResult = DialogResult.Cancel
+        Public Property Title As String = ""
+        Public Property Length As Double
+    End Class
+
+    ''' <summary>
+    ''' What an editor is asked to do on opening: leave, make a new entry or load one.
+    ''' </summary>
+    Public Enum eEditAction
+        doExit
+        doNew
+        doLoad
+    End Enum
+
+    ''' <summary>
+    ''' Asks whether to create a new entity, load an existing one or leave.
+    ''' </summary>
+    Public Function PromptForAction(entityname As String, title As String, Optional owner As IWin32Window = Nothing) As eEditAction
+        Select Case PromptForChoice($"{entityname}: what would you like to do?", title, {"New " & entityname, "Load " & entityname, "Exit"}, 1, owner)
+            Case 1 : Return eEditAction.doNew
+            Case 2 : Return eEditAction.doLoad
+            Case Else : Return eEditAction.doExit
+        End Select
+    End Function
+
+    ''' <summary>
+    ''' Asks for the title of an entry of the given type.
+    ''' </summary>
+    Public Function PromptForTitle(entrytype As ShowRepository.eEntryType, Optional owner As IWin32Window = Nothing, Optional defaultTitle As String = "") As PromptResult
+        Dim result As New PromptResult
+        Dim title As String = PromptForString($"Enter the {entrytype} title:", $"{entrytype} Title", defaultTitle, owner)
+        If title IsNot Nothing AndAlso title.Trim <> "" Then
+            result.Title = title.Trim
+            result.Result = DialogResult.OK
+        End If
+        Return result
+    End Function
+
+    ''' <summary>
+    ''' Asks for the title and the length of a new entry: seconds for songs and scene lists, the
+    ''' number of songs for set lists, the channel count for devices.
+    ''' </summary>
+    Public Function PromptForEntry(entrytype As ShowRepository.eEntryType, Optional owner As IWin32Window = Nothing) As PromptResult
+        Dim result As PromptResult = PromptForTitle(entrytype, owner)
+        If result.Result <> DialogResult.OK Then Return result
+        Select Case entrytype
+            Case ShowRepository.eEntryType.Song, ShowRepository.eEntryType.SceneList
+                Dim length As Double? = PromptForTimeString("Enter the length (Format: 'mm:ss.xx' or 'sss.xx'):", $"{entrytype} Length", 180, 1, 3600, owner)
+                If Not length.HasValue Then result.Result = DialogResult.Cancel Else result.Length = length.Value
+            Case ShowRepository.eEntryType.SetList, ShowRepository.eEntryType.Device
+                result.Length = PromptForNumber(If(entrytype = ShowRepository.eEntryType.Device, "Number of channels:", "Number of songs:"),
+                                                $"{entrytype} Length", 1, eNumberType.Integer, 1, 512, owner)
+        End Select
+        Return result
+    End Function
+
+    ''' <summary>
+    ''' Reads a time as seconds from 'ss.xx', 'mm:ss.xx' or 'mm.ss.xx'.
+    ''' </summary>
+    Public Function TryParseTime(text As String, ByRef seconds As Double) As Boolean
+        Dim inv = Globalization.CultureInfo.InvariantCulture
+        Dim parts As String() = text.Trim.Split(":"c)
+        If parts.Length = 1 AndAlso text.Split("."c).Length = 3 Then
+            Dim dotted As String() = text.Trim.Split("."c)
+            parts = {dotted(0), dotted(1) & "." & dotted(2)}
+        End If
+        Dim minutes As Double = 0, secs As Double
+        If parts.Length > 2 Then Return False
+        If parts.Length = 2 AndAlso Not Double.TryParse(parts(0), Globalization.NumberStyles.Float, inv, minutes) Then Return False
+        If Not Double.TryParse(parts(parts.Length - 1), Globalization.NumberStyles.Float, inv, secs) Then Return False
+        seconds = minutes * 60 + secs
+        Return True
+    End Function
+
+    ''' <summary>
+    ''' Asks for a time between minimum and maximum seconds; Nothing when cancelled.
+    ''' </summary>
+    Public Function PromptForTimeString(prompt As String, title As String, current As Double, minimum As Double, maximum As Double,
+                                        Optional owner As IWin32Window = Nothing) As Double?
+        Dim text As String = TimeSpan.FromSeconds(current).ToString("mm\:ss\.ff")
+        Do
+            Dim answer As String = PromptForString(prompt, title, text, owner)
+            If answer Is Nothing Then Return Nothing
+            Dim seconds As Double
+            If TryParseTime(answer, seconds) AndAlso seconds >= minimum AndAlso seconds <= maximum Then Return seconds
+            If MessageBox.Show(owner, $"Enter a time between {minimum} and {maximum} seconds.", title, MessageBoxButtons.RetryCancel) = DialogResult.Cancel Then Return Nothing
+            text = answer
+        Loop
+    End Function
+
+    ''' <summary>
+    ''' Asks how a set list entry goes on: by hand or after its delay.
+    ''' </summary>
+    Public Function PromptForCommand(prompt As String, title As String, Optional owner As IWin32Window = Nothing) As SetList.SetListEntry.eSetListAction
+        Return If(PromptForChoice(prompt, title, {"Manual", "Timed"}, 1, owner) = 2,
+                  SetList.SetListEntry.eSetListAction.Timed, SetList.SetListEntry.eSetListAction.Manual)
+    End Function
+
+    ''' <summary>
+    ''' Makes the text boxes in container open an editor on click instead of taking typing; with
+    ''' enabled False they are left to plain typing.
+    ''' </summary>
+    Public Sub ConfigureClickToEdit(container As Control, enabled As Boolean, Optional tip As ToolTip = Nothing, Optional hint As String = "")
+        For Each child As Control In container.Controls
+            Dim box = TryCast(child, TextBox)
+            If box IsNot Nothing Then
+                box.ReadOnly = enabled
+                box.Cursor = If(enabled, Cursors.Hand, Cursors.IBeam)
+                If tip IsNot Nothing Then tip.SetToolTip(box, If(enabled, hint, ""))
+            End If
+            ConfigureClickToEdit(child, enabled, tip, hint)
+        Next
+    End Sub
+
+    ''' <summary>
+    ''' Edits the number in box with a prompt; an empty box starts from defaultValue.
+    ''' </summary>
+    Public Sub EditNumberTextBox(box As TextBox, prompt As String, Optional title As String = "", Optional defaultValue As Decimal = 0,
+                                 Optional minimum As Decimal = 0, Optional maximum As Decimal = 100, Optional format As String = "",
+                                 Optional owner As IWin32Window = Nothing)
+        Dim current As Decimal = defaultValue
+        If box.Text.Trim <> "" Then Decimal.TryParse(box.Text, current)
+        box.Text = PromptForNumber(prompt, If(title = "", prompt, title), current, eNumberType.Integer, minimum, maximum, owner).ToString(format)
+    End Sub
+
+    ''' <summary>
+    ''' Edits the number in box within the setting's range; an empty box starts from its default.
+    ''' An answer that is not a T in range leaves the box as it was.
+    ''' </summary>
+    Public Sub EditNumberTextBox(Of T As {IComparable, IFormattable, IConvertible})(box As TextBox, setting As clsILDA.IldaSetting(Of T), Optional owner As IWin32Window = Nothing)
+        Dim inv = Globalization.CultureInfo.InvariantCulture
+        Dim current As String = If(box.Text.Trim = "", setting.DefaultValue.ToString(Nothing, inv), box.Text)
+        Dim answer As String = PromptForString(setting.Prompt, setting.Name, current, owner, True)
+        If answer Is Nothing Then Return
+        Dim value As Decimal
+        If Decimal.TryParse(answer, Globalization.NumberStyles.Float, inv, value) AndAlso value >= setting.MinValueDec AndAlso value <= setting.MaxValueDec _
+           AndAlso (setting.AllowDecimals OrElse value = Math.Truncate(value)) Then
+            box.Text = Convert.ToString(Convert.ChangeType(value, GetType(T), inv), inv)
+        Else
+            MessageBox.Show(owner, $"Enter a value from {setting.MinValueDec} to {setting.MaxValueDec}.", setting.Name)
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' Edits the text in box with a prompt; an empty box starts from defaultValue.
+    ''' </summary>
+    Public Sub EditStringTextBox(box As TextBox, prompt As String, defaultValue As String, allowEmpty As Boolean, Optional owner As IWin32Window = Nothing)
+        box.Text = If(PromptForString(prompt, box.Name, If(box.Text = "", defaultValue, box.Text), owner, Not allowEmpty), box.Text)
     End Sub
 
 End Module

@@ -271,7 +271,7 @@ Public Class frmCueDMX
         Me._onLivePreview = onLivePreview
     End Sub
 
-    Public ReadOnly Property ResultBytes As Byte() Implements IDeviceCueEditor.ResultBytes
+    Public ReadOnly Property ResultBytes As Byte()
         Get
             ' Order of precedence: no device gives an empty array. A Play result cue gives the
             ' repository's bytes. Any other result cue, such as ClearCue or DisplayILDAPoints,

@@ -19,7 +19,7 @@ Public Class clsContentManager
     ''' Every message goes through Push; only an owner that is a frmShow also gets it in its
     ''' on-screen log.
     ''' </summary>
-    Private Sub Logit(ownerForm As Form, message As String, Optional severity As ixdevio.lorvitroMessages.lorvitroMessage.eSeverity = ixdevio.lorvitroMessages.lorvitroMessage.eSeverity.Info)
+    Private Sub Logit(ownerForm As Form, message As String, Optional severity As ixdevio.lorvitroMessages.lorvitroMessage.eSeverity = ixdevio.lorvitroMessages.lorvitroMessage.eSeverity.msInfo)
         Push(message, severity)
         Dim frm = TryCast(ownerForm, frmShow)
         If frm IsNot Nothing Then frm.logit(message, severity, False)
@@ -62,7 +62,7 @@ Public Class clsContentManager
                 Logit(ownerForm, $"Local backup directory does not exist on disk.")
             End If
         Catch ex As Exception
-            Logit(ownerForm, "Error parsing local content directory: " & ex.Message, ixdevio.lorvitroMessages.lorvitroMessage.eSeverity.Warning)
+            Logit(ownerForm, "Error parsing local content directory: " & ex.Message, ixdevio.lorvitroMessages.lorvitroMessage.eSeverity.msWarn)
         End Try
 
         ' "" means no usable archive or a scan error, and callers treat it as older than any
@@ -86,7 +86,7 @@ Public Class clsContentManager
         Catch ex As Exception
             ' A failed scan reports not installed, which leads to a download or the offline
             ' prompt rather than running on unknown content.
-            Logit(ownerForm, "Error verifying local workspace directories: " & ex.Message, ixdevio.lorvitroMessages.lorvitroMessage.eSeverity.Warning)
+            Logit(ownerForm, "Error verifying local workspace directories: " & ex.Message, ixdevio.lorvitroMessages.lorvitroMessage.eSeverity.msWarn)
         End Try
 
         Return False
@@ -118,7 +118,7 @@ Public Class clsContentManager
                     End If
                 End Using
             Catch ex As Exception
-                Logit(ownerForm, $"[Offline Setup] [ERROR] Failed to open File Dialog: {ex.Message}", ixdevio.lorvitroMessages.lorvitroMessage.eSeverity.Error)
+                Logit(ownerForm, $"[Offline Setup] [ERROR] Failed to open File Dialog: {ex.Message}", ixdevio.lorvitroMessages.lorvitroMessage.eSeverity.msError)
             End Try
         End If
         Return offlineFile
@@ -163,7 +163,7 @@ Public Class clsContentManager
                 Logit(ownerForm, $"Webserver Manifest: Latest File = '{latestRemoteZipName}', Version Date = '{latestRemoteVersion}'")
             End Using
         Catch ex As Exception
-            Logit(ownerForm, $"[ERROR Connection] Failed to fetch remote manifest: {ex.Message}", ixdevio.lorvitroMessages.lorvitroMessage.eSeverity.Error)
+            Logit(ownerForm, $"[ERROR Connection] Failed to fetch remote manifest: {ex.Message}", ixdevio.lorvitroMessages.lorvitroMessage.eSeverity.msError)
 
             ' Handle manual update check failure
             If force Then
@@ -179,7 +179,7 @@ Public Class clsContentManager
                 If Not String.IsNullOrEmpty(offlineZipPath) Then
                     offlineSetupNeeded = True
                 Else
-                    Logit(ownerForm, "Critical failure: Application is offline and no content exists. Aborting.", ixdevio.lorvitroMessages.lorvitroMessage.eSeverity.Error)
+                    Logit(ownerForm, "Critical failure: Application is offline and no content exists. Aborting.", ixdevio.lorvitroMessages.lorvitroMessage.eSeverity.msError)
                     If ownerForm IsNot Nothing Then
                         ownerForm.Invoke(Sub() ownerForm.Close())
                     End If
@@ -231,7 +231,7 @@ Public Class clsContentManager
         ' A download runs when the user accepted a manual update, when no workspace exists, or
         ' when the remote version is newer.
         If updateNeeded Then
-            Logit(ownerForm, $"Triggering automatic content downloader form for file: '{latestRemoteZipName}'", ixdevio.lorvitroMessages.lorvitroMessage.eSeverity.Warning)
+            Logit(ownerForm, $"Triggering automatic content downloader form for file: '{latestRemoteZipName}'", ixdevio.lorvitroMessages.lorvitroMessage.eSeverity.msWarn)
 
             Dim frm = TryCast(ownerForm, frmShow)
 
@@ -241,7 +241,7 @@ Public Class clsContentManager
                 ' offers the offline archive; only then does a missing workspace close the
                 ' app, while an existing one keeps running.
                 If downloadFrm.ShowDialog(ownerForm) <> DialogResult.OK Then
-                    Logit(ownerForm, "Downloader form closed without returning OK.", ixdevio.lorvitroMessages.lorvitroMessage.eSeverity.Error)
+                    Logit(ownerForm, "Downloader form closed without returning OK.", ixdevio.lorvitroMessages.lorvitroMessage.eSeverity.msError)
 
                     If Not force AndAlso Not workspaceExists Then
                         offlineZipPath = PromptForOfflineSetup(ownerForm)
@@ -256,7 +256,7 @@ Public Class clsContentManager
                         Return False
                     End If
 
-                    Logit(ownerForm, "Content update failed or was canceled. Running with existing local show directories.", ixdevio.lorvitroMessages.lorvitroMessage.eSeverity.Warning)
+                    Logit(ownerForm, "Content update failed or was canceled. Running with existing local show directories.", ixdevio.lorvitroMessages.lorvitroMessage.eSeverity.msWarn)
                     Return True
                 End If
             End Using
@@ -332,7 +332,7 @@ Public Class clsContentManager
             Return True
 
         Catch ex As Exception
-            Logit(ownerForm, $"[Offline Setup] [ERROR] Installation failed: {ex.Message}", ixdevio.lorvitroMessages.lorvitroMessage.eSeverity.Error)
+            Logit(ownerForm, $"[Offline Setup] [ERROR] Installation failed: {ex.Message}", ixdevio.lorvitroMessages.lorvitroMessage.eSeverity.msError)
             MessageBox.Show(ownerForm, "Failed to install local show content: " & ex.Message, "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
             Return False
         End Try

@@ -3,7 +3,7 @@ Option Explicit On
 Imports System.ComponentModel
 Imports System.Threading
 Imports ixdevio
-Imports ixdevio.lorvitroMessages
+Imports lorvitroMessage = ixdevio.lorvitroMessages.lorvitroMessage
 Public Class frmdevice
     Private Sub Global_ThreadException_Handler(sender As Object, e As ThreadExceptionEventArgs)
         Dim ex As Exception = e.Exception
@@ -22,8 +22,8 @@ Public Class frmdevice
         Dim msg As String = $"Unhandled Exception ({context}): {ex.Message}"
         ' CRITICAL: Ensure logger is not called on a dead thread or a deadlocked state.
         If logger IsNot Nothing Then
-            logger.Logit(msg, lorvitroMessage.eSeverity.Severe, NameOf(Process_Global_Exception))
-            logger.Logit($"Global Exception Stack Trace: {ex.StackTrace}", lorvitroMessage.eSeverity.Severe, NameOf(Process_Global_Exception))
+            logger.Logit(msg, lorvitroMessage.eSeverity.msError, NameOf(Process_Global_Exception))
+            logger.Logit($"Global Exception Stack Trace: {ex.StackTrace}", lorvitroMessage.eSeverity.msError, NameOf(Process_Global_Exception))
             logger.Save_Messages()
         End If
         ' The process ends here even if logging failed or the logger was never created.
@@ -36,7 +36,7 @@ Public Class frmdevice
     Public WithEvents logger As lorvitroClient_Log
 
     Private Sub logger_init(Optional clientname As String = "",
-                       Optional diagmode As lorvitroComm.eDiagMode = lorvitroComm.eDiagMode.Debugging,
+                       Optional diagmode As lorvitroComm.eDiagMode = lorvitroComm.eDiagMode.dmVerbose,
                        Optional realtimelogging As Boolean = False)
 
         ' The handlers are registered before the logger exists. An exception thrown while
@@ -51,7 +51,7 @@ Public Class frmdevice
     Private Sub logger_Term()
         ' This is logged before Term so the message still goes through a live logger. Errors from
         ' Term are ignored so the form can still close.
-        logit("terminating logger", lorvitroMessage.eSeverity.Notification)
+        logit("terminating logger", lorvitroMessage.eSeverity.msInfo)
         Try
             If logger IsNot Nothing Then logger.Term()
         Catch ex As Exception
@@ -62,10 +62,10 @@ Public Class frmdevice
         ' These overloads do nothing before logger_init has created the logger.
         If logger IsNot Nothing Then logger.Logit(message, responsereq)
     End Sub
-    Public Sub logit(message As String, Optional severity As lorvitroMessage.eSeverity = lorvitroMessage.eSeverity.Notification, Optional responsereq As Boolean = False)
+    Public Sub logit(message As String, Optional severity As lorvitroMessage.eSeverity = lorvitroMessage.eSeverity.msInfo, Optional responsereq As Boolean = False)
         If logger IsNot Nothing Then logger.Logit(message, severity, responsereq)
     End Sub
-    Public Sub logit(stack As lorvitroMessages, Optional severity As lorvitroMessage.eSeverity = lorvitroMessage.eSeverity.Notification)
+    Public Sub logit(stack As lorvitroMessages, Optional severity As lorvitroMessage.eSeverity = lorvitroMessage.eSeverity.msInfo)
         If stack IsNot Nothing AndAlso logger IsNot Nothing Then
             logger.Logit(stack, severity)
         End If
@@ -94,7 +94,7 @@ Public Class frmdevice
         clsMusicShow.ShowHelp(clsMusicShow.eHelpSection.DeviceEditor)
     End Sub
     Private Sub Buttonsaveas_Click(sender As Object, e As EventArgs) Handles btnsaveas.Click
-        Dim result = PromptForTitle(ShowRepository.eEntryType.PhysicalDevice, Me)
+        Dim result = PromptForTitle(ShowRepository.eEntryType.Device, Me)
 
         If result.Result = DialogResult.OK Then
             ' The new title renames the device and the name box before the same show entry is
@@ -180,19 +180,19 @@ Public Class frmdevice
         ' prompts again silently, while a failed load shows a warning first.
         Do While keepPrompting
             Select Case PromptForAction("Device", "Music Show", Me)
-                Case eEditAction.Quit  ' Exit/Cancel
+                Case eEditAction.doExit  ' Exit/Cancel
                     keepPrompting = False ' Stop asking
 
                     Me.exit()
 
-                Case eEditAction.Add  ' Create NewEntity
+                Case eEditAction.doNew  ' Create NewEntity
                     If NewEntity() = True Then
                         keepPrompting = False ' Success: Stop asking
                     Else
                         ' NewEntity failed or was cancelled: Keep asking
                     End If
 
-                Case eEditAction.Load  ' Load Existing
+                Case eEditAction.doLoad  ' Load Existing
                     If LoadExisting() = True Then
                         keepPrompting = False ' Success: Stop asking
                     Else
@@ -279,13 +279,13 @@ Public Class frmdevice
         showentry = ShowRepository.Current.NewDeviceEntry()
 
         If showentry IsNot Nothing Then
-            Dim _titleResult = PromptForEntry(ShowRepository.eEntryType.PhysicalDevice, Me)
+            Dim _titleResult = PromptForEntry(ShowRepository.eEntryType.Device, Me)
             If _titleResult.Result = DialogResult.OK Then
 
                 device = showentry.GetTypedObject(Of Device)
                 ' The length entered with the title is used both as the channel count and as the
                 ' size of the DMX address block requested. A new device always starts as Dumb.
-                device.Create(_titleResult.Title, CInt(_titleResult.Length), Device.eDeviceType.Dumb, DMXRepository.Current.DMXAvailableAddress(CInt(_titleResult.Length)))
+                device.Create(_titleResult.Title, CInt(_titleResult.Length), Device.eDeviceType.dmx, DMXRepository.Current.DMXAvailableAddress(CInt(_titleResult.Length)))
 
                 ' 'na' indicates that the file is not set yet
                 tbfile.Text = "na"
@@ -352,11 +352,27 @@ Public Class frmdevice
 
     End Sub
 
+    ''' <summary>
+    ''' Fills the controls from device; the grid edits a copy of its channels until Save.
+    ''' </summary>
+    Private Sub BindControls()
+        _isInternalUpdate = True
+        tbName.Text = device.EntityName
+        tbAddress.Text = device.DeviceAddress.ToString
+        txttype.DataSource = [Enum].GetValues(GetType(Device.eDeviceType))
+        txttype.SelectedItem = device.DeviceType
+        _uiChannelList = New BindingList(Of Device.clsChannels.clsChannel)(If(device.Channels?.ChannelsArray, {}).ToList())
+        _channelsBinding = New BindingSource(_uiChannelList, Nothing)
+        dgvChannels.DataSource = _channelsBinding
+        _isInternalUpdate = False
+        UpdateAddressControlState()
+    End Sub
+
     Private Sub [exit]()
         Me.Close()
     End Sub
     Private Function IsDmxDeviceType(devType As Device.eDeviceType) As Boolean
-        Return devType = Device.eDeviceType.Dumb OrElse devType = Device.eDeviceType.Smart
+        Return devType = Device.eDeviceType.dmx OrElse devType = Device.eDeviceType.dmxsd
     End Function
 
     Private Sub UpdateAddressControlState()

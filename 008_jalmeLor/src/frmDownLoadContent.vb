@@ -21,7 +21,7 @@ Public Class frmDownLoadContent
             Me.m_DateStamp = dateStamp
             Me.m_MainForm = mainForm
 
-            If Me.m_MainForm IsNot Nothing Then Me.m_MainForm.logit("[Downloader] Constructor initialized.", ixdevio.lorvitroMessages.lorvitroMessage.eSeverity.Notice, False)
+            If Me.m_MainForm IsNot Nothing Then Me.m_MainForm.logit("[Downloader] Constructor initialized.", ixdevio.lorvitroMessages.lorvitroMessage.eSeverity.msInfo, False)
 
             Me.cts = New CancellationTokenSource()
             ApplyTheme(Me)
@@ -71,15 +71,15 @@ Public Class frmDownLoadContent
         MyBase.OnShown(e)
 
         Try
-            Me.m_MainForm.logit("[Downloader] OnShown executing on UI thread.", ixdevio.lorvitroMessages.lorvitroMessage.eSeverity.Notice, False)
+            Me.m_MainForm.logit("[Downloader] OnShown executing on UI thread.", ixdevio.lorvitroMessages.lorvitroMessage.eSeverity.msInfo, False)
 
             Dim finalExtractFolder As String = MUSICSHOW
             Dim localDestPath As String = Path.Combine(MUSICSHOWSUPPORTCONTENT, Me.m_ZipName)
 
-            Me.m_MainForm.logit($"[Downloader] Target local ZIP path resolved: '{localDestPath}'", ixdevio.lorvitroMessages.lorvitroMessage.eSeverity.Notice, False)
+            Me.m_MainForm.logit($"[Downloader] Target local ZIP path resolved: '{localDestPath}'", ixdevio.lorvitroMessages.lorvitroMessage.eSeverity.msInfo, False)
 
             If Not Directory.Exists(MUSICSHOWSUPPORTCONTENT) Then
-                Me.m_MainForm.logit($"[Downloader] Creating local backup directory: '{MUSICSHOWSUPPORTCONTENT}'", ixdevio.lorvitroMessages.lorvitroMessage.eSeverity.Notice, False)
+                Me.m_MainForm.logit($"[Downloader] Creating local backup directory: '{MUSICSHOWSUPPORTCONTENT}'", ixdevio.lorvitroMessages.lorvitroMessage.eSeverity.msInfo, False)
                 Directory.CreateDirectory(MUSICSHOWSUPPORTCONTENT)
             End If
 
@@ -89,18 +89,18 @@ Public Class frmDownLoadContent
             Dim success As Boolean = Await DownloadAndExtractAsync(url, finalExtractFolder, MUSICSHOWSUPPORTCONTENT, localDestPath, Me.cts.Token)
 
             If success Then
-                Me.m_MainForm.logit("[Downloader] Download completed successfully. Closing form.", ixdevio.lorvitroMessages.lorvitroMessage.eSeverity.Notice, False)
+                Me.m_MainForm.logit("[Downloader] Download completed successfully. Closing form.", ixdevio.lorvitroMessages.lorvitroMessage.eSeverity.msInfo, False)
                 ' The caller of ShowDialog reads this result. OK means the content is on disk.
                 Me.DialogResult = DialogResult.OK
             Else
-                Me.m_MainForm.logit("[Downloader] Download failed or was canceled. Closing form.", ixdevio.lorvitroMessages.lorvitroMessage.eSeverity.Warning, False)
+                Me.m_MainForm.logit("[Downloader] Download failed or was canceled. Closing form.", ixdevio.lorvitroMessages.lorvitroMessage.eSeverity.msWarn, False)
                 Me.DialogResult = DialogResult.Cancel
             End If
             ' Closing also runs OnFormClosing, which disposes the token source.
             Me.Close()
 
         Catch ex As Exception
-            Me.m_MainForm.logit("[Downloader] Fatal exception in OnShown: " & ex.Message, ixdevio.lorvitroMessages.lorvitroMessage.eSeverity.Critical, False)
+            Me.m_MainForm.logit("[Downloader] Fatal exception in OnShown: " & ex.Message, ixdevio.lorvitroMessages.lorvitroMessage.eSeverity.msError, False)
             WriteCrashFallback("downloader_init_crash.txt", "Constructor Exception: " & ex.ToString())
             Me.DialogResult = DialogResult.Cancel
             Me.Close()
@@ -116,17 +116,17 @@ Public Class frmDownLoadContent
             Dim targetWorkspace As String = MUSICSHOWSUPPORT.TrimEnd("\"c).ToLower()
             If Directory.Exists(extractFolder) Then
                 Dim workspaceDirectories = Directory.GetDirectories(extractFolder)
-                For Each dir In workspaceDirectories
+                For Each dir As String In workspaceDirectories
                     If dir.ToLower() <> targetWorkspace Then
                         isFreshInstall = False
                         Exit For
                     End If
                 Next
             End If
-            m_MainForm.logit($"[Downloader] Target workspace exists: {Not isFreshInstall}", ixdevio.lorvitroMessages.lorvitroMessage.eSeverity.Notice, False)
+            m_MainForm.logit($"[Downloader] Target workspace exists: {Not isFreshInstall}", ixdevio.lorvitroMessages.lorvitroMessage.eSeverity.msInfo, False)
 
-            Me.m_MainForm.logit($"[Downloader] Preparing HTTP client. Target URL: '{url}'", ixdevio.lorvitroMessages.lorvitroMessage.eSeverity.Notice, False)
-            Me.m_MainForm.logit($"[Downloader] Local download destination: '{localZipPath}'", ixdevio.lorvitroMessages.lorvitroMessage.eSeverity.Notice, False)
+            Me.m_MainForm.logit($"[Downloader] Preparing HTTP client. Target URL: '{url}'", ixdevio.lorvitroMessages.lorvitroMessage.eSeverity.msInfo, False)
+            Me.m_MainForm.logit($"[Downloader] Local download destination: '{localZipPath}'", ixdevio.lorvitroMessages.lorvitroMessage.eSeverity.msInfo, False)
             Using client As New HttpClient()
                 client.Timeout = TimeSpan.FromMinutes(10)
                 ' With ResponseHeadersRead, the body is streamed to disk chunk by chunk instead of
@@ -135,11 +135,11 @@ Public Class frmDownLoadContent
                     response.EnsureSuccessStatusCode()
 
                     Dim totalBytes As Long? = response.Content.Headers.ContentLength
-                    Me.m_MainForm.logit($"[Downloader] Connection established. File Size: {If(Not totalBytes.HasValue, "Unknown", (totalBytes.Value / (1024.0 * 1024.0)).ToString("0.0") & " MB")}", ixdevio.lorvitroMessages.lorvitroMessage.eSeverity.Notice, False)
+                    Me.m_MainForm.logit($"[Downloader] Connection established. File Size: {If(Not totalBytes.HasValue, "Unknown", (totalBytes.Value / (1024.0 * 1024.0)).ToString("0.0") & " MB")}", ixdevio.lorvitroMessages.lorvitroMessage.eSeverity.msInfo, False)
 
                     ' FileMode.Create truncates any earlier backup with the same name.
                     Using targetStream As FileStream = New FileStream(localZipPath, FileMode.Create, FileAccess.Write, FileShare.None)
-                        Using contentStream As Stream = Await response.Content.ReadAsStreamAsync(token)
+                        Using contentStream As Stream = Await response.Content.ReadAsStreamAsync()
 
                             ' A VB array bound is the upper index, so this buffer holds 8193
                             ' bytes.
@@ -172,7 +172,7 @@ Public Class frmDownLoadContent
                                                    End Sub)
 
                                     If percent >= lastReportedPercentage + 10 Then
-                                        Me.m_MainForm.logit($"[Downloader] Download progress: {percent}% ({(totalBytesRead / (1024.0 * 1024.0)):0.0} MB / {(totalBytes.Value / (1024.0 * 1024.0)):0.0} MB)", ixdevio.lorvitroMessages.lorvitroMessage.eSeverity.Notice, False)
+                                        Me.m_MainForm.logit($"[Downloader] Download progress: {percent}% ({(totalBytesRead / (1024.0 * 1024.0)):0.0} MB / {(totalBytes.Value / (1024.0 * 1024.0)):0.0} MB)", ixdevio.lorvitroMessages.lorvitroMessage.eSeverity.msInfo, False)
                                         lastReportedPercentage = percent
                                     End If
                                 End If
@@ -182,9 +182,9 @@ Public Class frmDownLoadContent
                 End Using
             End Using
 
-            Me.m_MainForm.logit("[Downloader] Download complete.", ixdevio.lorvitroMessages.lorvitroMessage.eSeverity.Notice, False)
+            Me.m_MainForm.logit("[Downloader] Download complete.", ixdevio.lorvitroMessages.lorvitroMessage.eSeverity.msInfo, False)
             If isFreshInstall Then
-                Me.m_MainForm.logit("[Downloader] Fresh installation detected. Initializing extraction thread.", ixdevio.lorvitroMessages.lorvitroMessage.eSeverity.Notice, False)
+                Me.m_MainForm.logit("[Downloader] Fresh installation detected. Initializing extraction thread.", ixdevio.lorvitroMessages.lorvitroMessage.eSeverity.msInfo, False)
                 Me.BeginInvoke(Sub()
                                    Me.lblstatus.Text = "Extracting media files. Please wait..."
                                    ' Extraction reports no progress, so the bar switches to
@@ -195,41 +195,48 @@ Public Class frmDownLoadContent
                 ' The token only stops the task from starting if cancel came first. Once
                 ' extraction is running, it finishes even if the user cancels.
                 Await Task.Run(Sub()
-                                   Me.m_MainForm.logit($"[Extractor] Starting extraction of '{Path.GetFileName(localZipPath)}' to '{extractFolder}'", ixdevio.lorvitroMessages.lorvitroMessage.eSeverity.Notice, False)
+                                   Me.m_MainForm.logit($"[Extractor] Starting extraction of '{Path.GetFileName(localZipPath)}' to '{extractFolder}'", ixdevio.lorvitroMessages.lorvitroMessage.eSeverity.msInfo, False)
 
                                    ' DELETE OLD DIRECTORIES BEFORE EXTRACTION
                                    Dim existingDirectories = Directory.GetDirectories(extractFolder)
                                    ' Every subfolder except the support workspace is deleted
                                    ' recursively before unpacking, so old show folders do not mix
                                    ' with the new content.
-                                   For Each dir In existingDirectories
+                                   For Each dir As String In existingDirectories
                                        If dir.ToLower() <> targetWorkspace Then
-                                           Me.m_MainForm.logit($"[Extractor] Deleting old directory: '{dir}'", ixdevio.lorvitroMessages.lorvitroMessage.eSeverity.Notice, False)
+                                           Me.m_MainForm.logit($"[Extractor] Deleting old directory: '{dir}'", ixdevio.lorvitroMessages.lorvitroMessage.eSeverity.msInfo, False)
                                            Directory.Delete(dir, True)
                                        End If
                                    Next
 
-                                   Me.m_MainForm.logit("[Extractor] Running decompression algorithm...", ixdevio.lorvitroMessages.lorvitroMessage.eSeverity.Notice, False)
+                                   Me.m_MainForm.logit("[Extractor] Running decompression algorithm...", ixdevio.lorvitroMessages.lorvitroMessage.eSeverity.msInfo, False)
                                    ' Overwrite is on, so files already in the extract folder are
-                                   ' replaced by those in the package.
-                                   ZipFile.ExtractToDirectory(localZipPath, extractFolder, True)
-                                   Me.m_MainForm.logit("[Extractor] Decompression complete. Show directories populated.", ixdevio.lorvitroMessages.lorvitroMessage.eSeverity.Notice, False)
+                                   ' replaced by those in the package (entry by entry: this
+                                   ' framework's ExtractToDirectory has no overwrite flag).
+                                   Using archive = ZipFile.OpenRead(localZipPath)
+                                       For Each entry In archive.Entries
+                                           Dim target As String = Path.Combine(extractFolder, entry.FullName)
+                                           Directory.CreateDirectory(Path.GetDirectoryName(target))
+                                           If entry.Name <> "" Then entry.ExtractToFile(target, True)
+                                       Next
+                                   End Using
+                                   Me.m_MainForm.logit("[Extractor] Decompression complete. Show directories populated.", ixdevio.lorvitroMessages.lorvitroMessage.eSeverity.msInfo, False)
                                End Sub, token)
             Else
-                Me.m_MainForm.logit($"[Downloader] Workspace already exists on disk. Skipping extraction. ZIP stored safely inside '{backupFolder}'", ixdevio.lorvitroMessages.lorvitroMessage.eSeverity.Notice, False)
+                Me.m_MainForm.logit($"[Downloader] Workspace already exists on disk. Skipping extraction. ZIP stored safely inside '{backupFolder}'", ixdevio.lorvitroMessages.lorvitroMessage.eSeverity.msInfo, False)
             End If
 
             Return True
 
         Catch ex As OperationCanceledException
-            Me.m_MainForm.logit("[Downloader] Task canceled by user.", ixdevio.lorvitroMessages.lorvitroMessage.eSeverity.Warning, False)
+            Me.m_MainForm.logit("[Downloader] Task canceled by user.", ixdevio.lorvitroMessages.lorvitroMessage.eSeverity.msWarn, False)
             MessageBox.Show("Download was canceled.", "Canceled", MessageBoxButtons.OK, MessageBoxIcon.Warning)
             ' The partial or unused zip is removed so no truncated backup is left behind.
             If File.Exists(localZipPath) Then File.Delete(localZipPath)
             Return False
 
         Catch ex As Exception
-            Me.m_MainForm.logit("[Downloader] [ERROR] Task failed: " & ex.Message, ixdevio.lorvitroMessages.lorvitroMessage.eSeverity.Critical, False)
+            Me.m_MainForm.logit("[Downloader] [ERROR] Task failed: " & ex.Message, ixdevio.lorvitroMessages.lorvitroMessage.eSeverity.msError, False)
             MessageBox.Show("Failed to download sample content:" & vbCrLf & ex.Message, "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
             ' The same cleanup runs on any other failure.
             If File.Exists(localZipPath) Then File.Delete(localZipPath)

@@ -3,7 +3,7 @@ Imports System.Globalization
 Imports ixdevio
 Imports ixdevio.clsILDA
 Imports ixdevio.lorvitroComm
-Imports ixdevio.lorvitroMessages
+Imports lorvitroMessage = ixdevio.lorvitroMessages.lorvitroMessage
 Imports ixdevio.lorvitroMessages.lorvitroMessage
 
 ''' <summary>
@@ -38,20 +38,20 @@ Public Class frmHeliosConfig
 
     Private _update_settings As Boolean = True
     'login - start
-    Sub helios_init(Optional clientname As String = "", Optional diagmode As lorvitroComm.eDiagMode = eDiagMode.normal)
+    Sub helios_init(Optional clientname As String = "", Optional diagmode As lorvitroComm.eDiagMode = eDiagMode.dmNormal)
 
         ' When Helios is not supported, helios stays Nothing.
         If ShowRepository.Current.SupportHelios() Then
             helios = New lorvitroClient_Helios(Me, clientname, diagmode, False)
         Else
-            logit("Helios not supported by devices, Helios client not initialized", eSeverity.warning)
+            logit("Helios not supported by devices, Helios client not initialized", eSeverity.msWarn)
         End If
     End Sub
     Private Sub helios_messages_handler(stack As lorvitroMessages) Handles helios.Messages
-        Me.logit(stack, eSeverity.debug)
+        Me.logit(stack, eSeverity.msInfo)
     End Sub
     Private Sub helios_message_response(rsmessage As lorvitroComm.rsMessage, senderName As String) Handles helios.comm_message_response
-        logit("message " & rsmessage.Message, eSeverity.debug)
+        logit("message " & rsmessage.Message, eSeverity.msInfo)
     End Sub
 
 
@@ -60,7 +60,7 @@ Public Class frmHeliosConfig
             Try
                 helios.Term()
             Catch ex As Exception
-                logit($"Error during Helios teardown: {ex.Message}", eSeverity.Error)
+                logit($"Error during Helios teardown: {ex.Message}", eSeverity.msError)
             End Try
         End If
     End Sub
@@ -88,8 +88,8 @@ Public Class frmHeliosConfig
     Private Sub Process_Global_Exception(ex As Exception, context As String)
         Dim exitMessage As String = $"Unhandled Exception ({context}): {ex.Message}"
         If logger IsNot Nothing Then
-            logger.Logit(exitMessage, eSeverity.Error, NameOf(Process_Global_Exception))
-            logger.Logit($"Global Exception Stack Trace: {ex.StackTrace}", eSeverity.Error, NameOf(Process_Global_Exception))
+            logger.Logit(exitMessage, eSeverity.msError, NameOf(Process_Global_Exception))
+            logger.Logit($"Global Exception Stack Trace: {ex.StackTrace}", eSeverity.msError, NameOf(Process_Global_Exception))
             logger.Save_Messages()
         End If
         ' Environment.Exit ends the process at once, so the messages are saved before this call.
@@ -97,7 +97,7 @@ Public Class frmHeliosConfig
     End Sub
     Public WithEvents logger As lorvitroClient_Log
 
-    Private Sub logger_init(Optional clientname As String = "", Optional diagmode As lorvitroComm.eDiagMode = eDiagMode.normal, Optional realtimelogging As Boolean = False)
+    Private Sub logger_init(Optional clientname As String = "", Optional diagmode As lorvitroComm.eDiagMode = eDiagMode.dmNormal, Optional realtimelogging As Boolean = False)
 
         ' These handlers are process-wide, so an unhandled exception anywhere ends the application
         ' through Process_Global_Exception.
@@ -107,7 +107,7 @@ Public Class frmHeliosConfig
         logger.FlushStartupEvents()
     End Sub
     Private Sub logger_Term()
-        Me.logit("terminating logger", eSeverity.debug)
+        Me.logit("terminating logger", eSeverity.msInfo)
         ' Errors while stopping the logger are dropped, so closing continues.
         Try
             If logger IsNot Nothing Then logger.Term()
@@ -119,11 +119,11 @@ Public Class frmHeliosConfig
 
         If logger IsNot Nothing Then logger.Logit(message, responsereq)
     End Sub
-    Public Sub logit(message As String, Optional severity As eSeverity = eSeverity.debug, Optional responsereq As Boolean = False)
+    Public Sub logit(message As String, Optional severity As eSeverity = eSeverity.msInfo, Optional responsereq As Boolean = False)
         If logger IsNot Nothing Then logger.Logit(message, severity, responsereq)
 
     End Sub
-    Public Sub logit(stack As lorvitroMessages, Optional severity As eSeverity = eSeverity.debug)
+    Public Sub logit(stack As lorvitroMessages, Optional severity As eSeverity = eSeverity.msInfo)
         If stack IsNot Nothing Then
             If logger IsNot Nothing Then logger.Logit(stack, severity, "logit")
 
@@ -150,15 +150,15 @@ Public Class frmHeliosConfig
     Private Sub btnnewmulti_Click(sender As Object, e As EventArgs) Handles btnnewmulti.Click
 
         Dim entry As ShowRepository.ShowEntry = ShowRepository.Current.PromptILDAMultiEntry(Nothing)
-        If entry Is Nothing Then logit("error loading ilda", eSeverity.debug) : Exit Sub
-        newentity(entry, ILDATarget.eILDAType.ILDAMultiFile)
+        If entry Is Nothing Then logit("error loading ilda", eSeverity.msInfo) : Exit Sub
+        newentity(entry, ILDATarget.eILDAType.Multi)
 
     End Sub
 
     Private Sub btnnewsingle_Click(sender As Object, e As EventArgs) Handles btnnewsingle.Click
         Dim entry As ShowRepository.ShowEntry = ShowRepository.Current.PromptILDASingleEntry(Nothing)
-        If entry Is Nothing Then logit("error loading ilda", eSeverity.debug) : Exit Sub
-        newentity(entry, ILDATarget.eILDAType.ILDASingleFile)
+        If entry Is Nothing Then logit("error loading ilda", eSeverity.msInfo) : Exit Sub
+        newentity(entry, ILDATarget.eILDAType.[Single])
 
     End Sub
     ''' <summary>
@@ -177,21 +177,21 @@ Public Class frmHeliosConfig
 
     End Sub
     Private Sub ButtonAnalyze_Click(sender As Object, e As EventArgs) Handles ButtonAnalyze.Click
-        Dim mode As AnalysisMode = AnalysisMode.none
+        Dim mode As AnalysisMode = AnalysisMode.amNone
         ' All turns on the four report modes but not Apply. Apply comes only from cbapply, and
         ' checking cbapply also ticks Recommendations.
-        If cbframesummary.Checked Or cball.Checked Then mode = mode Or AnalysisMode.FrameSummary
-        If cbfilesummary.Checked Or cball.Checked Then mode = mode Or AnalysisMode.FileSummary
-        If cbnotes.Checked Or cball.Checked Then mode = mode Or AnalysisMode.Notes
-        If cbrecommends.Checked Or cball.Checked Then mode = mode Or AnalysisMode.Recommendations
-        If cbapply.Checked Then mode = mode Or AnalysisMode.Apply
+        If cbframesummary.Checked Or cball.Checked Then mode = mode Or AnalysisMode.amFrameSummary
+        If cbfilesummary.Checked Or cball.Checked Then mode = mode Or AnalysisMode.amFileSummary
+        If cbnotes.Checked Or cball.Checked Then mode = mode Or AnalysisMode.amNotes
+        If cbrecommends.Checked Or cball.Checked Then mode = mode Or AnalysisMode.amRecommends
+        If cbapply.Checked Then mode = mode Or AnalysisMode.amApply
 
         tbrecommend.Text = "analyzing ilda...."
         ' This repaints the box before Analyze runs on the UI thread.
         tbrecommend.Refresh()
 
         ' Any type other than multi is looked up as a single-file entry.
-        If heliosfile.ILDATarget.ILDAType = ILDATarget.eILDAType.ILDAMultiFile Then
+        If heliosfile.ILDATarget.ILDAType = ILDATarget.eILDAType.Multi Then
             ilda = New clsILDA(ShowRepository.Current.GetILDAMultiEntry(heliosfile.ILDATarget.ILDAFile).FullPath)
         Else
             ilda = New clsILDA(ShowRepository.Current.GetILDASingleEntry(heliosfile.ILDATarget.ILDAFile).FullPath)
@@ -222,7 +222,7 @@ Public Class frmHeliosConfig
 
         Dim entry As ShowRepository.ShowEntry = ShowRepository.Current.PromptHeliosEntry(Me)
         If Not LoadHeliosConfig(entry) Then
-            logit("error loading config", eSeverity.debug) : Exit Sub
+            logit("error loading config", eSeverity.msInfo) : Exit Sub
         End If
 
     End Sub
@@ -286,7 +286,7 @@ Public Class frmHeliosConfig
         If _diag Then
             ' Run each diagnostic function to fill the string variables
             ilda.SaveLoadReport(loadreport)
-            ilda.Analyze(AnalysisMode.Diagnostics, heliosfile)
+            ilda.Analyze(AnalysisMode.amAll, heliosfile)
             ilda.SaveAnalysisReport(analyzereport)
             ilda.Optimize(heliosfile)
             ilda.SaveOptimizerReport(optimizereport)
@@ -310,7 +310,7 @@ Public Class frmHeliosConfig
     ''' Helios is torn down before the logger, so its teardown errors can still be logged.
     ''' </summary>
     Private Sub Form_Closing(sender As Object, e As CancelEventArgs) Handles MyBase.Closing
-        logit("closing", eSeverity.debug)
+        logit("closing", eSeverity.msInfo)
         helios_term()
         logger_Term()
     End Sub
@@ -365,12 +365,12 @@ Public Class frmHeliosConfig
             Return False
         End If
 
-        logit(heliosfile.Status, eSeverity.debug)
+        logit(heliosfile.Status, eSeverity.msInfo)
 
         Dim ildaShowEntry As ShowRepository.ShowEntry
 
         ' --- ILDA Type Correction: Determine the correct entry to get the full path ---
-        If heliosfile.ILDATarget.ILDAType = ILDATarget.eILDAType.ILDAMultiFile Then
+        If heliosfile.ILDATarget.ILDAType = ILDATarget.eILDAType.Multi Then
             ildaShowEntry = ShowRepository.Current.GetILDAMultiEntry(heliosfile.ILDATarget.ILDAFile)
         Else
             ' For single files or if type is unknown, default to the single file entry.
@@ -405,8 +405,8 @@ Public Class frmHeliosConfig
         Else
             heliosfile = New clsILDA.Helios With {.EntityName = ildaentry.EntityName,
                 .ILDATarget = New ILDATarget() With {.ILDAFile = ildaentry.EntityName, .ILDAType = ildatype}}
-            heliosentry = New ShowRepository.ShowEntry(ShowRepository.eEntryType.heliosentryfile, heliosfile)
-            logit(heliosfile.Status, eSeverity.debug)
+            heliosentry = New ShowRepository.ShowEntry(ShowRepository.eEntryType.Helios, heliosfile)
+            logit(heliosfile.Status, eSeverity.msInfo)
 
         End If
 
@@ -502,7 +502,7 @@ Public Class frmHeliosConfig
             If Math.Abs(propertyToUpdate - newDoubleValue) > 0.00001 Then
                 Dim oldValue As Double = propertyToUpdate
                 propertyToUpdate = newDoubleValue ' Update the code model
-                logit($"{propertyName} changed from {oldValue} to {newDoubleValue}", eSeverity.warning)
+                logit($"{propertyName} changed from {oldValue} to {newDoubleValue}", eSeverity.msWarn)
             End If
         End If
     End Sub
@@ -518,7 +518,7 @@ Public Class frmHeliosConfig
                 Dim oldValue As Integer = propertyToUpdate
                 propertyToUpdate = newIntValue
 
-                logit($"{propertyName} changed from {oldValue} to {newIntValue}", eSeverity.warning)
+                logit($"{propertyName} changed from {oldValue} to {newIntValue}", eSeverity.msWarn)
             End If
         End If
     End Sub

@@ -49,7 +49,7 @@ Public Class frmLicense
             Case ixdevio.clsMusicShow.Product.eLicenseType.Professional
                 lblictype.Text = "Professional Edition"
                 lblictype.ForeColor = Color.Green
-            Case ixdevio.clsMusicShow.Product.eLicenseType.Basic
+            Case ixdevio.clsMusicShow.Product.eLicenseType.Registered
                 lblictype.Text = "Registered (Basic Edition)"
                 lblictype.ForeColor = Color.Green
             Case Else

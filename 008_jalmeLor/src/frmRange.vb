@@ -198,7 +198,7 @@ Public Class frmRange
   End Sub
 
   Private Sub ButtonHelp_Click(sender As Object, e As EventArgs) Handles ButtonHelp.Click
-    clsMusicShow.ShowHelp(clsMusicShow.eHelpSection.channel_ranges)
+    clsMusicShow.ShowHelp(clsMusicShow.eHelpSection.RangeEditor)
   End Sub
   Private Sub Save()
 

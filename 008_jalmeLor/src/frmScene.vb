@@ -2,7 +2,7 @@ Imports System.ComponentModel
 Imports System.Threading
 Imports cyvoVan
 Imports ixdevio
-Imports ixdevio.lorvitroMessages
+Imports lorvitroMessage = ixdevio.lorvitroMessages.lorvitroMessage
 
 Public Class frmScene
 
@@ -46,8 +46,8 @@ Public Class frmScene
         ' Log the exception using the central logger
         Dim messageString = $"Unhandled Exception ({context}): {ex.Message}"
         If logger IsNot Nothing Then
-            logger.Logit(messageString, lorvitroMessage.eSeverity.Error)
-            logger.Logit($"Global Exception Stack Trace: {ex.StackTrace}", lorvitroMessage.eSeverity.Error)
+            logger.Logit(messageString, lorvitroMessage.eSeverity.msError)
+            logger.Logit($"Global Exception Stack Trace: {ex.StackTrace}", lorvitroMessage.eSeverity.msError)
 
             ' Attempt to save all pending messages immediately
             logger.Save_Messages()
@@ -61,7 +61,7 @@ Public Class frmScene
 #Region "logging support"
     Public WithEvents logger As lorvitroClient_Log
     Private Sub logger_init(Optional clientname As String = "",
-                       Optional diagmode As lorvitroComm.eDiagMode = lorvitroComm.eDiagMode.Error,
+                       Optional diagmode As lorvitroComm.eDiagMode = lorvitroComm.eDiagMode.dmNormal,
                        Optional realtimelogging As Boolean = False)
         ' These handlers are registered every time logger_init runs, once per form load. The
         ' UI-thread handler receives exceptions from the message loop; the AppDomain handler
@@ -97,13 +97,13 @@ Public Class frmScene
         End If
     End Sub
 
-    Public Sub logit(message As String, Optional severity As lorvitroMessage.eSeverity = lorvitroMessage.eSeverity.Information, Optional responsereq As Boolean = False)
+    Public Sub logit(message As String, Optional severity As lorvitroMessage.eSeverity = lorvitroMessage.eSeverity.msInfo, Optional responsereq As Boolean = False)
         If logger IsNot Nothing Then
             logger.Logit(message, severity, responsereq)
         End If
     End Sub
 
-    Public Sub logit(stack As lorvitroMessages, Optional severity As lorvitroMessage.eSeverity = lorvitroMessage.eSeverity.Information)
+    Public Sub logit(stack As lorvitroMessages, Optional severity As lorvitroMessage.eSeverity = lorvitroMessage.eSeverity.msInfo)
         If stack Is Nothing Then Exit Sub
         If logger IsNot Nothing Then logger.Logit(stack, severity)
     End Sub
@@ -268,14 +268,14 @@ Public Class frmScene
                     .DataPropertyName = "ElapsedDisplay"
                     .HeaderText = ""
                     .Visible = False
-                Case ShowRepository.eEntryType.helios, ShowRepository.eEntryType.dmx, ShowRepository.eEntryType.switch, ShowRepository.eEntryType.showconfig, ShowRepository.eEntryType.avconfig
+                Case ShowRepository.eEntryType.HeliosConfig, ShowRepository.eEntryType.DMXConfig, ShowRepository.eEntryType.SwitchConfig, ShowRepository.eEntryType.showconfig, ShowRepository.eEntryType.avconfig
                     .DataPropertyName = "Elapsed"
                     .DefaultCellStyle.Format = "0"
                     .HeaderText = "#"
                     .Visible = True
-                Case ShowRepository.eEntryType.dmxfixtures
+                Case ShowRepository.eEntryType.DMXCue
                     'end case
-                Case ShowRepository.eEntryType.heliosindividuals
+                Case ShowRepository.eEntryType.Helios
                     'end case
             End Select
         End With
@@ -501,9 +501,9 @@ Public Class frmScene
                 Select Case entrytype
                     Case ShowRepository.eEntryType.song
                         Build_cmselapsedcell_Song()
-                    Case ShowRepository.eEntryType.scene, ShowRepository.eEntryType.dmxfixtures, ShowRepository.eEntryType.heliosindividuals
+                    Case ShowRepository.eEntryType.scene, ShowRepository.eEntryType.DMXCue, ShowRepository.eEntryType.Helios
                         ' No context menu for these entry types
-                    Case ShowRepository.eEntryType.avconfig, ShowRepository.eEntryType.dmx, ShowRepository.eEntryType.helios, ShowRepository.eEntryType.scenelist, ShowRepository.eEntryType.showconfig, ShowRepository.eEntryType.switch
+                    Case ShowRepository.eEntryType.avconfig, ShowRepository.eEntryType.DMXConfig, ShowRepository.eEntryType.HeliosConfig, ShowRepository.eEntryType.scenelist, ShowRepository.eEntryType.showconfig, ShowRepository.eEntryType.SwitchConfig
                         Build_elapsedcell_SongList()
                 End Select
             End If
@@ -595,20 +595,20 @@ Public Class frmScene
         Select Case aDevice.DeviceType
             Case Device.eDeviceType.Helios
                 diag = New frmCue(devicecue, aDevice)
-            Case Device.eDeviceType.Command
+            Case Device.eDeviceType.chord
                 diag = New frmCue(devicecue, aDevice)
-            Case Device.eDeviceType.Audio_playlist, Device.eDeviceType.Audio_File, Device.eDeviceType.Audio_Volume, Device.eDeviceType.play_midi_file
+            Case Device.eDeviceType.audio, Device.eDeviceType.still, Device.eDeviceType.wmp, Device.eDeviceType.slide
                 diag = New frmCue(devicecue, aDevice)
-            Case Device.eDeviceType.Spectracube, Device.eDeviceType.Moving_Head
+            Case Device.eDeviceType.dmx, Device.eDeviceType.dmxsd, Device.eDeviceType.opendmx
                 diag = New frmCueDMX(devicecue, aDevice, False, Nothing)
-            Case Device.eDeviceType.Helios_Command
+            Case Device.eDeviceType.helios
                 diag = New frmCue(devicecue, aDevice)
-            Case Device.eDeviceType.Moving_Single
+            Case Device.eDeviceType.camera
                 diag = New frmCue(devicecue, aDevice)
-            Case Device.eDeviceType.Primary_Relays, Device.eDeviceType.Extended_Relays
+            Case Device.eDeviceType.usbrelay4, Device.eDeviceType.usbrelay8
                 diag = New frmCue(devicecue, aDevice)
             Case Else
-                logit($"Device type {aDevice.DeviceType.ToString()} not supported yet", lorvitroMessage.eSeverity.Warning)
+                logit($"Device type {aDevice.DeviceType.ToString()} not supported yet", lorvitroMessage.eSeverity.msWarn)
                 Exit Sub
         End Select
 
@@ -643,7 +643,7 @@ Public Class frmScene
                 isDirty = True
                 BindControls() 'rebinds the DGV and updates the cell with new information
             Else
-                logit("Edit cancelled, no changes made", lorvitroMessage.eSeverity.Warning)
+                logit("Edit cancelled, no changes made", lorvitroMessage.eSeverity.msWarn)
             End If
         End Using
     End Sub
@@ -771,7 +771,7 @@ Public Class frmScene
     ''' </summary>
     Private Sub form_Load(sender As Object, e As EventArgs) Handles MyBase.Load
         ' entrytype must already have been set by SetupEditor, since it names the logger client.
-        logger_init($"editor {entrytype.ToString()}", lorvitroComm.eDiagMode.Warning, False)
+        logger_init($"editor {entrytype.ToString()}", lorvitroComm.eDiagMode.dmNormal, False)
         logger.SetVerboseButtonState(Buttonv, False)
         btnSave.Enabled = False
         tbTitle.Text = "n/a"
@@ -800,14 +800,14 @@ Public Class frmScene
         Dim loopcheck As Boolean = True
         While loopcheck
             Select Case PromptForAction(entrytype.ToString, "Music Show", Me)
-                Case eEditAction.Cancel
+                Case eEditAction.doExit
                     loopcheck = False
                     [exit]()
-                Case eEditAction.[new]
+                Case eEditAction.doNew
                     If NewEntity() Then
                         loopcheck = False
                     End If
-                Case eEditAction.loadexisting
+                Case eEditAction.doLoad
                     If LoadExisting() Then
                         loopcheck = False
                     Else
@@ -872,7 +872,7 @@ Public Class frmScene
                     showentry = ShowRepository.Current.PromptSceneEntry(Nothing)
                     If showentry IsNot Nothing Then newobj = New SceneWrapper(showentry, Nothing)
 
-                Case ShowRepository.eEntryType.dmx
+                Case ShowRepository.eEntryType.DMXConfig
                     showentry = ShowRepository.Current.PromptDMXConfigEntry(Nothing)
                     If showentry IsNot Nothing Then
                         ' DMX configs are also loaded into DMXRepository; form_Closing stores that
@@ -881,13 +881,13 @@ Public Class frmScene
                         newobj = New ConfigWrapper(Of DMXConfig)(showentry, Nothing)
                     End If
 
-                Case ShowRepository.eEntryType.helios
+                Case ShowRepository.eEntryType.HeliosConfig
                     showentry = ShowRepository.Current.PromptHeliosConfigEntry(Nothing)
                     If showentry IsNot Nothing Then
                         newobj = New ConfigWrapper(Of HeliosConfig)(showentry, Nothing)
                     End If
 
-                Case ShowRepository.eEntryType.switch
+                Case ShowRepository.eEntryType.SwitchConfig
                     showentry = ShowRepository.Current.PromptSwitchConfigEntry(Nothing)
                     If showentry IsNot Nothing Then
                         newobj = New ConfigWrapper(Of SwitchConfig)(showentry, Nothing)
@@ -909,7 +909,7 @@ Public Class frmScene
 
         Catch ex As Exception
 
-            logit($"Error during XML Load:  {ex.Message}", lorvitroMessage.eSeverity.Error)
+            logit($"Error during XML Load:  {ex.Message}", lorvitroMessage.eSeverity.msError)
 
         Finally
             ShowLoading(False)
@@ -941,11 +941,11 @@ Public Class frmScene
                 editorsource = New SceneListWrapper(ShowRepository.Current.NewSceneListEntry(), resultPromptEntry)
             Case ShowRepository.eEntryType.scene
                 editorsource = New SceneWrapper(ShowRepository.Current.NewSceneEntry(), resultPromptEntry)
-            Case ShowRepository.eEntryType.dmx
+            Case ShowRepository.eEntryType.DMXConfig
                 editorsource = New ConfigWrapper(Of DMXConfig)(ShowRepository.Current.NewDMXConfigEntry(), resultPromptEntry)
-            Case ShowRepository.eEntryType.helios
+            Case ShowRepository.eEntryType.HeliosConfig
                 editorsource = New ConfigWrapper(Of HeliosConfig)(ShowRepository.Current.NewHeliosConfigEntry(), resultPromptEntry)
-            Case ShowRepository.eEntryType.switch
+            Case ShowRepository.eEntryType.SwitchConfig
                 editorsource = New ConfigWrapper(Of SwitchConfig)(ShowRepository.Current.NewSwitchConfigEntry(), resultPromptEntry)
             Case ShowRepository.eEntryType.showconfig
                 editorsource = New ConfigWrapper(Of ShowConfig)(ShowRepository.Current.NewShowConfigEntry(), resultPromptEntry)
@@ -1144,7 +1144,7 @@ Public Class frmScene
 #Region "Menu Bar"
 
     Private Sub btnHelp_Click(sender As Object, e As EventArgs) Handles btnHelp.Click
-        clsMusicShow.ShowHelp(clsMusicShow.eHelpSection.EditorScene)
+        clsMusicShow.ShowHelp(clsMusicShow.eHelpSection.SceneEditor)
     End Sub
 
     Private Sub btnSaveAs_Click(sender As Object, e As EventArgs) Handles btnSaveAs.Click
@@ -1191,26 +1191,26 @@ Public Class frmScene
                 Me.Text = "SceneList Editor"
             Case ShowRepository.eEntryType.scene
                 Me.Text = "Scene Editor"
-            Case ShowRepository.eEntryType.dmx
+            Case ShowRepository.eEntryType.DMXConfig
                 Me.Text = "DMX Config Editor"
-            Case ShowRepository.eEntryType.helios
+            Case ShowRepository.eEntryType.HeliosConfig
                 Me.Text = "Helios Config Editor"
-            Case ShowRepository.eEntryType.switch
+            Case ShowRepository.eEntryType.SwitchConfig
                 Me.Text = "Switch Config Editor"
             Case ShowRepository.eEntryType.showconfig
                 Me.Text = "Show Config Editor"
             Case ShowRepository.eEntryType.avconfig
                 Me.Text = "AV Config Editor"
-            Case ShowRepository.eEntryType.dmxfixtures
+            Case ShowRepository.eEntryType.DMXCue
                 'end case
-            Case ShowRepository.eEntryType.heliosindividuals
+            Case ShowRepository.eEntryType.Helios
                 'end case
         End Select
     End Sub
 
     Private Function IsConfigEditType() As Boolean
         Select Case entrytype
-            Case ShowRepository.eEntryType.dmx, ShowRepository.eEntryType.helios, ShowRepository.eEntryType.switch, ShowRepository.eEntryType.showconfig, ShowRepository.eEntryType.avconfig
+            Case ShowRepository.eEntryType.DMXConfig, ShowRepository.eEntryType.HeliosConfig, ShowRepository.eEntryType.SwitchConfig, ShowRepository.eEntryType.showconfig, ShowRepository.eEntryType.avconfig
                 Return True
             Case Else
                 Return False
@@ -1301,13 +1301,13 @@ Public Class frmScene
         Dim devicetypes As List(Of Device.eDeviceType) = Nothing
         Select Case entrytype
             Case ShowRepository.eEntryType.avconfig
-                devicetypes = New List(Of Device.eDeviceType)({Device.eDeviceType.Helios_Command, Device.eDeviceType.Audio_playlist, Device.eDeviceType.Audio_File, Device.eDeviceType.Audio_Volume, Device.eDeviceType.play_midi_file})
-            Case ShowRepository.eEntryType.dmx
-                devicetypes = New List(Of Device.eDeviceType)({Device.eDeviceType.Spectracube, Device.eDeviceType.Moving_Head})
-            Case ShowRepository.eEntryType.helios
-                devicetypes = New List(Of Device.eDeviceType)({Device.eDeviceType.Moving_Single, Device.eDeviceType.Spectracube})
-            Case ShowRepository.eEntryType.switch
-                devicetypes = New List(Of Device.eDeviceType)({Device.eDeviceType.Primary_Relays, Device.eDeviceType.Extended_Relays})
+                devicetypes = New List(Of Device.eDeviceType)({Device.eDeviceType.audio, Device.eDeviceType.still, Device.eDeviceType.wmp, Device.eDeviceType.slide, Device.eDeviceType.camera})
+            Case ShowRepository.eEntryType.DMXConfig
+                devicetypes = New List(Of Device.eDeviceType)({Device.eDeviceType.dmx, Device.eDeviceType.dmxsd})
+            Case ShowRepository.eEntryType.HeliosConfig
+                devicetypes = New List(Of Device.eDeviceType)({Device.eDeviceType.helios})
+            Case ShowRepository.eEntryType.SwitchConfig
+                devicetypes = New List(Of Device.eDeviceType)({Device.eDeviceType.usbrelay4, Device.eDeviceType.usbrelay8})
         End Select
 
 

@@ -46,8 +46,8 @@ Public Class frmSetList
         ' The handlers are registered before the logger is created in logger_init, so logger can
         ' still be Nothing here.
         If logger IsNot Nothing Then
-            logger.Logit(logMessage, lorvitroMessages.lorvitroMessage.eSeverity.SevERR, "Process_Global_Exception")
-            logger.Logit($"Global Exception Stack Trace: {ex.StackTrace}", lorvitroMessages.lorvitroMessage.eSeverity.SevERR, "Process_Global_Exception")
+            logger.Logit(logMessage, lorvitroMessages.lorvitroMessage.eSeverity.msError, "Process_Global_Exception")
+            logger.Logit($"Global Exception Stack Trace: {ex.StackTrace}", lorvitroMessages.lorvitroMessage.eSeverity.msError, "Process_Global_Exception")
             logger.Save_Messages()
         End If
 
@@ -65,7 +65,7 @@ Public Class frmSetList
     ''' removed.
     ''' </summary>
     Private Sub logger_init(Optional clientname As String = "",
-                            Optional diagmode As lorvitroComm.eDiagMode = lorvitroComm.eDiagMode.msgBoth,
+                            Optional diagmode As lorvitroComm.eDiagMode = lorvitroComm.eDiagMode.dmNormal,
                             Optional realtimelogging As Boolean = False)
         ' Register the handler to catch exceptions on the UI thread
         AddHandler Application.ThreadException, AddressOf Global_ThreadException_Handler
@@ -80,7 +80,7 @@ Public Class frmSetList
     ''' never blocked.
     ''' </summary>
     Private Sub logger_Term()
-        logit("terminating logger", lorvitroMessages.lorvitroMessage.eSeverity.SevINFO)
+        logit("terminating logger", lorvitroMessages.lorvitroMessage.eSeverity.msInfo)
 
         ' Catch and handle any further errors
         Try
@@ -100,13 +100,13 @@ Public Class frmSetList
         logger.Logit(message, responsereq)
     End Sub
     Public Sub logit(message As String,
-                     Optional severity As lorvitroMessages.lorvitroMessage.eSeverity = lorvitroMessages.lorvitroMessage.eSeverity.SevINFO,
+                     Optional severity As lorvitroMessages.lorvitroMessage.eSeverity = lorvitroMessages.lorvitroMessage.eSeverity.msInfo,
                      Optional responsereq As Boolean = False)
         If logger Is Nothing Then Exit Sub
         logger.Logit(message, severity, responsereq)
     End Sub
     Public Sub logit(stack As lorvitroMessages,
-                     Optional severity As lorvitroMessages.lorvitroMessage.eSeverity = lorvitroMessages.lorvitroMessage.eSeverity.SevINFO)
+                     Optional severity As lorvitroMessages.lorvitroMessage.eSeverity = lorvitroMessages.lorvitroMessage.eSeverity.msInfo)
         If stack Is Nothing Then Exit Sub
         If logger Is Nothing Then Exit Sub
         logger.Logit(stack, severity, "logit")
@@ -307,7 +307,7 @@ Public Class frmSetList
     End Sub
 
     Private Sub Buttonhelp_Click(sender As Object, e As EventArgs) Handles Buttonhelp.Click
-        clsMusicShow.ShowHelp(clsMusicShow.eHelpSection.SetListEdit)
+        clsMusicShow.ShowHelp(clsMusicShow.eHelpSection.SetListEditor)
     End Sub
 
     Private Sub Buttons_Click(sender As Object, e As EventArgs) Handles Buttons.Click
@@ -676,11 +676,11 @@ Public Class frmSetList
         ' The entries are written in grid order, replacing whatever the set list held before.
         _setlist.EntriesArray = _uiSetList.ToArray()
         If ShowRepository.Current.Commit(showentry) Then
-            logit("SetList saved: " & _setlist.EntityName, lorvitroMessages.lorvitroMessage.eSeverity.SevINFO)
+            logit("SetList saved: " & _setlist.EntityName, lorvitroMessages.lorvitroMessage.eSeverity.msInfo)
             MessageBox.Show("Saved Successfully")
             btnSave.Enabled = True
         Else
-            logit("Failed to save SetList: " & _setlist.EntityName, lorvitroMessages.lorvitroMessage.eSeverity.SevERR)
+            logit("Failed to save SetList: " & _setlist.EntityName, lorvitroMessages.lorvitroMessage.eSeverity.msError)
             MessageBox.Show("Not saved")
             Return False
         End If

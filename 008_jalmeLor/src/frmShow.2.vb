@@ -1,6 +1,7 @@
 Option Explicit On
 Imports ixdevio
 Imports ixdevio.lorvitroComm
+Imports lorvitroMessages = ixdevio.lorvitroMessages
 Imports lorvitroUC
 Imports Velopack
 
@@ -20,12 +21,12 @@ Partial Public Class frmShow
     ''' the client afterwards, and its answer is not collected into this stack.
     ''' </summary>
     Public Sub av_Status()
-        Dim theStack As New lorvitroMessages(Name, lorvitroMessages.lorvitroMessage.eMessageType.Stack)
+        Dim theStack As New lorvitroMessages(Name, lorvitroMessages.lorvitroMessage.eMessageType.Status)
         theStack.StoreBox("AV Client Status", NameOf(av_Status))
         av_AppendStatus(theStack)
         av_Request_Command_Status()
 
-        logit(theStack, lorvitroMessages.lorvitroMessage.eSeverity.Info)
+        logit(theStack, lorvitroMessages.lorvitroMessage.eSeverity.msInfo)
 
     End Sub
 
@@ -43,12 +44,12 @@ Partial Public Class frmShow
     ''' such even when devices would support AV. Both failure paths leave av as Nothing, which turns
     ''' every av_* wrapper into a no-op.
     ''' </summary>
-    Private Sub av_init(Optional clientname As String = "", Optional diagmode As eDiagMode = eDiagMode.nm)
+    Private Sub av_init(Optional clientname As String = "", Optional diagmode As eDiagMode = eDiagMode.dmNormal)
 
         'client can be initiated even if it is still terminating
-        If clsMusicShow.Product.Current.FeatureSupported(clsMusicShow.Product.eFeature.componentav) = False Then
+        If clsMusicShow.Product.Current.FeatureSupported(clsMusicShow.Product.eFeature.av) = False Then
             av = Nothing
-            logit("AV feature not licensed", lorvitroMessages.lorvitroMessage.eSeverity.Info, False)
+            logit("AV feature not licensed", lorvitroMessages.lorvitroMessage.eSeverity.msInfo, False)
             InitializeMessage("av (not licensed)", 5, True)
             Return
         End If
@@ -61,7 +62,7 @@ Partial Public Class frmShow
             InitializeMessage("av initialized", 5, True)
         Else
             av = Nothing
-            logit("AV not supported by devices, AV client not initialized", lorvitroMessages.lorvitroMessage.eSeverity.Warning, False)
+            logit("AV not supported by devices, AV client not initialized", lorvitroMessages.lorvitroMessage.eSeverity.msWarn, False)
             InitializeMessage("av (no devices)", 5, True)
         End If
 
@@ -70,7 +71,7 @@ Partial Public Class frmShow
         Service_rsMedia(media)
     End Sub
     Private Sub av_messages_handler(stack As lorvitroMessages) Handles av.Messages
-        logit(stack, lorvitroMessages.lorvitroMessage.eSeverity.Info)
+        logit(stack, lorvitroMessages.lorvitroMessage.eSeverity.msInfo)
     End Sub
     Private Sub av_Term()
         If av Is Nothing Then
@@ -78,13 +79,13 @@ Partial Public Class frmShow
             Return
         End If
 
-        logit("terminating av", lorvitroMessages.lorvitroMessage.eSeverity.Info, False)
+        logit("terminating av", lorvitroMessages.lorvitroMessage.eSeverity.msInfo, False)
         ' Teardown errors are logged and not rethrown, so an AV failure does not escape to the
         ' caller's shutdown sequence.
         Try
             av.Term()
         Catch ex As Exception
-            logit($"Error during AV teardown: {ex.Message}", lorvitroMessages.lorvitroMessage.eSeverity.Error, False)
+            logit($"Error during AV teardown: {ex.Message}", lorvitroMessages.lorvitroMessage.eSeverity.msError, False)
         Finally
             ' Clearing the field in Finally guarantees that a failed Term still leaves AV
             ' inactive, and that a second av_Term returns early instead of calling Term again.
@@ -186,12 +187,12 @@ Partial Public Class frmShow
     Public WithEvents chord As lorvitroClient_Chord
 
     Public Sub chord_Status()
-        Dim theStack As New lorvitroMessages(Name, lorvitroMessages.lorvitroMessage.eMessageType.Stack)
+        Dim theStack As New lorvitroMessages(Name, lorvitroMessages.lorvitroMessage.eMessageType.Status)
         theStack.StoreBox("Chord Client Status", NameOf(chord_Status))
         chord_AppendStatus(theStack)
         chord_Request_Command_Status()
 
-        logit(theStack, lorvitroMessages.lorvitroMessage.eSeverity.Info)
+        logit(theStack, lorvitroMessages.lorvitroMessage.eSeverity.msInfo)
 
     End Sub
 
@@ -207,10 +208,10 @@ Partial Public Class frmShow
         End If
         If song.Scenes.ContainsChord = True Then
             infoText &= " chord(y)"
-            chord.Request_Chord(lorvitroComm_Chord.eChordAction.LoadScores, song, False)
+            chord.Request_Chord(lorvitroComm_Chord.eChordAction.a_Load, song, False)
         Else
             infoText &= " chord(n)"
-            chord.Request_Chord(lorvitroComm_Chord.eChordAction.StopPlayAllTracks, False) 'make sure that chord is NOT playing
+            chord.Request_Chord(lorvitroComm_Chord.eChordAction.a_Stop, False) 'make sure that chord is NOT playing
         End If
 
     End Sub
@@ -227,9 +228,9 @@ Partial Public Class frmShow
             Return
         End If
         If song.Scenes.ContainsChord = True Then
-            chord.Request_Chord(lorvitroComm_Chord.eChordAction.PlayMidi, song, False)
+            chord.Request_Chord(lorvitroComm_Chord.eChordAction.a_Play, song, False)
         Else
-            chord.Request_Chord(lorvitroComm_Chord.eChordAction.StopPlayAllTracks, False) 'make sure that chord is NOT playing
+            chord.Request_Chord(lorvitroComm_Chord.eChordAction.a_Stop, False) 'make sure that chord is NOT playing
         End If
 
 
@@ -239,32 +240,32 @@ Partial Public Class frmShow
             Return
         End If
 
-        chord.Request_Chord(lorvitroComm_Chord.eChordAction.StopSong, False)
+        chord.Request_Chord(lorvitroComm_Chord.eChordAction.a_Stop, False)
 
     End Sub
     ''' <summary>
     ''' Unlike AV, chord depends only on the licence and not on device support.
     ''' </summary>
-    Private Sub chord_init(Optional clientname As String = "", Optional diagmode As eDiagMode = eDiagMode.nm)
+    Private Sub chord_init(Optional clientname As String = "", Optional diagmode As eDiagMode = eDiagMode.dmNormal)
 
         'client can be initiated even if it is still terminating
         'create chord client
-        If clsMusicShow.Product.Current.FeatureSupported(clsMusicShow.Product.eFeature.componentchord) = True Then
+        If clsMusicShow.Product.Current.FeatureSupported(clsMusicShow.Product.eFeature.chord) = True Then
             chord = New lorvitroClient_Chord(Me, clientname, diagmode, False)
             servers("chord") = chord
             InitializeMessage("chord initialized", 2, True)
         Else
             chord = Nothing
-            logit("Chord feature not licensed", lorvitroMessages.lorvitroMessage.eSeverity.Info, False)
+            logit("Chord feature not licensed", lorvitroMessages.lorvitroMessage.eSeverity.msInfo, False)
             InitializeMessage("chord (not licensed)", 2, True)
         End If
 
     End Sub
     Private Sub chord_messages_handler(stack As lorvitroMessages) Handles chord.Messages
-        logit(stack, lorvitroMessages.lorvitroMessage.eSeverity.Info)
+        logit(stack, lorvitroMessages.lorvitroMessage.eSeverity.msInfo)
     End Sub
     Private Sub chord_message_response(message As rsMessage, senderName As String) Handles chord.comm_message_response
-        logit("chord message: " & message.Message, lorvitroMessages.lorvitroMessage.eSeverity.Info, False)
+        logit("chord message: " & message.Message, lorvitroMessages.lorvitroMessage.eSeverity.msInfo, False)
 
     End Sub
     ''' <summary>
@@ -276,11 +277,11 @@ Partial Public Class frmShow
             Return
         End If
 
-        logit("terminating chord", lorvitroMessages.lorvitroMessage.eSeverity.Info, False)
+        logit("terminating chord", lorvitroMessages.lorvitroMessage.eSeverity.msInfo, False)
         Try
             chord.Term()
         Catch ex As Exception
-            logit($"Error during Chord teardown: {ex.Message}", lorvitroMessages.lorvitroMessage.eSeverity.Error, False)
+            logit($"Error during Chord teardown: {ex.Message}", lorvitroMessages.lorvitroMessage.eSeverity.msError, False)
         Finally
             chord = Nothing
         End Try
@@ -364,26 +365,26 @@ Partial Public Class frmShow
     ''' Countdown depends only on the licence. When it is unlicensed, every countdown_* wrapper is a
     ''' no-op.
     ''' </summary>
-    Private Sub countdown_init(Optional clientname As String = "", Optional diagmode As eDiagMode = eDiagMode.nm)
+    Private Sub countdown_init(Optional clientname As String = "", Optional diagmode As eDiagMode = eDiagMode.dmNormal)
 
         'client can be initiated even if it is still terminating
         'create countdown client
-        If clsMusicShow.Product.Current.FeatureSupported(clsMusicShow.Product.eFeature.componentcountdown) = True Then
+        If clsMusicShow.Product.Current.FeatureSupported(clsMusicShow.Product.eFeature.countdown) = True Then
             countdown = New lorvitroClient_CountDown(Me, clientname, diagmode, False)
             servers("countdown") = countdown
             InitializeMessage("countdown initialized", 2, True)
         Else
             countdown = Nothing
-            logit("Countdown feature not licensed", lorvitroMessages.lorvitroMessage.eSeverity.Info, False)
+            logit("Countdown feature not licensed", lorvitroMessages.lorvitroMessage.eSeverity.msInfo, False)
             InitializeMessage("countdown (not licensed)", 2, True)
         End If
 
     End Sub
     Private Sub countdown_messages_handler(stack As lorvitroMessages) Handles countdown.Messages
-        logit(stack, lorvitroMessages.lorvitroMessage.eSeverity.Info)
+        logit(stack, lorvitroMessages.lorvitroMessage.eSeverity.msInfo)
     End Sub
     Private Sub countdown_message_response(message As rsMessage, senderName As String) Handles countdown.comm_message_response
-        logit("countdown message: " & message.Message, lorvitroMessages.lorvitroMessage.eSeverity.Info, False)
+        logit("countdown message: " & message.Message, lorvitroMessages.lorvitroMessage.eSeverity.msInfo, False)
     End Sub
 
     ''' <summary>
@@ -395,11 +396,11 @@ Partial Public Class frmShow
             Return
         End If
 
-        logit("terminating countdown", lorvitroMessages.lorvitroMessage.eSeverity.Info, False)
+        logit("terminating countdown", lorvitroMessages.lorvitroMessage.eSeverity.msInfo, False)
         Try
             countdown.Term()
         Catch ex As Exception
-            logit($"Error during Countdown teardown: {ex.Message}", lorvitroMessages.lorvitroMessage.eSeverity.Error, False)
+            logit($"Error during Countdown teardown: {ex.Message}", lorvitroMessages.lorvitroMessage.eSeverity.msError, False)
         Finally
             countdown = Nothing
         End Try
@@ -435,12 +436,12 @@ Partial Public Class frmShow
 
     End Sub
     Public Sub countdown_Status()
-        Dim theStack As New lorvitroMessages(Name, lorvitroMessages.lorvitroMessage.eMessageType.Stack)
+        Dim theStack As New lorvitroMessages(Name, lorvitroMessages.lorvitroMessage.eMessageType.Status)
         theStack.StoreBox("CountDown Client Status", NameOf(countdown_Status))
         countdown_AppendStatus(theStack)
         countdown_Request_Command_Status()
 
-        logit(theStack, lorvitroMessages.lorvitroMessage.eSeverity.Info)
+        logit(theStack, lorvitroMessages.lorvitroMessage.eSeverity.msInfo)
 
     End Sub
     Public Sub countdown_Request_Command_Status()

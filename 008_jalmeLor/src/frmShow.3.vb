@@ -17,12 +17,12 @@ Partial Public Class frmShow
 
 #Region "DMX Client"
 
-    Public Sub dmx_init(Optional clientname As String = "", Optional diagmode As lorvitroComm.eDiagMode = lorvitroComm.eDiagMode.normal)
+    Public Sub dmx_init(Optional clientname As String = "", Optional diagmode As lorvitroComm.eDiagMode = lorvitroComm.eDiagMode.dmNormal)
         ' The licence is checked before device support. Every exit path leaves dmx set either to a
         ' new client or to Nothing, never to a stale one.
         If Not clsMusicShow.Product.Current.FeatureSupported(clsMusicShow.Product.eFeature.DMX) Then
             dmx = Nothing
-            logit("DMX feature not licensed", lorvitroMessages.lorvitroMessage.eSeverity.debug, False)
+            logit("DMX feature not licensed", lorvitroMessages.lorvitroMessage.eSeverity.msInfo, False)
             InitializeMessage("dmx (not licensed)", 15, True)
             Return
         End If
@@ -35,16 +35,16 @@ Partial Public Class frmShow
             Return
         End If
         dmx = Nothing
-        logit("DMX not supported by devices, DMX client not initialized", lorvitroMessages.lorvitroMessage.eSeverity.info, False)
+        logit("DMX not supported by devices, DMX client not initialized", lorvitroMessages.lorvitroMessage.eSeverity.msInfo, False)
         InitializeMessage("dmx (no devices)", 15, True)
     End Sub
 
     Private Sub dmx_messages_handler(stack As lorvitroMessages) Handles dmx.Messages
-        logit(stack, lorvitroMessages.lorvitroMessage.eSeverity.debug)
+        logit(stack, lorvitroMessages.lorvitroMessage.eSeverity.msInfo)
     End Sub
 
     Private Sub dmx_message_response(rsmessage As lorvitroComm.rsMessage, senderName As String) Handles dmx.comm_message_response
-        logit("message " & rsmessage.Message, lorvitroMessages.lorvitroMessage.eSeverity.debug, False)
+        logit("message " & rsmessage.Message, lorvitroMessages.lorvitroMessage.eSeverity.msInfo, False)
     End Sub
 
     Private Sub dmx_term()
@@ -54,7 +54,7 @@ Partial Public Class frmShow
                 ' becomes False and the wrappers below stop calling into the client.
                 dmx.Term()
             Catch ex As Exception
-                logit(String.Format("Error during DMX teardown: {0}", ex.Message), lorvitroMessages.lorvitroMessage.eSeverity.error, False)
+                logit(String.Format("Error during DMX teardown: {0}", ex.Message), lorvitroMessages.lorvitroMessage.eSeverity.msError, False)
             Finally
                 dmx = Nothing
             End Try
@@ -97,7 +97,7 @@ Partial Public Class frmShow
         statusStack.StoreBox("DMX Client Status", "dmx_Status")
         dmx_AppendStatus(statusStack)
         dmx_Request_Command_Status()
-        logit(statusStack, lorvitroMessages.lorvitroMessage.eSeverity.debug)
+        logit(statusStack, lorvitroMessages.lorvitroMessage.eSeverity.msInfo)
     End Sub
 
     Public Sub dmx_Request_Command_Status()
@@ -144,10 +144,10 @@ Partial Public Class frmShow
 
 #Region "Helios Client"
 
-    Public Sub helios_init(Optional clientname As String = "", Optional diagmode As lorvitroComm.eDiagMode = lorvitroComm.eDiagMode.normal)
+    Public Sub helios_init(Optional clientname As String = "", Optional diagmode As lorvitroComm.eDiagMode = lorvitroComm.eDiagMode.dmNormal)
         If Not clsMusicShow.Product.Current.FeatureSupported(clsMusicShow.Product.eFeature.Helios) Then
             helios = Nothing
-            logit("Helios feature not licensed", lorvitroMessages.lorvitroMessage.eSeverity.debug, False)
+            logit("Helios feature not licensed", lorvitroMessages.lorvitroMessage.eSeverity.msInfo, False)
             InitializeMessage("helios (not licensed)", 15, True)
             Return
         End If
@@ -155,7 +155,7 @@ Partial Public Class frmShow
         ' long as Helios is licensed.
         If showconfig IsNot Nothing AndAlso Not showconfig.HeliosSupport Then
             helios = Nothing
-            logit("Helios not enabled in show config, Helios client not initialized", lorvitroMessages.lorvitroMessage.eSeverity.debug, False)
+            logit("Helios not enabled in show config, Helios client not initialized", lorvitroMessages.lorvitroMessage.eSeverity.msInfo, False)
             InitializeMessage("helios (disabled in config)", 15, True)
             Return
         End If
@@ -165,11 +165,11 @@ Partial Public Class frmShow
     End Sub
 
     Private Sub helios_messages_handler(stack As lorvitroMessages) Handles helios.Messages
-        logit(stack, lorvitroMessages.lorvitroMessage.eSeverity.debug)
+        logit(stack, lorvitroMessages.lorvitroMessage.eSeverity.msInfo)
     End Sub
 
     Private Sub helios_message_response(rsmessage As lorvitroComm.rsMessage, senderName As String) Handles helios.comm_message_response
-        logit("message " & rsmessage.Message, lorvitroMessages.lorvitroMessage.eSeverity.debug, False)
+        logit("message " & rsmessage.Message, lorvitroMessages.lorvitroMessage.eSeverity.msInfo, False)
     End Sub
 
     Private Sub helios_term()
@@ -177,7 +177,7 @@ Partial Public Class frmShow
             Try
                 helios.Term()
             Catch ex As Exception
-                logit(String.Format("Error during Helios teardown: {0}", ex.Message), lorvitroMessages.lorvitroMessage.eSeverity.error, False)
+                logit(String.Format("Error during Helios teardown: {0}", ex.Message), lorvitroMessages.lorvitroMessage.eSeverity.msError, False)
             Finally
                 helios = Nothing
             End Try
@@ -211,7 +211,7 @@ Partial Public Class frmShow
         statusStack.StoreBox("Helios Client Status", "helios_Status")
         helios_AppendStatus(statusStack)
         helios_Request_Command_Status()
-        logit(statusStack, lorvitroMessages.lorvitroMessage.eSeverity.debug)
+        logit(statusStack, lorvitroMessages.lorvitroMessage.eSeverity.msInfo)
     End Sub
 
     Public Sub helios_Request_Command_Status()
@@ -250,7 +250,7 @@ Partial Public Class frmShow
 
 #Region "Log Client"
 
-    Private Sub logger_init(Optional clientname As String = "", Optional diagmode As lorvitroComm.eDiagMode = lorvitroComm.eDiagMode.normal, Optional realtimelogging As Boolean = False)
+    Private Sub logger_init(Optional clientname As String = "", Optional diagmode As lorvitroComm.eDiagMode = lorvitroComm.eDiagMode.dmNormal, Optional realtimelogging As Boolean = False)
         InitializeMessage("Establishing logging", -1, False)
         ' Both global handlers are attached before the logger is created. A failure while building
         ' the logger still ends the process, but with logger still Nothing, so nothing is logged.
@@ -265,7 +265,7 @@ Partial Public Class frmShow
     Private Sub logger_Term()
         ' This message is written while the logger still exists. After the Finally block, every
         ' logit overload does nothing.
-        logit("terminating logger", lorvitroMessages.lorvitroMessage.eSeverity.debug, False)
+        logit("terminating logger", lorvitroMessages.lorvitroMessage.eSeverity.msInfo, False)
         Try
             ' Any exception from Term is swallowed, and logger always ends up Nothing.
             If logger IsNot Nothing Then
@@ -288,13 +288,13 @@ Partial Public Class frmShow
         End If
     End Sub
 
-    Public Sub logit(message As String, Optional severity As lorvitroMessages.lorvitroMessage.eSeverity = lorvitroMessages.lorvitroMessage.eSeverity.debug, Optional responsereq As Boolean = False)
+    Public Sub logit(message As String, Optional severity As lorvitroMessages.lorvitroMessage.eSeverity = lorvitroMessages.lorvitroMessage.eSeverity.msInfo, Optional responsereq As Boolean = False)
         If logger IsNot Nothing Then
             logger.Logit(message, severity, CStr(responsereq))
         End If
     End Sub
 
-    Public Sub logit(stack As lorvitroMessages, Optional severity As lorvitroMessages.lorvitroMessage.eSeverity = lorvitroMessages.lorvitroMessage.eSeverity.debug)
+    Public Sub logit(stack As lorvitroMessages, Optional severity As lorvitroMessages.lorvitroMessage.eSeverity = lorvitroMessages.lorvitroMessage.eSeverity.msInfo)
         If stack IsNot Nothing AndAlso logger IsNot Nothing Then
             logger.Logit(stack, severity, "logit")
         End If
@@ -327,7 +327,7 @@ Partial Public Class frmShow
         statusStack.StoreBox("Log Client Status", "logger_Status")
         logger_AppendStatus(statusStack)
         logger_Request_Command_Status()
-        logit(statusStack, lorvitroMessages.lorvitroMessage.eSeverity.debug)
+        logit(statusStack, lorvitroMessages.lorvitroMessage.eSeverity.msInfo)
     End Sub
 
     Public Sub logger_Request_Command_Status()
@@ -370,8 +370,8 @@ Partial Public Class frmShow
     Private Sub Process_Global_Exception(ex As Exception, context As String)
         Dim errorMessage As String = String.Format("Unhandled Exception ({0}): {1}", context, ex.Message)
         If logger IsNot Nothing Then
-            logger.Logit(errorMessage, lorvitroMessages.lorvitroMessage.eSeverity.error, "Process_Global_Exception")
-            logger.Logit(String.Format("Global Exception Stack Trace: {0}", ex.StackTrace), lorvitroMessages.lorvitroMessage.eSeverity.error, "Process_Global_Exception")
+            logger.Logit(errorMessage, lorvitroMessages.lorvitroMessage.eSeverity.msError, "Process_Global_Exception")
+            logger.Logit(String.Format("Global Exception Stack Trace: {0}", ex.StackTrace), lorvitroMessages.lorvitroMessage.eSeverity.msError, "Process_Global_Exception")
             logger.Save_Messages()
         End If
         ' Environment.Exit ends the process with exit code 1 on every path. Save_Messages
@@ -389,7 +389,7 @@ Partial Public Class frmShow
         statusStack.StoreBox("Sheet Client Status", "sheet_Status")
         sheet_AppendStatus(statusStack)
         sheet_Request_Command_Status()
-        logit(statusStack, lorvitroMessages.lorvitroMessage.eSeverity.debug)
+        logit(statusStack, lorvitroMessages.lorvitroMessage.eSeverity.msInfo)
     End Sub
 
     ''' <summary>
@@ -401,13 +401,13 @@ Partial Public Class frmShow
                 ' A space is added only when infoText already holds text. For example, "" becomes
                 ' "sheet(y)" and "dmx(y)" becomes "dmx(y) sheet(y)".
                 infoText = infoText & If(String.IsNullOrEmpty(infoText), "sheet(y)", " sheet(y)")
-                sheet.Request_Sheet(song, lorvitroComm_Sheet.eSheetAction.saLoad)
+                sheet.Request_Sheet(song, lorvitroComm_Sheet.eSheetAction.a_Load)
                 Return
             End If
             infoText = infoText & If(String.IsNullOrEmpty(infoText), "sheet(n)", " sheet(n)")
             ' A song without a sheet clears the display, so the previous song's sheet does not
             ' stay on screen.
-            sheet.Request_Sheet(lorvitroComm_Sheet.eSheetAction.saClear)
+            sheet.Request_Sheet(lorvitroComm_Sheet.eSheetAction.a_Reset)
         End If
     End Sub
 
@@ -415,17 +415,17 @@ Partial Public Class frmShow
         ' Play is requested only for songs that have a sheet. Songs without one were already
         ' cleared at load.
         If sheet IsNot Nothing AndAlso song IsNot Nothing AndAlso Not String.IsNullOrEmpty(song.Sheet) Then
-            sheet.Request_Sheet(song, lorvitroComm_Sheet.eSheetAction.saPlay)
+            sheet.Request_Sheet(song, lorvitroComm_Sheet.eSheetAction.a_Play)
         End If
     End Sub
 
     Public Sub sheet_Song_Stop()
         If sheet IsNot Nothing Then
-            sheet.Request_Sheet(lorvitroComm_Sheet.eSheetAction.saStop)
+            sheet.Request_Sheet(lorvitroComm_Sheet.eSheetAction.a_Stop)
         End If
     End Sub
 
-    Friend Sub sheet_init(Optional clientname As String = "", Optional diagmode As lorvitroComm.eDiagMode = lorvitroComm.eDiagMode.normal)
+    Friend Sub sheet_init(Optional clientname As String = "", Optional diagmode As lorvitroComm.eDiagMode = lorvitroComm.eDiagMode.dmNormal)
         ' The sheet client depends only on the licence. No device check is made, unlike dmx and
         ' switch.
         If clsMusicShow.Product.Current.FeatureSupported(clsMusicShow.Product.eFeature.Sheet) Then
@@ -435,16 +435,16 @@ Partial Public Class frmShow
             Return
         End If
         sheet = Nothing
-        logit("Sheet feature not licensed", lorvitroMessages.lorvitroMessage.eSeverity.debug, False)
+        logit("Sheet feature not licensed", lorvitroMessages.lorvitroMessage.eSeverity.msInfo, False)
         InitializeMessage("sheet (not licensed)", 2, True)
     End Sub
 
     Private Sub sheet_messages_handler(stack As lorvitroMessages) Handles sheet.Messages
-        logit(stack, lorvitroMessages.lorvitroMessage.eSeverity.debug)
+        logit(stack, lorvitroMessages.lorvitroMessage.eSeverity.msInfo)
     End Sub
 
     Private Sub sheet_message_response(rsmessage As lorvitroComm.rsMessage, senderName As String) Handles sheet.comm_message_response
-        logit("message " & rsmessage.Message, lorvitroMessages.lorvitroMessage.eSeverity.debug, False)
+        logit("message " & rsmessage.Message, lorvitroMessages.lorvitroMessage.eSeverity.msInfo, False)
     End Sub
 
     Private Sub sheet_Term()
@@ -452,7 +452,7 @@ Partial Public Class frmShow
             Try
                 sheet.Term()
             Catch ex As Exception
-                logit(String.Format("Error during Sheet teardown: {0}", ex.Message), lorvitroMessages.lorvitroMessage.eSeverity.error, False)
+                logit(String.Format("Error during Sheet teardown: {0}", ex.Message), lorvitroMessages.lorvitroMessage.eSeverity.msError, False)
             Finally
                 sheet = Nothing
             End Try
@@ -521,12 +521,12 @@ Partial Public Class frmShow
 
 #Region "Switch Client"
 
-    Public Sub switch_init(Optional clientname As String = "", Optional diagmode As lorvitroComm.eDiagMode = lorvitroComm.eDiagMode.normal)
+    Public Sub switch_init(Optional clientname As String = "", Optional diagmode As lorvitroComm.eDiagMode = lorvitroComm.eDiagMode.dmNormal)
         ' The licence is checked first, then device support. Both failure paths set switch to
         ' Nothing.
         If Not clsMusicShow.Product.Current.FeatureSupported(clsMusicShow.Product.eFeature.Switch) Then
             switch = Nothing
-            logit("Switch feature not licensed", lorvitroMessages.lorvitroMessage.eSeverity.debug, False)
+            logit("Switch feature not licensed", lorvitroMessages.lorvitroMessage.eSeverity.msInfo, False)
             InitializeMessage("switch (not licensed)", 5, True)
             Return
         End If
@@ -544,16 +544,16 @@ Partial Public Class frmShow
             Return
         End If
         switch = Nothing
-        logit("Switch not supported by devices, Switch client not initialized", lorvitroMessages.lorvitroMessage.eSeverity.info, False)
+        logit("Switch not supported by devices, Switch client not initialized", lorvitroMessages.lorvitroMessage.eSeverity.msInfo, False)
         InitializeMessage("switch (no devices)", 5, True)
     End Sub
 
     Private Sub switch_messages_handler(stack As lorvitroMessages) Handles switch.Messages
-        logit(stack, lorvitroMessages.lorvitroMessage.eSeverity.debug)
+        logit(stack, lorvitroMessages.lorvitroMessage.eSeverity.msInfo)
     End Sub
 
     Private Sub switch_message_response(rsmessage As lorvitroComm.rsMessage, senderName As String) Handles switch.comm_message_response
-        logit("message " & rsmessage.Message, lorvitroMessages.lorvitroMessage.eSeverity.debug, False)
+        logit("message " & rsmessage.Message, lorvitroMessages.lorvitroMessage.eSeverity.msInfo, False)
     End Sub
 
     Private Sub switch_Term()
@@ -561,7 +561,7 @@ Partial Public Class frmShow
             Try
                 switch.Term()
             Catch ex As Exception
-                logit(String.Format("Error during Switch teardown: {0}", ex.Message), lorvitroMessages.lorvitroMessage.eSeverity.error, False)
+                logit(String.Format("Error during Switch teardown: {0}", ex.Message), lorvitroMessages.lorvitroMessage.eSeverity.msError, False)
             Finally
                 switch = Nothing
             End Try
@@ -595,7 +595,7 @@ Partial Public Class frmShow
         statusStack.StoreBox("Switch Client Status", "switch_Status")
         switch_AppendStatus(statusStack)
         switch_Request_Command_Status()
-        logit(statusStack, lorvitroMessages.lorvitroMessage.eSeverity.debug)
+        logit(statusStack, lorvitroMessages.lorvitroMessage.eSeverity.msInfo)
     End Sub
 
     Public Sub switch_Request_Command_Status()
@@ -774,7 +774,7 @@ Partial Public Class frmShow
         ' index 5 does nothing and SetList_Manage is not called.
         If _SetList IsNot Nothing AndAlso _setindex < _SetList.SetListEntries.Count Then
             _setindex += 1
-            logit("btnsetnext songindex:" & _setindex.ToString, lorvitroMessages.lorvitroMessage.eSeverity.info, False)
+            logit("btnsetnext songindex:" & _setindex.ToString, lorvitroMessages.lorvitroMessage.eSeverity.msInfo, False)
             SetList_Manage(eListDelayType.dtPlay)
         End If
     End Sub

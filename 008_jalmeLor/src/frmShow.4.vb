@@ -20,7 +20,7 @@ Partial Public Class frmShow
         If _SetList Is Nothing Then Exit Sub
         If _setindex > 1 Then
             _setindex -= 1
-            logit("btnsetprev songindex:" & _setindex.ToString, eSeverity.Info, False)
+            logit("btnsetprev songindex:" & _setindex.ToString, eSeverity.msInfo, False)
             SetList_Manage(eListDelayType.dtPlay)
         End If
 
@@ -49,10 +49,10 @@ Partial Public Class frmShow
     Private Sub Buttonconfigload_Click(sender As Object, e As EventArgs) Handles Buttonconfigload.Click
         showconfig = ShowRepository.Current.PromptShowConfig(Me)
         If showconfig Is Nothing Then
-            logit("device control/presets not loaded", eSeverity.Info, False)
+            logit("device control/presets not loaded", eSeverity.msInfo, False)
             Exit Sub
         End If
-        logit(showconfig.Status, eSeverity.Diagnostic)
+        logit(showconfig.Status, eSeverity.msInfo)
         showconfig.Initialize_Buttons(gbscenes)
     End Sub
 
@@ -99,8 +99,8 @@ Partial Public Class frmShow
     End Sub
     Private Sub Form_Closing(sender As Object, e As FormClosingEventArgs) Handles Me.FormClosing
 
-        logit("closing", eSeverity.Diagnostic, False)
-        logit("saving settings", eSeverity.Diagnostic, False)
+        logit("closing", eSeverity.msInfo, False)
+        logit("saving settings", eSeverity.msInfo, False)
         ' Settings are saved before any component is terminated.
         My.MySettings.Default.FormPoint = Location
         If showconfig IsNot Nothing Then
@@ -163,16 +163,16 @@ Partial Public Class frmShow
         If My.MySettings.Default.ShowConfig <> "" AndAlso ShowRepository.Current.ExistsShowConfigEntry(My.MySettings.Default.ShowConfig) Then
             showconfig = ShowRepository.Current.GetShowConfig(My.MySettings.Default.ShowConfig)
         Else
-            logit("no showconfig file in settings, loading " & ShowRepository.MUSICSHOWCONFIG, eSeverity.Diagnostic, False)
+            logit("no showconfig file in settings, loading " & ShowRepository.MUSICSHOWCONFIG, eSeverity.msInfo, False)
             showconfig = ShowRepository.Current.GetShowConfig(ShowRepository.MUSICSHOWCONFIG)
         End If
         If showconfig Is Nothing Then
-            logit("device control/presets not loaded", eSeverity.Warning, False)
+            logit("device control/presets not loaded", eSeverity.msWarn, False)
         Else
             showconfig.Initialize_Buttons(gbscenes)
         End If
 
-        logit("settings complete", eSeverity.Diagnostic, False)
+        logit("settings complete", eSeverity.msInfo, False)
 
     End Sub
     Private Sub gbverbose_VisibleChanged(sender As Object, e As EventArgs) Handles gbverbose.VisibleChanged
@@ -203,7 +203,7 @@ Partial Public Class frmShow
             End If
         End If
         If logtoo Then
-            logit(message & String.Format("{0} complete", percent), eSeverity.Diagnostic, False)
+            logit(message & String.Format("{0} complete", percent), eSeverity.msInfo, False)
         End If
         UcSplash1.UpdateSplash(percent)
         Refresh()
@@ -249,7 +249,7 @@ Partial Public Class frmShow
 
     Private Sub SceneList_Manage()
 
-        logit("manage_scenelist sceneindex:" & _sceneindex.ToString, eSeverity.Info, False)
+        logit("manage_scenelist sceneindex:" & _sceneindex.ToString, eSeverity.msInfo, False)
         _ScenesEntry = _SceneList.Scenes.Entry(_sceneindex)
         If _sceneindex = 1 Then
             btnscenesprev.Enabled = False
@@ -311,7 +311,7 @@ Partial Public Class frmShow
     End Sub
     Private Sub SetList_Delay()
 
-        logit("manage_delay type:" & _listdelaytype.ToString, eSeverity.Info, False)
+        logit("manage_delay type:" & _listdelaytype.ToString, eSeverity.msInfo, False)
 
         If _listdelaytype = eListDelayType.dtPlay Then
             ' The delay type is cleared before acting, because btnsetnext_Click re-enters
@@ -329,12 +329,12 @@ Partial Public Class frmShow
 
         Dim entry As SetList.SetListEntry
 
-        logit("manage_setlist songindex:" & _setindex.ToString & " action:" & action.ToString, eSeverity.Info, False)
+        logit("manage_setlist songindex:" & _setindex.ToString & " action:" & action.ToString, eSeverity.msInfo, False)
 
         entry = _SetList.SetListEntries(_setindex)
         If action = eListDelayType.dtNext AndAlso _setindex < _SetList.SetListEntries.Count Then
             _listdelaytype = eListDelayType.dtNext
-            If entry.NextCommand = SetList.SetListEntry.eSetListAction.dsDelay Then
+            If entry.NextCommand = SetList.SetListEntry.eSetListAction.Timed Then
                 With Timer_SetList_Delay
                     ' Delays are stored in seconds and the timer takes milliseconds, e.g. 2.5 s
                     ' gives 2500.
@@ -348,7 +348,7 @@ Partial Public Class frmShow
             End If
         Else
 
-            logit("manage_setlist song:" & entry.Song.XMLFile, eSeverity.Info, False)
+            logit("manage_setlist song:" & entry.Song.XMLFile, eSeverity.msInfo, False)
 
             ' Set-list positions start at 1. Prev is disabled on the first entry and next on the
             ' last.
@@ -366,7 +366,7 @@ Partial Public Class frmShow
             UcSet1.SelectSong(_setindex + 1)
             Song_Manage(eSongCommand.scLoad, entry.Song.XMLFile)
 
-            If action = eListDelayType.dtPlay AndAlso entry.PlayCommand = SetList.SetListEntry.eSetListAction.dsDelay Then
+            If action = eListDelayType.dtPlay AndAlso entry.PlayCommand = SetList.SetListEntry.eSetListAction.Timed Then
                 _listdelaytype = eListDelayType.dtPlay
                 ' A delayed play with a delay of zero starts the song at once instead of arming
                 ' the timer.
@@ -415,7 +415,7 @@ Partial Public Class frmShow
                         If _Song Is Nothing Then Exit Sub
                     End If
 
-                    logit(_Song.Status, eSeverity.Info)
+                    logit(_Song.Status, eSeverity.msInfo)
                     songlabel.Text = "file: " & _Song.EntityName
                     songlength.Text = "length: " & _Song.Length.ToString("000.00")
                     ' Before play starts, the elapsed target shows the start delay if there is
@@ -508,7 +508,7 @@ Partial Public Class frmShow
                     Stop_Elapsed(False)
                     countdown_Request_Command_AppStop()
                     sheet_Song_Stop()
-                    chord_Request_Chord(lorvitroComm_Chord.eChordAction.daStop, Nothing)
+                    chord_Request_Chord(lorvitroComm_Chord.eChordAction.a_Stop, Nothing)
 
                 Case eSongCommand.scHide
 
@@ -581,13 +581,13 @@ Partial Public Class frmShow
 
         Dim msg As lorvitroMessages
 
-        msg = New lorvitroMessages(Name, eMessageType.Simple)
+        msg = New lorvitroMessages(Name, eMessageType.General)
         msg.StoreBox("Status", "Status")
         msg.StoreTitled("version", My.Application.Info.Version.ToString, "Status")
         msg.StoreTitled("build", Trim(My.Resources.BuildData.Replace(vbCr, "").Replace(vbLf, "")), "Status")
 
         msg.StoreTitled("form", "position(" & Location.ToString & ") current size(" & Size.ToString & ")", "Status")
-        logit(msg, eSeverity.Diagnostic)
+        logit(msg, eSeverity.msInfo)
 
         msg.Chain(clsMusicShow.Product.Current.Status, "Status")
         msg.StoreTitled("form", "position(" & Location.ToString & ") current size(" & Size.ToString & ")", "Status")
@@ -604,7 +604,7 @@ Partial Public Class frmShow
             sheet_AppendStatus(msg)
             switch_AppendStatus(msg)
             msg.Chain(New WinEnviron().Status, "Status")
-            logit(msg, eSeverity.Diagnostic)
+            logit(msg, eSeverity.msInfo)
         End With
 
     End Sub
@@ -674,14 +674,14 @@ Partial Public Class frmShow
 
     Private Sub UcSceneList1_SceneChange(elapsed As Double) Handles UcSceneList1.SceneChange
 
-        logit("UcScenelist event elapsed(" & elapsed.ToString & ")", eSeverity.Info, False)
+        logit("UcScenelist event elapsed(" & elapsed.ToString & ")", eSeverity.msInfo, False)
         _sceneindex = CDec(elapsed)
         SceneList_Manage()
 
     End Sub
     Private Sub UcSet1_SongChange(index As Integer) Handles UcSet1.SongChange
 
-        logit("ucSongChange:" & index.ToString, eSeverity.Diagnostic, False)
+        logit("ucSongChange:" & index.ToString, eSeverity.msInfo, False)
         _setindex = index
         ' A song picked in the set control is loaded with its entry's play rule, so a delayed
         ' start still counts down.
@@ -700,7 +700,7 @@ Partial Public Class frmShow
 
     Private Sub Buttonhelp_Click(sender As Object, e As EventArgs) Handles Buttonhelp.Click
 
-        clsMusicShow.ShowHelp(clsMusicShow.eHelpSection.Music)
+        clsMusicShow.ShowHelp(clsMusicShow.eHelpSection.MusicShow)
 
     End Sub
 

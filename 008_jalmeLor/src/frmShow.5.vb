@@ -34,12 +34,12 @@ Partial Public Class frmShow
             ' Timer rejects values below 1, so intervals under half a millisecond fail here.
             _timer.Interval = CInt(intervalSeconds * 1000)
             _timer.Start()
-            _parent.logit($"[STRESS TEST] Engine Started. Tick interval: {intervalSeconds:0.0}s", eSeverity.Informational, False)
+            _parent.logit($"[STRESS TEST] Engine Started. Tick interval: {intervalSeconds:0.0}s", eSeverity.msInfo, False)
         End Sub
 
         Public Sub [Stop]()
             _timer.Stop()
-            _parent.logit("[STRESS TEST] Engine Stopped. Sending Stage Blackout...", eSeverity.Informational, False)
+            _parent.logit("[STRESS TEST] Engine Stopped. Sending Stage Blackout...", eSeverity.msInfo, False)
             SendMasterBlackout()
         End Sub
 
@@ -99,7 +99,7 @@ Partial Public Class frmShow
                         cues.Devicecue_Update(New CameraCue With {
                             .DeviceName = "Camera",
                             .CameraName = cueToFire,
-                            .Action = If(_rnd.Next(2) = 0, ShowCue.eCueAction.StopMonitor, ShowCue.eCueAction.Stop)
+                            .Action = If(_rnd.Next(2) = 0, ShowCue.eCueAction.Stop, ShowCue.eCueAction.Stop)
                         })
                         _cameraState = eCamState.Off
                         _activeCamera = String.Empty
@@ -111,7 +111,7 @@ Partial Public Class frmShow
             If _rnd.Next(100) < 55 Then
                 Select Case _wmpState
                     Case eMediaState.Stopped
-                        Dim vid = GetRandomEntry(ShowRepository.eEntryType.WMP)
+                        Dim vid = GetRandomEntry(ShowRepository.eEntryType.WMPVideo)
                         ' With no WMP entries in the repository, the state stays Stopped and
                         ' nothing is logged for WMP this tick.
                         If vid IsNot Nothing Then
@@ -172,14 +172,14 @@ Partial Public Class frmShow
                 ' Still, slide, audio and Helios act as toggles. A successful roll shows when
                 ' inactive and stops when active. Stopping does not need a repository entry.
                 If Not _stillActive Then
-                    Dim still = GetRandomEntry(ShowRepository.eEntryType.Still)
+                    Dim still = GetRandomEntry(ShowRepository.eEntryType.StillImage)
                     If still IsNot Nothing Then
                         cues.Devicecue_Update(New StillCue With {.DeviceName = "Still", .File = still.EntityName, .Action = ShowCue.eCueAction.Show, .Layout = RandomLayout()})
                         _stillActive = True
                         cueLogs.Add($"Still:Show({still.EntityName})")
                     End If
                 Else
-                    cues.Devicecue_Update(New StillCue With {.DeviceName = "Still", .Action = ShowCue.eCueAction.StopMonitor})
+                    cues.Devicecue_Update(New StillCue With {.DeviceName = "Still", .Action = ShowCue.eCueAction.Stop})
                     _stillActive = False
                     cueLogs.Add("Still:Hide")
                 End If
@@ -188,7 +188,7 @@ Partial Public Class frmShow
             ' Slide Show
             If _rnd.Next(100) < 35 Then
                 If Not _slideActive Then
-                    Dim sld = GetRandomEntry(ShowRepository.eEntryType.Slide)
+                    Dim sld = GetRandomEntry(ShowRepository.eEntryType.SlideShow)
                     If sld IsNot Nothing Then
                         cues.Devicecue_Update(New SlideCue With {.DeviceName = "Slide", .File = sld.EntityName, .Action = ShowCue.eCueAction.Play, .Layout = RandomLayout()})
                         _slideActive = True
@@ -258,7 +258,7 @@ Partial Public Class frmShow
                     Dim dmxDevice = dmxDevices(_rnd.Next(dmxDevices.Count))
 
                     ' Look for DMX Scenes in our Show Repository
-                    Dim dmxGroup = ShowRepository.Current.GetGroup(ShowRepository.eEntryType.DMX, dmxDevice.EntityName)
+                    Dim dmxGroup = ShowRepository.Current.GetGroup(ShowRepository.eEntryType.DMXCue, dmxDevice.EntityName)
                     ' A scene is used only if the device's group has entries and a 50% roll
                     ' passes. Otherwise a raw "black" (one chance in three) or "dim" cue is sent.
                     If dmxGroup IsNot Nothing AndAlso dmxGroup.Values.Any() AndAlso _rnd.Next(2) = 0 Then
@@ -288,10 +288,10 @@ Partial Public Class frmShow
             ' EXECUTE CUES AND LOG STATUS
             ' =========================================================
             If cueLogs.Any() Then
-                _parent.logit($"[STRESS TEST #{_tickCount}] {String.Join(" | ", cueLogs)}", eSeverity.Informational, False)
+                _parent.logit($"[STRESS TEST #{_tickCount}] {String.Join(" | ", cueLogs)}", eSeverity.msInfo, False)
                 _parent.DeviceCues_Manage(cues)
             Else
-                _parent.logit($"[STRESS TEST #{_tickCount}] Empty Tick (Rest)", eSeverity.Informational, False)
+                _parent.logit($"[STRESS TEST #{_tickCount}] Empty Tick (Rest)", eSeverity.msInfo, False)
             End If
         End Sub
 
@@ -306,7 +306,7 @@ Partial Public Class frmShow
             ' camera name.
             blackouts.Devicecue_Update(New CameraCue With {.DeviceName = "Camera", .CameraName = "Camera0", .Action = ShowCue.eCueAction.Stop})
             blackouts.Devicecue_Update(New WMPCue With {.DeviceName = "WMP", .Action = ShowCue.eCueAction.Stop})
-            blackouts.Devicecue_Update(New StillCue With {.DeviceName = "Still", .Action = ShowCue.eCueAction.StopMonitor})
+            blackouts.Devicecue_Update(New StillCue With {.DeviceName = "Still", .Action = ShowCue.eCueAction.Stop})
             blackouts.Devicecue_Update(New SlideCue With {.DeviceName = "Slide", .Action = ShowCue.eCueAction.Stop})
             blackouts.Devicecue_Update(New AudioCue With {.DeviceName = "Audio", .Action = ShowCue.eCueAction.Stop})
             blackouts.Devicecue_Update(New HeliosCue With {.DeviceName = "Helios", .Action = ShowCue.eCueAction.Stop})
@@ -375,14 +375,14 @@ Partial Public Class frmShow
 
     Private Async Sub ButtonScene_Click(sender As Object, e As EventArgs) Handles Buttonscene8.Click, Buttonscene7.Click, Buttonscene6.Click, Buttonscene5.Click, Buttonscene4.Click, Buttonscene3.Click, Buttonscene2.Click, Buttonscene1.Click
         'handle scene button click
-        Me.logit("scene clicked:" & sender.tag.ToString, eSeverity.Informational, False)
+        Me.logit("scene clicked:" & sender.tag.ToString, eSeverity.msInfo, False)
         ' The click is logged before this check, so clicks without a loaded show are still logged
         ' but fire no cues.
         If showconfig IsNot Nothing Then
             ' The button's Tag is used as the index into the scene list, so each scene button's
             ' Tag must be a valid integer index.
             Dim FoundScene As Scenes.ScenesEntry = showconfig.SceneList.Scenes.ScenesEntries.Item(CInt(sender.tag))
-            logit(FoundScene.Status, eSeverity.Informational)
+            logit(FoundScene.Status, eSeverity.msInfo)
             Me.DeviceCues_Manage(FoundScene.ShowCues)
         End If
     End Sub

@@ -11,10 +11,10 @@ Partial Public Class frmShow
     ''' working logger, verified samples and an error-free repository.
     ''' </summary>
     Public Async Function Initialize() As Task
-        Me.logger_init("", lorvitroComm.eDiagMode.TraceError, False)
+        Me.logger_init("", lorvitroComm.eDiagMode.dmNormal, False)
         ' Both checks are needed. The logger can be active without being in state sTRd, and
         ' everything after this point logs through it.
-        If Not Me.LoggerIsActive OrElse Me.logger.State <> lorvitroIPC.eState.sTRd Then
+        If Not Me.LoggerIsActive OrElse Me.logger.State <> lorvitroIPC.eState.Active Then
             MessageBox.Show(Me, "Logger failed to initialize, cannot continue", "Initialization Error", MessageBoxButtons.OK)
             Me.Close()
             Exit Function
@@ -34,7 +34,7 @@ Partial Public Class frmShow
         If modMain.ShowRepository.ContainsErrors Then
             Me.stack = New lorvitroMessages(Me.Name)
             Me.stack.Chain(modMain.ShowRepository.lorvitroMessages, "Initialize")
-            Me.logit(Me.stack, lorvitroMessages.lorvitroMessage.eSeverity.Error)
+            Me.logit(Me.stack, lorvitroMessages.lorvitroMessage.eSeverity.msError)
             MessageBox.Show(Me, "repository failed to initialize, cannot continue", "Initialization Error", MessageBoxButtons.OK)
             Me.Close()
             Exit Function
@@ -49,13 +49,13 @@ Partial Public Class frmShow
         Me.InitializeMessage("initialize settings", -1, True)
         Me.Form_Settings()
         Me.InitializeMessage("settings initialized", 3, True)
-        Me.av_init("", lorvitroComm.eDiagMode.TraceError)
-        Me.countdown_init("", lorvitroComm.eDiagMode.TraceError)
-        Me.sheet_init("", lorvitroComm.eDiagMode.TraceError)
-        Me.chord_init("", lorvitroComm.eDiagMode.TraceError)
-        Me.switch_init("", lorvitroComm.eDiagMode.TraceError)
-        Me.dmx_init("", lorvitroComm.eDiagMode.TraceError)
-        Me.helios_init("", lorvitroComm.eDiagMode.TraceError)
+        Me.av_init("", lorvitroComm.eDiagMode.dmNormal)
+        Me.countdown_init("", lorvitroComm.eDiagMode.dmNormal)
+        Me.sheet_init("", lorvitroComm.eDiagMode.dmNormal)
+        Me.chord_init("", lorvitroComm.eDiagMode.dmNormal)
+        Me.switch_init("", lorvitroComm.eDiagMode.dmNormal)
+        Me.dmx_init("", lorvitroComm.eDiagMode.dmNormal)
+        Me.helios_init("", lorvitroComm.eDiagMode.dmNormal)
         Me.InitializeMessage("instantiate data", -1, True)
         Me._lorvitroData = New ixdevio.clsMusicShow
         Me.InitializeMessage("data instantiated", 5, True)
@@ -70,7 +70,7 @@ Partial Public Class frmShow
         ' This runs after the wait, so a helper still in sTRa, or in any state other than sTRd,
         ' gets the prompt. OK continues without it and Cancel closes the form.
         For Each kvp In Me.servers
-            If kvp.Value.State <> lorvitroIPC.eState.sTRd Then
+            If kvp.Value.State <> lorvitroIPC.eState.Active Then
                 If MessageBox.Show(Me, $"{kvp.Key} failed to initialize, continue or cancel?", "Initialization Error", MessageBoxButtons.OKCancel) = DialogResult.Cancel Then
                     Me.Close()
                     Exit Function
@@ -110,7 +110,7 @@ Partial Public Class frmShow
                     My.Settings.Save()
                 Else
                     MessageBox.Show("Could not connect to registration server. We will try again next time.", "Offline", MessageBoxButtons.OK, MessageBoxIcon.Warning)
-                    Me.logit(ixdevio.clsMusicShow.Product.Current.lorvitroMessages, lorvitroMessages.lorvitroMessage.eSeverity.Warning)
+                    Me.logit(ixdevio.clsMusicShow.Product.Current.lorvitroMessages, lorvitroMessages.lorvitroMessage.eSeverity.msWarn)
                 End If
             Else
                 ' Mark as registered so it doesn't pester them every time
@@ -125,13 +125,13 @@ Partial Public Class frmShow
     ''' maxwait is number of seconds allowed for initialization
     ''' </summary>
     Private Async Function InitializeCheckAsync(servers As Dictionary(Of String, lorvitroComm), Optional maxwait As Integer = 10) As Task
-        Me.logit($"initialization check started, maxwait:{maxwait.ToString} seconds", lorvitroMessages.lorvitroMessage.eSeverity.Trace, False)
-        Me.logit("Server List", lorvitroMessages.lorvitroMessage.eSeverity.Trace, False)
+        Me.logit($"initialization check started, maxwait:{maxwait.ToString} seconds", lorvitroMessages.lorvitroMessage.eSeverity.msInfo, False)
+        Me.logit("Server List", lorvitroMessages.lorvitroMessage.eSeverity.msInfo, False)
         For Each kvp In servers
             If kvp.Value Is Nothing Then
-                Me.logit($"checking {kvp.Key} state: null", lorvitroMessages.lorvitroMessage.eSeverity.Warning, False)
+                Me.logit($"checking {kvp.Key} state: null", lorvitroMessages.lorvitroMessage.eSeverity.msWarn, False)
             Else
-                Me.logit($"checking {kvp.Key} state:{kvp.Value.State.ToString}", lorvitroMessages.lorvitroMessage.eSeverity.Trace, False)
+                Me.logit($"checking {kvp.Key} state:{kvp.Value.State.ToString}", lorvitroMessages.lorvitroMessage.eSeverity.msInfo, False)
             End If
         Next
         Dim iter As Integer = 0
@@ -146,14 +146,14 @@ Partial Public Class frmShow
             For Each kvp In servers
                 ' Entries with no value are skipped here, so they never keep the loop waiting.
                 If kvp.Value Is Nothing Then Continue For
-                If kvp.Value.State = lorvitroIPC.eState.sTRa Then
-                    Me.logit($"found {kvp.Key} {kvp.Value.State.ToString}", lorvitroMessages.lorvitroMessage.eSeverity.Warning, False)
+                If kvp.Value.State = lorvitroIPC.eState.Pending Then
+                    Me.logit($"found {kvp.Key} {kvp.Value.State.ToString}", lorvitroMessages.lorvitroMessage.eSeverity.msWarn, False)
                     result = True
                 End If
             Next
             Await Task.Delay(250)
         Loop While result AndAlso ((Now.Subtract(printdate).TotalSeconds <= maxwait))
-        Me.logit($"initialization check ended at {Now.ToString("HH:mm:ss")} outstanding:{result.ToString} iter:{iter.ToString}", lorvitroMessages.lorvitroMessage.eSeverity.Trace, False)
+        Me.logit($"initialization check ended at {Now.ToString("HH:mm:ss")} outstanding:{result.ToString} iter:{iter.ToString}", lorvitroMessages.lorvitroMessage.eSeverity.msInfo, False)
     End Function
 
 #Region "Support Network"
@@ -207,7 +207,7 @@ Partial Public Class frmShow
                 ' stcShow shows the verbose group on this form rather than forwarding a
                 ' control-mode command.
                 Me.gbverbose.Visible = True
-                Me.logit("control mode enabled", lorvitroMessages.lorvitroMessage.eSeverity.Trace, False)
+                Me.logit("control mode enabled", lorvitroMessages.lorvitroMessage.eSeverity.msInfo, False)
         'ready
             Case frmShow.eSupportType.strChord : Me.chord_Request_Command_Ready()
             Case frmShow.eSupportType.strSwitch : Me.switch_Request_Command_Ready()
@@ -234,7 +234,7 @@ Partial Public Class frmShow
         ' This value is passed to UpdateManager as its update source.
         Dim pipe As String = ixdevio.ShowRepository.MUSICSHOWWEBUPDATE
         Dim updateManager As Velopack.UpdateManager = Nothing
-        Me.logit("checking for sw updates", lorvitroMessages.lorvitroMessage.eSeverity.Trace, False)
+        Me.logit("checking for sw updates", lorvitroMessages.lorvitroMessage.eSeverity.msInfo, False)
         ' 1. Get your original app title
         Dim originalTitle As String = "Music Show"
         ' 2. Enter "Update Mode" visually
@@ -275,7 +275,7 @@ Partial Public Class frmShow
 
                 Dim userResp = MessageBox.Show(Me, promptMessage, "Update Available", MessageBoxButtons.YesNo, MessageBoxIcon.Question)
                 If userResp = DialogResult.Yes Then
-                    Me.logit("Starting background download of software update...", lorvitroMessages.lorvitroMessage.eSeverity.Trace, False)
+                    Me.logit("Starting background download of software update...", lorvitroMessages.lorvitroMessage.eSeverity.msInfo, False)
 
                     ' Turn mouse back to busy wheel for the download process
                     Me.UseWaitCursor = True
@@ -330,5 +330,31 @@ Partial Public Class frmShow
         scTick = 6
         scClick = 7
     End Enum
+
+    ''' <summary>
+    ''' The show repository's messages go to the logger.
+    ''' </summary>
+    Private Sub ShowRepository_Messages(msgs As lorvitroMessages)
+        Me.logit(msgs)
+    End Sub
+
+    ''' <summary>
+    ''' The DMX repository's start-up notes go to the logger.
+    ''' </summary>
+    Private Sub DmxRepository_Logit(message As String, severity As lorvitroMessages.lorvitroMessage.eSeverity)
+        Me.logit(message, severity, False)
+    End Sub
+
+    ''' <summary>
+    ''' Velopack reports the download's percent here; it shows in the title.
+    ''' </summary>
+    Private Sub VeloUpdateProgress(progress As Integer)
+        If Me.InvokeRequired Then
+            Me.BeginInvoke(New Action(Of Integer)(AddressOf VeloUpdateProgress), progress)
+            Return
+        End If
+        Me.Text = $"MusicShow - Downloading software update: {progress}%"
+        Refresh()
+    End Sub
 
 End Class

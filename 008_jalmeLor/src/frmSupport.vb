@@ -37,8 +37,8 @@ Public Class frmSupport
     Private Sub Process_Global_Exception(ByVal ex As Exception, ByVal context As String)
         Dim t_error_message As String = String.Format("Unhandled Exception ({0}): {1}", context, ex.Message)
         If (Not logger Is Nothing) Then
-            logger.Logit(t_error_message, lorvitroMessages.lorvitroMessage.eSeverity.sevEMERGENCY, "Process_Global_Exception")
-            logger.Logit(String.Format("Global Exception Stack Trace: {0}", ex.StackTrace), lorvitroMessages.lorvitroMessage.eSeverity.sevEMERGENCY, "Process_Global_Exception")
+            logger.Logit(t_error_message, lorvitroMessages.lorvitroMessage.eSeverity.msError, "Process_Global_Exception")
+            logger.Logit(String.Format("Global Exception Stack Trace: {0}", ex.StackTrace), lorvitroMessages.lorvitroMessage.eSeverity.msError, "Process_Global_Exception")
             logger.Save_Messages()
         End If
         Environment.Exit(1)
@@ -53,7 +53,7 @@ Public Class frmSupport
     ''' ends the process, just without logging, since Process_Global_Exception checks for a missing
     ''' logger.
     ''' </summary>
-    Private Sub logger_init(Optional ByVal clientname As String = "", Optional ByVal diagmode As lorvitroComm.eDiagMode = lorvitroComm.eDiagMode.FileOnly, Optional ByVal realtimelogging As Boolean = False)
+    Private Sub logger_init(Optional ByVal clientname As String = "", Optional ByVal diagmode As lorvitroComm.eDiagMode = lorvitroComm.eDiagMode.dmNormal, Optional ByVal realtimelogging As Boolean = False)
         AddHandler Application.ThreadException, New ThreadExceptionEventHandler(AddressOf Global_ThreadException_Handler)
         AddHandler AppDomain.CurrentDomain.UnhandledException, New UnhandledExceptionEventHandler(AddressOf Global_UnhandledException_Handler)
         logger = New lorvitroClient_Log(Me, clientname, diagmode, realtimelogging, Nothing)
@@ -65,7 +65,7 @@ Public Class frmSupport
     ''' Term is ignored so the form can finish closing.
     ''' </summary>
     Private Sub logger_Term()
-        logit("terminating logger", lorvitroMessages.lorvitroMessage.eSeverity.sevDEBUGTRACE)
+        logit("terminating logger", lorvitroMessages.lorvitroMessage.eSeverity.msInfo)
         Try
             If Not logger Is Nothing Then logger.Term()
         Catch ex As Exception
@@ -80,10 +80,10 @@ Public Class frmSupport
     Public Sub logit(ByVal message As lorvitroMessages.lorvitroMessage, Optional ByVal responsereq As Boolean = False)
         If Not logger Is Nothing Then logger.Logit(message, responsereq)
     End Sub
-    Public Sub logit(ByVal message As String, Optional ByVal severity As lorvitroMessages.lorvitroMessage.eSeverity = lorvitroMessages.lorvitroMessage.eSeverity.sevDEBUGTRACE, Optional ByVal responsereq As Boolean = False)
+    Public Sub logit(ByVal message As String, Optional ByVal severity As lorvitroMessages.lorvitroMessage.eSeverity = lorvitroMessages.lorvitroMessage.eSeverity.msInfo, Optional ByVal responsereq As Boolean = False)
         If Not logger Is Nothing Then logger.Logit(message, severity, responsereq)
     End Sub
-    Public Sub logit(ByVal stack As lorvitroMessages, Optional ByVal severity As lorvitroMessages.lorvitroMessage.eSeverity = lorvitroMessages.lorvitroMessage.eSeverity.sevDEBUGTRACE)
+    Public Sub logit(ByVal stack As lorvitroMessages, Optional ByVal severity As lorvitroMessages.lorvitroMessage.eSeverity = lorvitroMessages.lorvitroMessage.eSeverity.msInfo)
         If (stack Is Nothing) OrElse (logger Is Nothing) Then Exit Sub
         logger.Logit(stack, severity, "logit") ' Accept pre-existing messages
     End Sub
@@ -103,14 +103,14 @@ Public Class frmSupport
     End Sub
 
     Private Sub Btnvalidate_Click(sender As Object, e As EventArgs)
-        MessageBox.Show("Validation report written to " & ShowRepository.Current.Validate(lorvitroBase.eValidateType.vtAll), "Music Show", MessageBoxButtons.OK, MessageBoxIcon.Asterisk)
+        MessageBox.Show("Validation report written to " & ShowRepository.Current.Validate(lorvitroBase.eValidateType.Deep), "Music Show", MessageBoxButtons.OK, MessageBoxIcon.Asterisk)
     End Sub
 
     ''' <summary>
     ''' Validate returns the text shown in the message box.
     ''' </summary>
     Private Sub BtnValidate_Click_1(sender As Object, e As EventArgs) Handles BtnValidate.Click
-        MessageBox.Show(ShowRepository.Current.Validate(lorvitroBase.eValidateType.vtAll), "Music Show", MessageBoxButtons.OK, MessageBoxIcon.Asterisk)
+        MessageBox.Show(ShowRepository.Current.Validate(lorvitroBase.eValidateType.Deep), "Music Show", MessageBoxButtons.OK, MessageBoxIcon.Asterisk)
     End Sub
 
     ''' <summary>
@@ -120,7 +120,7 @@ Public Class frmSupport
     ''' </summary>
     Private Sub Buttonav_Click(sender As Object, e As EventArgs) Handles Buttonav.Click
         Using editor As New frmScene()
-            editor.SetupEditor(ixdevio.ShowRepository.eEntryType.etAV, "")
+            editor.SetupEditor(ixdevio.ShowRepository.eEntryType.AVConfig, "")
             editor.ShowDialog()
         End Using
     End Sub
@@ -133,7 +133,7 @@ Public Class frmSupport
 
     Private Sub Buttondmxconfig_Click(sender As Object, e As EventArgs) Handles btndmxconfig.Click
         Using editor As New frmScene()
-            editor.SetupEditor(ixdevio.ShowRepository.eEntryType.etDMXConfig, "")
+            editor.SetupEditor(ixdevio.ShowRepository.eEntryType.DMXConfig, "")
             editor.ShowDialog()
         End Using
     End Sub
@@ -148,13 +148,13 @@ Public Class frmSupport
 
     Private Sub Buttonhelios_Click(sender As Object, e As EventArgs) Handles Buttonhelios.Click
         Using editor As New frmScene()
-            editor.SetupEditor(ixdevio.ShowRepository.eEntryType.etHelios, "")
+            editor.SetupEditor(ixdevio.ShowRepository.eEntryType.HeliosConfig, "")
             editor.ShowDialog()
         End Using
     End Sub
 
     Private Sub ButtonHelp_Click(sender As Object, e As EventArgs) Handles ButtonHelp.Click
-        clsMusicShow.ShowHelp(clsMusicShow.eHelpSection.hsSupport)
+        clsMusicShow.ShowHelp(clsMusicShow.eHelpSection.Support)
     End Sub
 
     Private Sub ButtonLicense_Click(sender As Object, e As EventArgs) Handles ButtonLicense.Click
@@ -165,14 +165,14 @@ Public Class frmSupport
 
     Private Sub Buttonscenelist_Click(sender As Object, e As EventArgs) Handles Buttonscenelist.Click
         Using editor As New frmScene()
-            editor.SetupEditor(ixdevio.ShowRepository.eEntryType.etSceneList, "")
+            editor.SetupEditor(ixdevio.ShowRepository.eEntryType.SceneList, "")
             editor.ShowDialog()
         End Using
     End Sub
 
     Private Sub Buttonscene_Click(sender As Object, e As EventArgs) Handles Buttonscene.Click
         Using editor As New frmScene()
-            editor.SetupEditor(ixdevio.ShowRepository.eEntryType.etScene, "")
+            editor.SetupEditor(ixdevio.ShowRepository.eEntryType.Scene, "")
             editor.ShowDialog()
         End Using
     End Sub
@@ -185,21 +185,21 @@ Public Class frmSupport
 
     Private Sub Buttonshow_Click(sender As Object, e As EventArgs) Handles Buttonshow.Click
         Using editor As New frmScene()
-            editor.SetupEditor(ixdevio.ShowRepository.eEntryType.etShow, "")
+            editor.SetupEditor(ixdevio.ShowRepository.eEntryType.ShowConfig, "")
             editor.ShowDialog()
         End Using
     End Sub
 
     Private Sub Buttonsong_Click(sender As Object, e As EventArgs) Handles Buttonsong.Click
         Using editor As New frmScene()
-            editor.SetupEditor(ixdevio.ShowRepository.eEntryType.etSong, "")
+            editor.SetupEditor(ixdevio.ShowRepository.eEntryType.Song, "")
             editor.ShowDialog()
         End Using
     End Sub
 
     Private Sub Buttonswitch_Click(sender As Object, e As EventArgs) Handles Buttonswitch.Click
         Using editor As New frmScene()
-            editor.SetupEditor(ixdevio.ShowRepository.eEntryType.etSwitch, "")
+            editor.SetupEditor(ixdevio.ShowRepository.eEntryType.SwitchConfig, "")
             editor.ShowDialog()
         End Using
     End Sub

@@ -32,8 +32,8 @@ Public Class frmCue
     Private Sub Process_Global_Exception(ex As Exception, context As String)
         Dim ErrMsg As String = $"Unhandled Exception ({context}): {ex.Message}"
         If logger IsNot Nothing Then
-            logger.Logit(ErrMsg, lorvitroMessages.lorvitroMessage.eSeverity.Error)
-            logger.Logit($"Global Exception Stack Trace: {ex.StackTrace}", lorvitroMessages.lorvitroMessage.eSeverity.Error)
+            logger.Logit(ErrMsg, lorvitroMessages.lorvitroMessage.eSeverity.msError)
+            logger.Logit($"Global Exception Stack Trace: {ex.StackTrace}", lorvitroMessages.lorvitroMessage.eSeverity.msError)
             ' For throwing exceptions, you might want to use Save_Messages() to ensure logs are dumped to the file
             logger.Save_Messages()
         End If
@@ -43,7 +43,7 @@ Public Class frmCue
 
     Public WithEvents logger As ixdevio.lorvitroClient_Log
 
-    Private Sub logger_init(Optional clientname As String = "", Optional diagmode As ixdevio.lorvitroComm.eDiagMode = ixdevio.lorvitroComm.eDiagMode.AllMessages, Optional realtimelogging As Boolean = False)
+    Private Sub logger_init(Optional clientname As String = "", Optional diagmode As ixdevio.lorvitroComm.eDiagMode = ixdevio.lorvitroComm.eDiagMode.dmTrace, Optional realtimelogging As Boolean = False)
         ' Both events are process-wide. Once a cue editor has loaded, an unhandled exception
         ' anywhere in the application ends the process through Process_Global_Exception. That
         ' includes a failed Integer.Parse in a Save method.
@@ -57,7 +57,7 @@ Public Class frmCue
     Private Sub logger_Term()
         ' The message is logged before Term so it still reaches the logger. Errors from Term are
         ' ignored so closing is never blocked.
-        logit("terminating logger", ixdevio.lorvitroMessages.lorvitroMessage.eSeverity.Information)
+        logit("terminating logger", ixdevio.lorvitroMessages.lorvitroMessage.eSeverity.msInfo)
         Try
             If logger IsNot Nothing Then Call logger.Term()
         Catch ex As Exception
@@ -72,11 +72,11 @@ Public Class frmCue
         If logger IsNot Nothing Then logger.Logit(message, responsereq)
     End Sub
 
-    Public Overloads Sub logit(message As String, Optional severity As ixdevio.lorvitroMessages.lorvitroMessage.eSeverity = ixdevio.lorvitroMessages.lorvitroMessage.eSeverity.Information, Optional responsereq As Boolean = False)
+    Public Overloads Sub logit(message As String, Optional severity As ixdevio.lorvitroMessages.lorvitroMessage.eSeverity = ixdevio.lorvitroMessages.lorvitroMessage.eSeverity.msInfo, Optional responsereq As Boolean = False)
         If logger IsNot Nothing Then logger.Logit(message, severity, responsereq)
     End Sub
 
-    Public Overloads Sub logit(stack As lorvitroMessages, Optional severity As ixdevio.lorvitroMessages.lorvitroMessage.eSeverity = ixdevio.lorvitroMessages.lorvitroMessage.eSeverity.Information)
+    Public Overloads Sub logit(stack As lorvitroMessages, Optional severity As ixdevio.lorvitroMessages.lorvitroMessage.eSeverity = ixdevio.lorvitroMessages.lorvitroMessage.eSeverity.msInfo)
         If stack IsNot Nothing Then
             If logger IsNot Nothing Then logger.Logit(stack, severity)
         End If
@@ -108,7 +108,7 @@ Public Class frmCue
             ' disables everything but None, and Save then closes with OK without assigning
             ' ResultCue.
             Case TypeOf devicecue Is ixdevio.SlideCue
-                devicetype = ixdevio.Device.eDeviceType.SlideShow
+                devicetype = ixdevio.Device.eDeviceType.slide
                 SlideCue = devicecue
             Case TypeOf devicecue Is ixdevio.AudioCue
                 devicetype = ixdevio.Device.eDeviceType.Audio
@@ -129,13 +129,13 @@ Public Class frmCue
                 devicetype = ixdevio.Device.eDeviceType.Camera
                 CameraCue = devicecue
             Case TypeOf devicecue Is ixdevio.StillCue
-                devicetype = ixdevio.Device.eDeviceType.StillImage
+                devicetype = ixdevio.Device.eDeviceType.still
                 StillCue = devicecue
             Case TypeOf devicecue Is ixdevio.WMPCue
-                devicetype = ixdevio.Device.eDeviceType.WMPVideo
+                devicetype = ixdevio.Device.eDeviceType.wmp
                 WMPCue = devicecue
             Case Else
-                devicetype = ixdevio.Device.eDeviceType.None
+                devicetype = ixdevio.Device.eDeviceType.unsupported
         End Select
         Me.Device = device
     End Sub
@@ -169,11 +169,11 @@ Public Class frmCue
                 ResultCue = New ixdevio.ChordCue With {.Action = ixdevio.ShowCue.eCueAction.None}
             Case ixdevio.Device.eDeviceType.Camera
                 ResultCue = New ixdevio.CameraCue With {.Action = ixdevio.ShowCue.eCueAction.None}
-            Case ixdevio.Device.eDeviceType.StillImage
+            Case ixdevio.Device.eDeviceType.still
                 ResultCue = New ixdevio.StillCue With {.Action = ixdevio.ShowCue.eCueAction.None}
-            Case ixdevio.Device.eDeviceType.WMPVideo
+            Case ixdevio.Device.eDeviceType.wmp
                 ResultCue = New ixdevio.WMPCue With {.Action = ixdevio.ShowCue.eCueAction.None}
-            Case ixdevio.Device.eDeviceType.SlideShow
+            Case ixdevio.Device.eDeviceType.slide
                 ResultCue = New ixdevio.SlideCue With {.Action = ixdevio.ShowCue.eCueAction.None}
         End Select
         With ResultCue
@@ -224,7 +224,7 @@ Public Class frmCue
                     Me.Preview(se)
                 End If
             Else
-                logit("Helios config edit cancelled, no changes made", lorvitroMessages.lorvitroMessage.eSeverity.Warning)
+                logit("Helios config edit cancelled, no changes made", lorvitroMessages.lorvitroMessage.eSeverity.msWarn)
             End If
         End Using
     End Sub
@@ -243,11 +243,11 @@ Public Class frmCue
                 SaveChord()
             Case ixdevio.Device.eDeviceType.Camera
                 SaveCamera()
-            Case ixdevio.Device.eDeviceType.StillImage
+            Case ixdevio.Device.eDeviceType.still
                 SaveStill()
-            Case ixdevio.Device.eDeviceType.WMPVideo
+            Case ixdevio.Device.eDeviceType.wmp
                 SaveWMP()
-            Case ixdevio.Device.eDeviceType.SlideShow
+            Case ixdevio.Device.eDeviceType.slide
                 SaveSlide()
         End Select
         ' This is reached only if the Save method did not throw.
@@ -260,13 +260,13 @@ Public Class frmCue
         ' Camera, chord and relay cues have no file to pick, so entry stays Nothing and nothing
         ' changes.
         Select Case devicetype
-            Case ixdevio.Device.eDeviceType.SlideShow
+            Case ixdevio.Device.eDeviceType.slide
                 entry = ixdevio.ShowRepository.Current.PromptSlideShowEntry(Nothing)
             Case ixdevio.Device.eDeviceType.Audio
                 entry = ixdevio.ShowRepository.Current.PromptAudioEntry(Nothing)
-            Case ixdevio.Device.eDeviceType.StillImage
+            Case ixdevio.Device.eDeviceType.still
                 entry = ixdevio.ShowRepository.Current.PromptStillImageEntry(Nothing)
-            Case ixdevio.Device.eDeviceType.WMPVideo
+            Case ixdevio.Device.eDeviceType.wmp
                 entry = ixdevio.ShowRepository.Current.PromptWMPVideoEntry(Nothing)
             Case ixdevio.Device.eDeviceType.Helios
                 entry = ixdevio.ShowRepository.Current.PromptHeliosEntry(Nothing)
@@ -279,7 +279,7 @@ Public Class frmCue
     End Sub
 
     Private Sub Buttonhelp_Click_1(sender As Object, e As EventArgs) Handles Buttonhelp.Click
-        ixdevio.clsMusicShow.ShowHelp(ixdevio.clsMusicShow.eHelpSection.frmChannelsCue)
+        ixdevio.clsMusicShow.ShowHelp(ixdevio.clsMusicShow.eHelpSection.CueEditor)
     End Sub
 
     ''' <summary>
@@ -297,12 +297,12 @@ Public Class frmCue
     ''' lifetime.
     ''' </summary>
     Private Sub Form_Closing(sender As Object, e As CancelEventArgs) Handles Me.FormClosing
-        logit("Form closing", ixdevio.lorvitroMessages.lorvitroMessage.eSeverity.Information)
+        logit("Form closing", ixdevio.lorvitroMessages.lorvitroMessage.eSeverity.msInfo)
         logger_Term()
     End Sub
 
     Private Sub Form_Load(sender As Object, e As EventArgs) Handles MyBase.Load
-        logger_init("Cue", ixdevio.lorvitroComm.eDiagMode.AllMessages)
+        logger_init("Cue", ixdevio.lorvitroComm.eDiagMode.dmTrace)
         ' Init runs before the type-specific method so every control starts disabled and each type
         ' enables only what it uses. ApplyTheme comes last, after all enabling and captions are
         ' done.
@@ -320,11 +320,11 @@ Public Class frmCue
                 InitChord()
             Case ixdevio.Device.eDeviceType.Camera
                 InitCamera()
-            Case ixdevio.Device.eDeviceType.StillImage
+            Case ixdevio.Device.eDeviceType.still
                 InitStill()
-            Case ixdevio.Device.eDeviceType.WMPVideo
+            Case ixdevio.Device.eDeviceType.wmp
                 InitWMP()
-            Case ixdevio.Device.eDeviceType.SlideShow
+            Case ixdevio.Device.eDeviceType.slide
                 InitSlide()
         End Select
         ixdevio.modHelpers.ApplyTheme(Me)
@@ -639,7 +639,7 @@ Public Class frmCue
         ' Only audio, slideshow and Helios entries are previewed. Still image and video entries,
         ' and Nothing, leave the preview as it was.
         If showentry IsNot Nothing Then
-            If showentry.EntryType = ixdevio.ShowRepository.eEntryType.AudioCue OrElse
+            If showentry.EntryType = ixdevio.ShowRepository.eEntryType.Audio OrElse
                showentry.EntryType = ixdevio.ShowRepository.eEntryType.SlideShow OrElse
                showentry.EntryType = ixdevio.ShowRepository.eEntryType.HeliosConfig Then
                 UcPreview1.Load(showentry)

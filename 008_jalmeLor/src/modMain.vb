@@ -74,12 +74,12 @@ Module modMain
         ' check license gate
         Select Case product.CheckLicenseGate()
 
-            Case clsMusicShow.Product.eGateResult.Run
+            Case clsMusicShow.Product.eGateResult.Allowed
                 ' Application.Run blocks until the main form closes. Main then ends, and so does
                 ' the process.
                 Application.Run(New frmShow())
 
-            Case clsMusicShow.Product.eGateResult.TrailExpired
+            Case clsMusicShow.Product.eGateResult.TrialExpired
                 Dim result = MessageBox.Show(
                     "Your 30-day trial period has ended." & vbCrLf & vbCrLf &
                     "Would you like to enter a license key now?",
@@ -100,7 +100,7 @@ Module modMain
                     ' else fall through to exit
                 End If
 
-            Case clsMusicShow.Product.eGateResult.VersionExpired
+            Case clsMusicShow.Product.eGateResult.Sunset
                 MessageBox.Show(
                     $"This version of {My.Application.Info.ProductName} is no longer supported." & vbCrLf & vbCrLf &
                     "Please update to the latest version to continue.",
@@ -133,7 +133,7 @@ Module modMain
     End Function
     Private Function CheckLicenseGate() As Boolean
         Select Case product.LicenseType
-            Case clsMusicShow.Product.eLicenseType.Expired
+            Case clsMusicShow.Product.eLicenseType.Unsupported
                 MessageBox.Show(
                     $"This version of {My.Application.Info.ProductName} is no longer supported." & vbCrLf & vbCrLf &
                     "Please update to the latest version to continue.",
@@ -177,12 +177,12 @@ Module modMain
 
         ' log may be Nothing. The warning is also written when the setting names an entry that
         ' does not exist.
-        If log IsNot Nothing Then log($"no dmxconfig file in settings, loading {ShowRepository.MUSICSHOWDMXCONFIG}", lorvitroMessages.lorvitroMessage.eSeverity.Warning)
+        If log IsNot Nothing Then log($"no dmxconfig file in settings, loading {ShowRepository.MUSICSHOWDMXCONFIG}", lorvitroMessages.lorvitroMessage.eSeverity.msWarn)
         If ShowRepository.Current.ExistsDMXConfigEntry(ShowRepository.MUSICSHOWDMXCONFIG) Then
             DMXRepository = New DMXRepository(ShowRepository.Current.GetDMXConfigEntry(ShowRepository.MUSICSHOWDMXCONFIG))
         Else
             ' If neither entry exists, DMXRepository keeps whatever value it already had.
-            If log IsNot Nothing Then log("no dmxconfig file in settings, and no default config found", lorvitroMessages.lorvitroMessage.eSeverity.Error)
+            If log IsNot Nothing Then log("no dmxconfig file in settings, and no default config found", lorvitroMessages.lorvitroMessage.eSeverity.msError)
         End If
     End Sub
 End Module

@@ -6,11 +6,11 @@ Public Module modWrappers
     ''' wrapped object has nothing behind it.
     ''' </summary>
     Public Interface IEditorSource
-        Property BaseObject As ixdevio.djslXMLBase
+        Property BaseObject As ixdevio.lorvitroXMLBase
         Property Length As Double
         Property Note As String
         ReadOnly Property ShowEntry As ixdevio.ShowRepository.ShowEntry
-        ReadOnly Property Status As ixdevio.djslMessages
+        ReadOnly Property Status As ixdevio.lorvitroMessages
         Property Title As String
 
         Sub AddScene(scene As ixdevio.Scenes.ScenesEntry)
@@ -98,11 +98,15 @@ Public Module modWrappers
         End Property
 
 
-        Public ReadOnly Property Status As ixdevio.djslMessages Implements IEditorSource.Status
+        Public ReadOnly Property Status As ixdevio.lorvitroMessages Implements IEditorSource.Status
             Get
                 Return _config.Status
             End Get
         End Property
+
+        Public Function File() As String Implements IEditorSource.File
+            Return _showEntry.File
+        End Function
 
 
         Public Property Title As String Implements IEditorSource.Title
@@ -196,7 +200,7 @@ Public Module modWrappers
             End If
 
             ' DMX configurations also save the DMX repository before the show entry is committed.
-            If TypeOf _config Is ixdevio.DMXConfig AndAlso TypeOf _config Is ixdevio.DMXConfig Then
+            If TypeOf CObj(_config) Is ixdevio.DMXConfig Then
                 DMXRepository.Save
             End If
 
@@ -219,11 +223,11 @@ Public Module modWrappers
             _config.SceneList.Scenes.ScenesEntries(-3).ShowCues.Devicecue_Update(newcue)
         End Sub
 
-        Property BaseObject As ixdevio.djslXMLBase Implements IEditorSource.BaseObject
+        Property BaseObject As ixdevio.lorvitroXMLBase Implements IEditorSource.BaseObject
             Get
                 Return _config
             End Get
-            Set(value As ixdevio.djslXMLBase)
+            Set(value As ixdevio.lorvitroXMLBase)
                 ' Throws InvalidCastException unless value is a T. The cached list from GetScenes
                 ' is not reset, so it still reflects the previous object.
                 _config = CType(value, T)
@@ -288,7 +292,7 @@ Public Module modWrappers
             End Get
         End Property
 
-        Public ReadOnly Property Status As ixdevio.djslMessages Implements IEditorSource.Status
+        Public ReadOnly Property Status As ixdevio.lorvitroMessages Implements IEditorSource.Status
             Get
                 Return _sceneList.Status
             End Get
@@ -371,11 +375,11 @@ Public Module modWrappers
             _sceneList.Scenes.ScenesEntries(-3).ShowCues.Devicecue_Update(newcue)
         End Sub
 
-        Property BaseObject As ixdevio.djslXMLBase Implements IEditorSource.BaseObject
+        Property BaseObject As ixdevio.lorvitroXMLBase Implements IEditorSource.BaseObject
             Get
                 Return _sceneList
             End Get
-            Set(value As ixdevio.djslXMLBase)
+            Set(value As ixdevio.lorvitroXMLBase)
                 ' Throws InvalidCastException if value is not a SceneList.
                 _sceneList = CType(value, ixdevio.SceneList)
             End Set
@@ -431,7 +435,7 @@ Public Module modWrappers
             End Get
         End Property
 
-        Public ReadOnly Property Status As ixdevio.djslMessages Implements IEditorSource.Status
+        Public ReadOnly Property Status As ixdevio.lorvitroMessages Implements IEditorSource.Status
             Get
                 Return _scene.Status
             End Get
@@ -511,11 +515,11 @@ Public Module modWrappers
             _scene.Scenes.ScenesEntries(-3).ShowCues.Devicecue_Update(newcue)
         End Sub
 
-        Property BaseObject As ixdevio.djslXMLBase Implements IEditorSource.BaseObject
+        Property BaseObject As ixdevio.lorvitroXMLBase Implements IEditorSource.BaseObject
             Get
                 Return _scene
             End Get
-            Set(value As ixdevio.djslXMLBase)
+            Set(value As ixdevio.lorvitroXMLBase)
                 _scene = CType(value, ixdevio.Scene)
             End Set
         End Property
@@ -566,7 +570,7 @@ Public Module modWrappers
             End Get
         End Property
 
-        Public ReadOnly Property Status As ixdevio.djslMessages Implements IEditorSource.Status
+        Public ReadOnly Property Status As ixdevio.lorvitroMessages Implements IEditorSource.Status
             Get
                 Return _song.Status
             End Get
@@ -646,11 +650,11 @@ Public Module modWrappers
             _song.Scenes.ScenesEntries(-3).ShowCues.Devicecue_Update(newcue)
         End Sub
 
-        Property BaseObject As ixdevio.djslXMLBase Implements IEditorSource.BaseObject
+        Property BaseObject As ixdevio.lorvitroXMLBase Implements IEditorSource.BaseObject
             Get
                 Return _song
             End Get
-            Set(value As ixdevio.djslXMLBase)
+            Set(value As ixdevio.lorvitroXMLBase)
                 _song = CType(value, ixdevio.Song)
             End Set
         End Property
