@@ -61,4 +61,79 @@ Public Class LogTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub ClientMessagesAreSavedOnExitAsTheClientsConfigSays()
+        Threading.SynchronizationContext.SetSynchronizationContext(New WindowsFormsSynchronizationContext())
+        Dim logs As String = clsMusicShow.MUSICSHOWLOGS.Replace("\", "/")
+        IO.Directory.CreateDirectory(logs)
+        Dim text As String = "logtest " & Guid.NewGuid().ToString("N")
+        Dim saved As Func(Of String) = Function() IO.Directory.GetFiles(logs, "log_*.csv").FirstOrDefault(Function(f) IO.File.ReadAllText(f).Contains(text))
+        Using form As New Form
+            Try
+                ' renneFen starts with Prompt_If_Error; the client's Force_If_Any is merged in.
+                Dim config As New lorvitroComm_Log.rqConfig("logtest", lorvitroComm_Log.eLogDest.lForm, ShowRepository.MUSICSHOWSUPPORTREPORTS, lorvitroComm_Log.eSaveType.Force_If_Any)
+                Dim client As New lorvitroClient_Log(form, "logsave", customConfig:=config)
+                client.Logit(text, lorvitroMessages.lorvitroMessage.eSeverity.msWarn)
+                client.Request_Command_Exit()
+                Assert.True(WaitFor(Function() saved() IsNot Nothing, 20))
+                Assert.Contains($"ixdevio_logsave,,{NameOf(ClientMessagesAreSavedOnExitAsTheClientsConfigSays)},,mtNA,msWarn,{text}", IO.File.ReadAllText(saved()))
+            Finally
+                Kill("renneFen.exe")
+                If saved() IsNot Nothing Then IO.File.Delete(saved())
+            End Try
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub WindowFiltersBySourceAndSeverityPausesOpensDetailClearsAndSaves()
+        Dim logs As String = clsMusicShow.MUSICSHOWLOGS.Replace("\", "/")
+        IO.Directory.CreateDirectory(logs)
+        Dim before As String() = IO.Directory.GetFiles(logs)
+        Dim dialogs As New List(Of Form)
+        Using form As New renneFen.frmrenneFen(), answer As New Timer With {.Interval = 200, .Enabled = True}
+            ' Every dialog the window opens is noted and closed, as a person would.
+            AddHandler answer.Tick, Sub()
+                                        For Each dialog In Application.OpenForms.Cast(Of Form)().Where(Function(f) f IsNot form).ToList()
+                                            dialogs.Add(dialog)
+                                            dialog.Close()
+                                        Next
+                                    End Sub
+            form.Show()
+            Dim lines As Func(Of Integer) = Function() form.applog.Lines.Count(Function(l) l <> "")
+            Assert.True(lines() > 0)
+            ' Its own lines come from application renneFen, source frmrenneFen.
+            form.TextBoxFilter.Text = "rmrenne*"
+            Assert.Equal(0, lines())
+            form.TextBoxFilter.Text = "rmrenne"
+            Assert.True(lines() > 0)
+            form.TextBoxFilter.Text = ""
+            form.ButtonIfilt.PerformClick()
+            Assert.Equal(0, lines())
+            form.ButtonIfilt.PerformClick()
+            Assert.True(lines() > 0)
+
+            form.ButtonPause.PerformClick()
+            Dim paused As String = form.applog.Text
+            form.Buttons.PerformClick()
+            Assert.Equal(paused, form.applog.Text)
+            form.ButtonPause.PerformClick()
+            Assert.NotEqual(paused, form.applog.Text)
+
+            GetType(Control).GetMethod("OnMouseDoubleClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(form.applog, {New MouseEventArgs(MouseButtons.Left, 2, 5, 5, 0)})
+            Assert.IsType(Of renneFen.frmLogDetail)(dialogs.Single())
+
+            form.btnSave.PerformClick()
+            Dim csv As String = IO.Directory.GetFiles(logs).Except(before).Single()
+            Try
+                Assert.Contains($": {Process.GetCurrentProcess().Id}", IO.File.ReadAllText(csv))
+            Finally
+                IO.File.Delete(csv)
+            End Try
+
+            form.Buttonclear.PerformClick()
+            Assert.Equal(0, lines())
+            form.Close()
+        End Using
+    End Sub
+
 End Class
