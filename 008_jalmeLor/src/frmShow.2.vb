@@ -347,14 +347,14 @@ Partial Public Class frmShow
         chord.Request_Command_Ready(False)
     End Sub
     ''' <summary>
-    ''' The song is optional because some actions, such as stop, carry no song. Nothing is passed
-    ''' straight through to the client.
+    ''' The song is optional because some actions, such as stop, carry no song. Without a song
+    ''' the song-less request is sent (the song's request reads its length and chords).
     ''' </summary>
     Public Sub chord_Request_Chord(action As lorvitroComm_Chord.eChordAction, Optional song As Song = Nothing)
         If chord Is Nothing Then
             Return
         End If
-        chord.Request_Chord(action, song, False)
+        If song Is Nothing Then chord.Request_Chord(action, False) Else chord.Request_Chord(action, song, False)
     End Sub
 
 #End Region

@@ -500,6 +500,8 @@ Partial Public Class frmShow
                     Timer_Song.Enabled = True
                     Resume_Elapsed()
                     countdown_Request_Command_AppResume()
+                    sheet_Request_Sheet(lorvitroComm_Sheet.eSheetAction.a_Resume)
+                    chord_Request_Chord(lorvitroComm_Chord.eChordAction.a_Resume)
                 Case eSongCommand.scStop
                     btnsongRestart.Visible = True
                     btnsongResume.Visible = True
