@@ -733,7 +733,7 @@ Public Class frmScene
     ''' closes only when Save succeeds.
     ''' </summary>
     Private Sub form_Closing(sender As Object, e As System.ComponentModel.CancelEventArgs) Handles Me.Closing
-        If DMXRepository.DMXConfig IsNot Nothing Then My.Settings.DMXConfig = DMXRepository.DMXConfig.XMLFile
+        If DMXRepository.DMXConfig IsNot Nothing Then My.Settings.DMXConfig = DMXRepository.DMXConfig.EntityName
         My.Settings.Save()
         If Me.isDirty Then
             Dim result As DialogResult = MessageBox.Show("You have unsaved changes. Would you like to save them before exiting?", "Save Changes", MessageBoxButtons.YesNoCancel, MessageBoxIcon.Warning)

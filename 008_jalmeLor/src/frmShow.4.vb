@@ -104,7 +104,7 @@ Partial Public Class frmShow
         ' Settings are saved before any component is terminated.
         My.MySettings.Default.FormPoint = Location
         If showconfig IsNot Nothing Then
-            My.MySettings.Default.ShowConfig = showconfig.XMLFile
+            My.MySettings.Default.ShowConfig = showconfig.EntityName
         End If
         My.MySettings.Default.Save()
 
