@@ -131,7 +131,7 @@ Partial Public Class clsMusicShow
         Try
             Dim rawSection As String = helpsection.ToString()
             Dim anchorFragment As String = If(Not String.IsNullOrWhiteSpace(rawSection), "#" & rawSection.TrimStart("#"c), "")
-            Dim helpUri As String = New Uri("file:///" & helpFilePath.Replace("\"c, "/"c)).AbsoluteUri & anchorFragment
+            Dim helpUri As String = New Uri("file:///" & helpFilePath.Replace("\"c, "/"c).TrimStart("/"c)).AbsoluteUri & anchorFragment
             Dim browserPath As String = WinEnviron.GetDefaultBrowserPath()
             If browserPath <> "cmd.exe" AndAlso File.Exists(browserPath) Then
                 Process.Start(browserPath, $"""{helpUri}""")
