@@ -852,6 +852,14 @@ Public Class ShowRepository
     Public Const MUSICSHOWWEBCONTENT As String = "https://www.vendor.example/musicshow/content/"
     Public Const MUSICSHOWWEBMANIFEST As String = "https://www.vendor.example/musicshow/content/content_manifest.json"
     Public Const MUSICSHOWWEBSUBSCRIBE As String = "https://www.vendor.example/subscribe.php"
+    ''' <summary>
+    ''' Unset (the default), every web URL stays as written. Set, from the environment variable
+    ''' MUSICSHOW_WEBHOST such as "http://127.0.0.1:8090", WebUrl sends each URL's path to that host.
+    ''' </summary>
+    Public Shared WebHost As String = Environment.GetEnvironmentVariable("MUSICSHOW_WEBHOST")
+    Public Shared Function WebUrl(url As String) As String
+        Return If(String.IsNullOrEmpty(WebHost), url, WebHost.TrimEnd("/"c) & New Uri(url).PathAndQuery)
+    End Function
     Public Const MUSICSHOWTITLE As String = "Music Show"
     Public Const MUSICSHOWDEVICEAUDIO As String = "Audio"
     Public Const MUSICSHOWDEVICECAMERA As String = "Camera"

@@ -698,7 +698,7 @@ Partial Public Class clsMusicShow
                         {"license_key", productNum}
                     }
                     Dim content As New FormUrlEncodedContent(values)
-                    Using response As HttpResponseMessage = Await client.PostAsync("https://www.musicshow-subscribe.example/subscribe.php", content)
+                    Using response As HttpResponseMessage = Await client.PostAsync(ShowRepository.WebUrl("https://www.musicshow-subscribe.example/subscribe.php"), content)
                         response.EnsureSuccessStatusCode()
                         Return True
                     End Using

@@ -141,7 +141,7 @@ Public Class clsContentManager
         Dim latestRemoteZipName As String = ""
         Dim latestRemoteVersion As String = ""
 
-        Dim manifestUrl As String = "https://content.example/musicshow/content/content_manifest.json"
+        Dim manifestUrl As String = ShowRepository.WebUrl("https://content.example/musicshow/content/content_manifest.json")
 
         ' --- CONNECTIVITY ERROR HANDLING START ---
         Try

@@ -83,7 +83,7 @@ Public Class frmDownLoadContent
                 Directory.CreateDirectory(MUSICSHOWSUPPORTCONTENT)
             End If
 
-            Dim url As String = "https://downloads.example/musicshow/content/" & Me.m_ZipName
+            Dim url As String = ShowRepository.WebUrl("https://downloads.example/musicshow/content/" & Me.m_ZipName)
             ' A false result means the user has already seen a message box about the cancel or the
             ' error.
             Dim success As Boolean = Await DownloadAndExtractAsync(url, finalExtractFolder, MUSICSHOWSUPPORTCONTENT, localDestPath, Me.cts.Token)
