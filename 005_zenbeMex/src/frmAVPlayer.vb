@@ -38,7 +38,7 @@ Public Class frmAVPlayer
         [Exit]()
     End Sub
     Private Sub Buttonhelp_Click(ByVal sender As Object, ByVal e As EventArgs) Handles ButtonHelp.Click
-        clsMusicShow.ShowHelp(clsMusicShow.eHelpSection.lorvitroMedia)
+        clsMusicShow.ShowHelp(clsMusicShow.eHelpSection.AV)
     End Sub
     Private Sub ButtonH_Click(ByVal sender As Object, ByVal e As EventArgs) Handles ButtonH.Click
         Service_Command_Ready()
@@ -78,14 +78,14 @@ Public Class frmAVPlayer
     Private Sub Process_Global_Exception(ex As System.Exception, context As String)
         Dim errorMessage As String = $"Unhandled Exception ({context}): {ex.Message}"
         If Not logger Is Nothing Then
-            logger.Logit(errorMessage, lorvitroMessages.lorvitroMessage.eSeverity.Emergency, NameOf(Process_Global_Exception))
-            logger.Logit($"Global Exception Stack Trace: {ex.StackTrace}", lorvitroMessages.lorvitroMessage.eSeverity.Emergency, NameOf(Process_Global_Exception))
+            logger.Logit(errorMessage, lorvitroMessages.lorvitroMessage.eSeverity.msError, NameOf(Process_Global_Exception))
+            logger.Logit($"Global Exception Stack Trace: {ex.StackTrace}", lorvitroMessages.lorvitroMessage.eSeverity.msError, NameOf(Process_Global_Exception))
             logger.Save_Messages()
         End If
         Environment.Exit(1)
     End Sub
     Public WithEvents logger As lorvitroClient_Log
-    Private Sub logger_init(Optional clientname As String = "", Optional diagmode As lorvitroComm.eDiagMode = lorvitroComm.eDiagMode.production, Optional realtimelogging As Boolean = False)
+    Private Sub logger_init(Optional clientname As String = "", Optional diagmode As lorvitroComm.eDiagMode = lorvitroComm.eDiagMode.dmNormal, Optional realtimelogging As Boolean = False)
         ' The handlers are registered before the logger exists. Process_Global_Exception checks
         ' for a missing logger, so a failure while creating the logger still ends the process.
         AddHandler System.Windows.Forms.Application.ThreadException, AddressOf Global_ThreadException_Handler
@@ -106,10 +106,10 @@ Public Class frmAVPlayer
     Public Overloads Sub logit(message As lorvitroMessages.lorvitroMessage, Optional responsereq As Boolean = False)
         logger?.Logit(message, responsereq)
     End Sub
-    Public Overloads Sub logit(message As String, Optional severity As lorvitroMessages.lorvitroMessage.eSeverity = lorvitroMessages.lorvitroMessage.eSeverity.Info, Optional responsereq As Boolean = False)
+    Public Overloads Sub logit(message As String, Optional severity As lorvitroMessages.lorvitroMessage.eSeverity = lorvitroMessages.lorvitroMessage.eSeverity.msInfo, Optional responsereq As Boolean = False)
         logger?.Logit(message, severity, responsereq)
     End Sub
-    Public Overloads Sub logit(stack As lorvitroMessages, Optional severity As lorvitroMessages.lorvitroMessage.eSeverity = lorvitroMessages.lorvitroMessage.eSeverity.Info)
+    Public Overloads Sub logit(stack As lorvitroMessages, Optional severity As lorvitroMessages.lorvitroMessage.eSeverity = lorvitroMessages.lorvitroMessage.eSeverity.msInfo)
         If Not stack Is Nothing AndAlso Not logger Is Nothing Then
             logger.Logit(stack, severity, NameOf(logit))
         End If
@@ -142,20 +142,20 @@ Public Class frmAVPlayer
             responseText = "request command " & cmd.Command.ToString & " received"
         End If
         Select Case cmd.Command
-            Case lorvitroComm.eStdCommand.exit
+            Case lorvitroComm.eStdCommand.cExit
                 Service_Command_Exit()
-            Case lorvitroComm.eStdCommand.status
+            Case lorvitroComm.eStdCommand.cStatus
                 Service_Command_Status()
-            Case lorvitroComm.eStdCommand.reposition
+            Case lorvitroComm.eStdCommand.cReposition
                 Service_Command_Reposition()
-            Case lorvitroComm.eStdCommand.ready
+            Case lorvitroComm.eStdCommand.cReady
                 Service_Command_Ready()
-            Case lorvitroComm.eStdCommand.controlmode
+            Case lorvitroComm.eStdCommand.cControlMode
                 Service_Command_ControlMode()
-            Case lorvitroComm.eStdCommand.minimize
+            Case lorvitroComm.eStdCommand.cMinimize
                 Service_Command_Minimize()
             Case Else
-                logit("unsupported command received:" & cmd.Command.ToString, lorvitroMessages.lorvitroMessage.eSeverity.Warning)
+                logit("unsupported command received:" & cmd.Command.ToString, lorvitroMessages.lorvitroMessage.eSeverity.msWarn)
         End Select
         SendResponse(responseText, senderName)
     End Sub
@@ -166,7 +166,7 @@ Public Class frmAVPlayer
             Service_rqDeviceCues(devices)
         End If
     End Sub
-    Private Sub comm_Init(Optional diagmode As lorvitroComm.eDiagMode = lorvitroComm.eDiagMode.production)
+    Private Sub comm_Init(Optional diagmode As lorvitroComm.eDiagMode = lorvitroComm.eDiagMode.dmNormal)
         djslcomm_avp = New lorvitroComm_AVPlayer(diagmode, False)
         djslcomm_avp.Initialize()
     End Sub
@@ -333,7 +333,7 @@ Public Class frmAVPlayer
     End Sub
 
     Private Sub VideoHandler_VideoError(sender As Object, e As String) Handles VideoHandler.VideoError
-        logit(VideoHandler_SourceName(sender) & " VideoError:" & e, lorvitroMessages.lorvitroMessage.eSeverity.Warning)
+        logit(VideoHandler_SourceName(sender) & " VideoError:" & e, lorvitroMessages.lorvitroMessage.eSeverity.msWarn)
     End Sub
     Private Sub VideoHandler_VideoMessage(sender As Object, e As String) Handles VideoHandler.VideoMessage
         logit(VideoHandler_SourceName(sender) & " VideoMessage:" & e)
@@ -403,13 +403,13 @@ Public Class frmAVPlayer
                         WMP.Ctlcontrols.stop()
                     End If
                 Catch ex As Exception
-                    logit($"WMP stop warning: {ex.Message}", lorvitroMessages.lorvitroMessage.eSeverity.Warning)
+                    logit($"WMP stop warning: {ex.Message}", lorvitroMessages.lorvitroMessage.eSeverity.msWarn)
                 End Try
                 logit("skipping wmp.close()")
 
                 logit("shutting down wmp - complete")
             Catch ex As Exception
-                logit($"WMP overall shutdown error: {ex.Message}", lorvitroMessages.lorvitroMessage.eSeverity.Emergency)
+                logit($"WMP overall shutdown error: {ex.Message}", lorvitroMessages.lorvitroMessage.eSeverity.msError)
             End Try
         End If
         logit("shutting down video handler")
@@ -540,15 +540,15 @@ Public Class frmAVPlayer
         Me.currentAudioCue = cue
         ' Only play, showloop and stop do anything. Any other action only replaces
         ' currentAudioCue.
-        If Me.currentAudioCue.Action = ShowCue.eCueAction.play OrElse Me.currentAudioCue.Action = ShowCue.eCueAction.showloop Then
+        If Me.currentAudioCue.Action = ShowCue.eCueAction.play OrElse Me.currentAudioCue.Action = ShowCue.eCueAction.Loop Then
             logit("audio play received for file:" + cue.File)
             If ShowRepository.Current.ExistsAudioEntry(Me.currentAudioCue.File) Then
                 Dim audiopath As String = ShowRepository.Current.GetAudioEntry(cue.File).FullPath
                 ' Cue volume 0–100 is scaled to 0.0–1.0 for the player; for example, 75 becomes
                 ' 0.75. The last argument is True only for showloop.
-                audioPlayback.PlayFile(audiopath, CSng(Me.currentAudioCue.Volume / 100), Me.currentAudioCue.Action = ShowCue.eCueAction.showloop)
+                audioPlayback.PlayFile(audiopath, CSng(Me.currentAudioCue.Volume / 100), Me.currentAudioCue.Action = ShowCue.eCueAction.Loop)
             Else
-                logit("invalid media file specified for audio", lorvitroMessages.lorvitroMessage.eSeverity.Warning)
+                logit("invalid media file specified for audio", lorvitroMessages.lorvitroMessage.eSeverity.msWarn)
             End If
         End If
         If Me.currentAudioCue.Action = ShowCue.eCueAction.stop Then
@@ -563,7 +563,7 @@ Public Class frmAVPlayer
     ''' </summary>
     Private Sub Service_DeviceCues(cues As ShowCues)
         If (cues Is Nothing) Then
-            logit("cues request is nothing", lorvitroMessages.lorvitroMessage.eSeverity.Warning)
+            logit("cues request is nothing", lorvitroMessages.lorvitroMessage.eSeverity.msWarn)
             Exit Sub
         End If
         If cues.DevicecueExists(Of SlideCue)() Then
@@ -593,7 +593,7 @@ Public Class frmAVPlayer
     ''' </summary>
     Private Sub Service_rqCameras(rqcameras As lorvitroComm_AVPlayer.rqCameras)
         If (rqcameras Is Nothing) Then
-            logit("cameras request is nothing", lorvitroMessages.lorvitroMessage.eSeverity.Warning)
+            logit("cameras request is nothing", lorvitroMessages.lorvitroMessage.eSeverity.msWarn)
             Exit Sub
         End If
         Cameras = rqcameras.Cameras
@@ -602,16 +602,16 @@ Public Class frmAVPlayer
     Private Sub Service_Slide(ByVal cue As SlideCue)
         logit("service slide cue received")
         logit(cue.Status)
-        If cue.Action = ShowCue.eCueAction.play OrElse cue.Action = ShowCue.eCueAction.showloop Then
+        If cue.Action = ShowCue.eCueAction.play OrElse cue.Action = ShowCue.eCueAction.Loop Then
             If ShowRepository.Current.ExistsSlideShowEntry(cue.File) Then
                 slideManager.Initialize(Me.Size, cue.Layout)
-                slideEngine.Play(cue.File, cue.Action = ShowCue.eCueAction.showloop)
+                slideEngine.Play(cue.File, cue.Action = ShowCue.eCueAction.Loop)
                 With Me.pbSlides
                     .Visible = True
                     .BringToFront()
                 End With
             Else
-                logit("invalid media file specified for slide", lorvitroMessages.lorvitroMessage.eSeverity.Warning)
+                logit("invalid media file specified for slide", lorvitroMessages.lorvitroMessage.eSeverity.msWarn)
             End If
         ElseIf cue.Action = ShowCue.eCueAction.stop Then
             If Not slideEngine Is Nothing Then
@@ -658,13 +658,13 @@ Public Class frmAVPlayer
                         .BringToFront()
                     End With
                 Else
-                    logit("invalid media file specified for still", lorvitroMessages.lorvitroMessage.eSeverity.Warning)
+                    logit("invalid media file specified for still", lorvitroMessages.lorvitroMessage.eSeverity.msWarn)
                     ' Exits before Status_Still, so an invalid still sends no media status.
                     Exit Sub
                 End If
             ' Remove only hides the panel. The image and Tag stay, so showing the same file again
             ' skips the reload.
-            ElseIf .Action = ShowCue.eCueAction.remove Then
+            ElseIf .Action = ShowCue.eCueAction.Hide Then
                 Me.imgstill.Visible = False
             End If
         End With
@@ -677,7 +677,7 @@ Public Class frmAVPlayer
             ' Action is tested as bit flags, so one cue can combine steps. They run in this order:
             ' layout, pause, volume, show, loop mode, stage, play. Remove overrides everything
             ' else and returns without sending media status.
-            If .Action And ShowCue.eCueAction.remove Then
+            If .Action And ShowCue.eCueAction.Hide Then
                 Me.WMP.Visible = False
                 Me.WMP.uiMode = "invisible"
                 Me.WMP.Ctlcontrols.stop()
@@ -691,24 +691,24 @@ Public Class frmAVPlayer
                 If ShowRepository.Current.ExistsWMPVideoEntry(.File) Then
                     wmpfile = ShowRepository.Current.GetWMPVideoEntry(.File).FullPath
                 Else
-                    logit("invalid media file specified for WMP: " + Me.currentWmpCue.File, lorvitroMessages.lorvitroMessage.eSeverity.Warning)
+                    logit("invalid media file specified for WMP: " + Me.currentWmpCue.File, lorvitroMessages.lorvitroMessage.eSeverity.msWarn)
                     Return
                 End If
             End If
-            logit($"evaluated to wmpfile: {wmpfile} for action: {.Action.ToString}", lorvitroMessages.lorvitroMessage.eSeverity.Info)
-            If .Action And (ShowCue.eCueAction.show Or ShowCue.eCueAction.play Or ShowCue.eCueAction.showloop Or ShowCue.eCueAction.stage) Then
+            logit($"evaluated to wmpfile: {wmpfile} for action: {.Action.ToString}", lorvitroMessages.lorvitroMessage.eSeverity.msInfo)
+            If .Action And (ShowCue.eCueAction.show Or ShowCue.eCueAction.play Or ShowCue.eCueAction.Loop Or ShowCue.eCueAction.Load) Then
                 Me.WMP.stretchToFit = True
                 wmpmanager.Initialize(Me.Size, cue.Layout)
             End If
             If (.Action And ShowCue.eCueAction.pause) OrElse (.Action And ShowCue.eCueAction.stop) Then
                 Me.WMP.Ctlcontrols.pause()
             End If
-            If .Action And ShowCue.eCueAction.voldown Then
+            If .Action And ShowCue.eCueAction.Restart Then
                 Me.WMP.Ctlcontrols.stop()
                 Me.WMP.Ctlcontrols.play()
                 Me.WMP.settings.volume = Me.currentWmpCue.Volume
             End If
-            If .Action And ShowCue.eCueAction.volup Then
+            If .Action And ShowCue.eCueAction.Resume Then
                 Me.WMP.Ctlcontrols.play()
                 Me.WMP.settings.volume = Me.currentWmpCue.Volume
             End If
@@ -720,8 +720,8 @@ Public Class frmAVPlayer
             End If
             ' Loop mode is set on every cue that is not a remove, so any cue without showloop
             ' turns looping off.
-            Me.WMP.settings.setMode("loop", CBool(.Action And ShowCue.eCueAction.showloop))
-            If .Action And ShowCue.eCueAction.stage Then
+            Me.WMP.settings.setMode("loop", CBool(.Action And ShowCue.eCueAction.Loop))
+            If .Action And ShowCue.eCueAction.Load Then
                 ' stage media 
                 Dim cued As WMPLib.IWMPMedia
                 ' Staging loads the media as currentMedia without starting it, because autoStart
@@ -733,7 +733,7 @@ Public Class frmAVPlayer
                 End If
                 Me.WMP.settings.volume = Me.currentWmpCue.Volume
             End If
-            If .Action And (ShowCue.eCueAction.play Or ShowCue.eCueAction.showloop) Then
+            If .Action And (ShowCue.eCueAction.play Or ShowCue.eCueAction.Loop) Then
                 Me.WMP.Visible = True
                 Me.WMP.BringToFront()
                 Me.WMP.uiMode = "none"
@@ -802,11 +802,11 @@ Public Class frmAVPlayer
             countoferrors = .Error.errorCount
             For i = 1 To countoferrors
                 message = .Error(i)
-                logit("WMP_Error: Code(" & message.errorCode & "),Desc(" & message.errorDescription & "),Remedy(" & message.remedy & ")", lorvitroMessages.lorvitroMessage.eSeverity.Emergency)
+                logit("WMP_Error: Code(" & message.errorCode & "),Desc(" & message.errorDescription & "),Remedy(" & message.remedy & ")", lorvitroMessages.lorvitroMessage.eSeverity.msError)
             Next
         End With
     End Sub
-    Private Sub WMP_StatusChange(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub WMP_StatusChange(ByVal sender As Object, ByVal e As System.EventArgs) Handles WMP.StatusChange
         If Not _isClosing Then
             Respond_Media()
         End If
@@ -918,7 +918,7 @@ Public Class frmAVPlayer
         Select Case Me.currentCameraCue.Action
             Case ShowCue.eCueAction.none
                 Exit Sub
-            Case ShowCue.eCueAction.remove, ShowCue.eCueAction.stop
+            Case ShowCue.eCueAction.Hide, ShowCue.eCueAction.stop
                 ' Stop and remove act only for Camera0, an empty name, or the camera of the ready
                 ' cue; any other name is ignored. The panel is hidden and cleared before the
                 ' await.
@@ -929,7 +929,7 @@ Public Class frmAVPlayer
                     Me._cameraready = False
                     Me.readycue = Nothing
                 End If
-            Case ShowCue.eCueAction.assign
+            Case ShowCue.eCueAction.Ready
                 ' Camera0 is never started. An Index of -1 from ByAssignment means no camera has
                 ' that assignment, and the cue is dropped.
                 If Me.currentCameraCue.CameraName <> "Camera0" AndAlso Me.Cameras.ByAssignment(Me.currentCameraCue.CameraName).Index > -1 Then
@@ -952,7 +952,7 @@ Public Class frmAVPlayer
                         Me.pbCameraOutput.Visible = True
                         Me.pbCameraOutput.BringToFront()
                     Else
-                        logit("camera display received but camera not ready", lorvitroMessages.lorvitroMessage.eSeverity.Warning)
+                        logit("camera display received but camera not ready", lorvitroMessages.lorvitroMessage.eSeverity.msWarn)
                         Me.readycue = Me.currentCameraCue
                         Me.pbCameraOutput.Visible = False
                         Me.pbCameraOutput.Image = Nothing
@@ -967,14 +967,14 @@ Public Class frmAVPlayer
     End Sub
     Private Async Sub Service_rqDeviceCues(ByVal rqcues As lorvitroComm.rqDeviceCues)
         If (rqcues Is Nothing) Then
-            logit("cues request is nothing", lorvitroMessages.lorvitroMessage.eSeverity.Warning)
+            logit("cues request is nothing", lorvitroMessages.lorvitroMessage.eSeverity.msWarn)
             Exit Sub
         End If
         Service_DeviceCues(rqcues.DeviceCues)
     End Sub
     Private Async Sub Service_rqScene(ByVal rqscene As lorvitroComm.rqScene)
         If (rqscene Is Nothing) Then
-            logit("scene request is nothing", lorvitroMessages.lorvitroMessage.eSeverity.Warning)
+            logit("scene request is nothing", lorvitroMessages.lorvitroMessage.eSeverity.msWarn)
             Exit Sub
         End If
         Service_DeviceCues(rqscene.Scene.ShowCues)

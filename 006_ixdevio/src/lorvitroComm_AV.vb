@@ -1,10 +1,10 @@
 ''' <summary>
-''' Pipe client fixed to the valreBex server; callers never supply a server name.
+''' Pipe client fixed to the AV player's server (zenbeMex); callers never supply a server name.
 ''' </summary>
 Public Class lorvitroComm_AV
     Inherits lorvitroComm
 
-    Const SERVER_NAME As String = "valreBex"
+    Const SERVER_NAME As String = "zenbeMex"
 
     Public Sub New(ByVal diagmode As eDiagMode, Optional realtimelogging As Boolean = False)
         MyBase.New(diagmode, realtimelogging)
