@@ -10,41 +10,39 @@ Public Class AudioPlayer
 
     Private output As WaveOutEvent
     Private reader As IDisposable
-    Private _path As String
-    Private _volume As Single
     Private _loop As Boolean
 
     Public Sub PlayFile(path As String, volume As Single, [loop] As Boolean)
         StopPlayback()
-        _path = path
-        _volume = volume
-        _loop = [loop]
-        Start()
-    End Sub
-
-    Private Sub Start()
         Close()
+        _loop = [loop]
         Dim source As ISampleProvider
-        If IO.Path.GetExtension(_path).ToLowerInvariant() = ".mp3" Then
-            Dim mp3 As New Mp3Samples(_path)
+        If IO.Path.GetExtension(path).ToLowerInvariant() = ".mp3" Then
+            Dim mp3 As New Mp3Samples(path)
             reader = mp3.File
             source = mp3
         Else
-            Dim wav As New WaveFileReader(_path)
+            Dim wav As New WaveFileReader(path)
             reader = wav
             source = wav.ToSampleProvider()
         End If
         output = New WaveOutEvent()
         AddHandler output.PlaybackStopped, AddressOf Output_PlaybackStopped
-        output.Init(New SampleProviders.VolumeSampleProvider(source) With {.Volume = _volume})
+        Dim scaled As New SampleProviders.VolumeSampleProvider(source) With {.Volume = volume}
+        output.Init(scaled.ToWaveProvider())
         output.Play()
     End Sub
 
     ''' <summary>
-    ''' Raised when the file ends or StopPlayback stops it; only the current output is restarted.
+    ''' Raised when the file ends or StopPlayback stops it. A loop rewinds the file (both readers
+    ''' have a Position) and plays on; only the current output loops.
     ''' </summary>
     Private Sub Output_PlaybackStopped(sender As Object, e As StoppedEventArgs)
-        If _loop AndAlso sender Is output Then Start()
+        If _loop AndAlso sender Is output Then
+            Dim file As Object = reader
+            file.Position = 0
+            output.Play()
+        End If
     End Sub
 
     Public Sub StopPlayback()
