@@ -198,6 +198,7 @@ Public Class AVTests
     Public Sub StandardCommandsReadyControlModeRepositionAndExit()
         Open()
         Dim command = Sub(c As lorvitroComm.eStdCommand) Handler("comm_command_request").Invoke(player, {New lorvitroComm.rqCommand(c), "tests"})
+        command(lorvitroComm.eStdCommand.cStatus)
         command(lorvitroComm.eStdCommand.cReady)
         Assert.False(Part("Buttone").Visible)
         command(lorvitroComm.eStdCommand.cControlMode)
@@ -208,6 +209,16 @@ Public Class AVTests
         command(lorvitroComm.eStdCommand.cExit)
         Pump(200)
         Assert.True(player.IsDisposed)
+    End Sub
+
+    <Fact>
+    Public Sub PlayerSupportDialogReturnsTheChosenCommand()
+        Using dialog As New valreBex.frmPlayerSupport
+            dialog.Show()
+            DirectCast(dialog.Controls("btnreposition"), Button).PerformClick()
+            Assert.Equal(DialogResult.OK, dialog.DialogResult)
+            Assert.Equal(valreBex.frmPlayerSupport.ePlayerCommand.Reposition, dialog.SelectedCommand)
+        End Using
     End Sub
 
     ''' <summary>
