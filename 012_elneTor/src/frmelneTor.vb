@@ -73,7 +73,7 @@ Public Class frmelneTor
 #Region " HID "
 
     Private Sub HIDRelay_Connected() Handles HIDRelay.Connected
-        logit("hid connected", djslMessages.djslMessage.eSeverity.debug)
+        logit("hid connected", lorvitroMessages.lorvitroMessage.eSeverity.msInfo)
         ' Invoke runs the enable on the form's thread, whichever thread raises Connected.
         Me.Invoke(
             Sub()
@@ -82,25 +82,25 @@ Public Class frmelneTor
     End Sub
 
     Private Sub HIDRelay_InError(message As String) Handles HIDRelay.InError
-        logit("hid error:" & message, djslMessages.djslMessage.eSeverity.err)
+        logit("hid error:" & message, lorvitroMessages.lorvitroMessage.eSeverity.msError)
 
     End Sub
 
     Private Sub HIDRelay_Init()
         HIDRelay = New HIDRelay()
-        logit("HIDRelay initialized", djslMessages.djslMessage.eSeverity.debug)
+        logit("HIDRelay initialized", lorvitroMessages.lorvitroMessage.eSeverity.msInfo)
     End Sub
 
     Private Sub HIDRelay_Message(message As String) Handles HIDRelay.Message
-        logit("hid message:" & message, djslMessages.djslMessage.eSeverity.debug)
+        logit("hid message:" & message, lorvitroMessages.lorvitroMessage.eSeverity.msInfo)
     End Sub
 
     Private Sub HIDRelay_Term()
-        logit("hidrelay finis", djslMessages.djslMessage.eSeverity.debug)
+        logit("hidrelay finis", lorvitroMessages.lorvitroMessage.eSeverity.msInfo)
         If HIDRelay Is Nothing Then
-            logit("hidrelay released", djslMessages.djslMessage.eSeverity.debug)
+            logit("hidrelay released", lorvitroMessages.lorvitroMessage.eSeverity.msInfo)
         Else
-            logit("hidrelay releasing", djslMessages.djslMessage.eSeverity.debug)
+            logit("hidrelay releasing", lorvitroMessages.lorvitroMessage.eSeverity.msInfo)
             HIDRelay.Close()
             ' Clearing the field lets later Nothing checks treat the relay as released.
             HIDRelay = Nothing
@@ -128,8 +128,8 @@ Public Class frmelneTor
         Dim errorMessage As String = $"Unhandled Exception ({context}): {ex.Message}"
 
         If logger IsNot Nothing Then
-            logger.Logit(errorMessage, djslMessages.djslMessage.eSeverity.err, "Process_Global_Exception")
-            logger.Logit($"Global Exception Stack Trace: {ex.StackTrace}", djslMessages.djslMessage.eSeverity.err, "Process_Global_Exception")
+            logger.Logit(errorMessage, lorvitroMessages.lorvitroMessage.eSeverity.msError, "Process_Global_Exception")
+            logger.Logit($"Global Exception Stack Trace: {ex.StackTrace}", lorvitroMessages.lorvitroMessage.eSeverity.msError, "Process_Global_Exception")
             logger.Save_Messages()
         End If
 
@@ -138,20 +138,20 @@ Public Class frmelneTor
         Environment.Exit(1)
     End Sub
 
-    Public WithEvents logger As djslClient_Log
+    Public WithEvents logger As lorvitroClient_Log
 
-    Private Sub logger_init(Optional clientname As String = "", Optional diagmode As djslComm.eDiagMode = djslComm.eDiagMode.trace, Optional realtimelogging As Boolean = False)
+    Private Sub logger_init(Optional clientname As String = "", Optional diagmode As lorvitroComm.eDiagMode = lorvitroComm.eDiagMode.dmTrace, Optional realtimelogging As Boolean = False)
         ' These handlers are attached before the logger exists; an exception in between still
         ' exits, just without a log entry.
         AddHandler Application.ThreadException, AddressOf Global_ThreadException_Handler
         AddHandler AppDomain.CurrentDomain.UnhandledException, AddressOf Global_UnhandledException_Handler
 
-        logger = New djslClient_Log(Me, clientname, diagmode, realtimelogging, Nothing)
+        logger = New lorvitroClient_Log(Me, clientname, diagmode, realtimelogging, Nothing)
         logger.FlushStartupEvents()
     End Sub
 
     Private Sub logger_Term()
-        logit("terminating logger", djslMessages.djslMessage.eSeverity.debug)
+        logit("terminating logger", lorvitroMessages.lorvitroMessage.eSeverity.msInfo)
         ' Logger errors are swallowed so closing always completes.
         Try
             If logger IsNot Nothing Then logger.Term()
@@ -159,15 +159,15 @@ Public Class frmelneTor
         End Try
     End Sub
 
-    Public Overloads Sub logit(message As djslMessages.djslMessage, Optional responsereq As Boolean = False)
-        If logger IsNot Nothing Then logger.Logit(message, responsereq)
+    Public Overloads Sub logit(message As lorvitroMessages.lorvitroMessage, Optional responsereq As Boolean = False)
+        If logger IsNot Nothing Then logger.Logit(message)
     End Sub
 
-    Public Overloads Sub logit(message As String, Optional severity As djslMessages.djslMessage.eSeverity = djslMessages.djslMessage.eSeverity.debug, Optional responsereq As Boolean = False)
-        If logger IsNot Nothing Then logger.Logit(message, severity, responsereq)
+    Public Overloads Sub logit(message As String, Optional severity As lorvitroMessages.lorvitroMessage.eSeverity = lorvitroMessages.lorvitroMessage.eSeverity.msInfo, Optional responsereq As Boolean = False)
+        If logger IsNot Nothing Then logger.Logit(message, severity)
     End Sub
 
-    Public Overloads Sub logit(stack As djslMessages, Optional severity As djslMessages.djslMessage.eSeverity = djslMessages.djslMessage.eSeverity.debug)
+    Public Overloads Sub logit(stack As lorvitroMessages, Optional severity As lorvitroMessages.lorvitroMessage.eSeverity = lorvitroMessages.lorvitroMessage.eSeverity.msInfo)
         If stack IsNot Nothing Then
             If logger IsNot Nothing Then logger.Logit(stack, severity, "logit")
         End If
@@ -180,47 +180,47 @@ Public Class frmelneTor
     Private Sub SendResponse(responseText As String, senderName As String)
         If Not String.IsNullOrEmpty(responseText) Then
             logit("response requested from:" & senderName)
-            djslcomm_switch.Respond_Message(New djslComm.rsMessage(responseText), senderName)
+            djslcomm_switch.Respond_Message(New lorvitroComm.rsMessage(responseText), senderName)
         End If
     End Sub
 
-    Public WithEvents djslcomm_switch As djslComm_Switch
+    Public WithEvents djslcomm_switch As lorvitroComm_Switch
 
 
-    Private Sub comm_command_request(cmd As djslComm.rqCommand, sendername As String) Handles djslcomm_switch.comm_command_request
+    Private Sub comm_command_request(cmd As lorvitroComm.rqCommand, sendername As String) Handles djslcomm_switch.comm_command_request
         Dim response As String = ""
-        logit("typed command request received from:" & sendername, djslMessages.djslMessage.eSeverity.detail)
-        logit(cmd.DisplayString, djslMessages.djslMessage.eSeverity.detail)
+        logit("typed command request received from:" & sendername, lorvitroMessages.lorvitroMessage.eSeverity.msInfo)
+        logit(cmd.DisplayString, lorvitroMessages.lorvitroMessage.eSeverity.msInfo)
 
         ' The response text stays empty unless the request asked for one, and SendResponse sends
         ' nothing for empty text.
         If cmd.RespReq Then response = "request command " & cmd.Command.ToString & " received"
         Select Case cmd.Command
-            Case djslComm.eStdCommand.exit
+            Case lorvitroComm.eStdCommand.cExit
                 Service_Command_Exit()
 
-            Case djslComm.eStdCommand.status
+            Case lorvitroComm.eStdCommand.cStatus
                 Service_Command_Status()
 
-            Case djslComm.eStdCommand.position
+            Case lorvitroComm.eStdCommand.cReposition
                 Service_Command_Reposition()
 
-            Case djslComm.eStdCommand.ready
+            Case lorvitroComm.eStdCommand.cReady
                 Service_Command_Ready()
 
-            Case djslComm.eStdCommand.control
+            Case lorvitroComm.eStdCommand.cControlMode
                 Service_Command_ControlMode()
 
-            Case djslComm.eStdCommand.minimize
+            Case lorvitroComm.eStdCommand.cMinimize
                 Service_Command_Minimize()
 
             Case Else
-                logit("unsupported command received:" & cmd.Command.ToString, djslMessages.djslMessage.eSeverity.warning)
+                logit("unsupported command received:" & cmd.Command.ToString, lorvitroMessages.lorvitroMessage.eSeverity.msWarn)
         End Select
         SendResponse(response, sendername)
     End Sub
 
-    Private Sub comm_devicecues_request(rqdevicecues As djslComm.rqDeviceCues, senderName As String) Handles djslcomm_switch.comm_devicecues_request
+    Private Sub comm_devicecues_request(rqdevicecues As lorvitroComm.rqDeviceCues, senderName As String) Handles djslcomm_switch.comm_devicecues_request
         If rqdevicecues IsNot Nothing AndAlso rqdevicecues.DeviceCues IsNot Nothing Then
 
             Dim deviceCue As ShowCue = Nothing
@@ -241,12 +241,12 @@ Public Class frmelneTor
         End If
     End Sub
 
-    Private Sub comm_Init(Optional diagmode As djslComm.eDiagMode = djslComm.eDiagMode.trace)
-        djslcomm_switch = New djslComm_Switch(diagmode, False)
+    Private Sub comm_Init(Optional diagmode As lorvitroComm.eDiagMode = lorvitroComm.eDiagMode.dmTrace)
+        djslcomm_switch = New lorvitroComm_Switch(diagmode, False)
         djslcomm_switch.Initialize()
     End Sub
 
-    Private Sub comm_message(stack As djslMessages) Handles djslcomm_switch.Messages
+    Private Sub comm_message(stack As lorvitroMessages) Handles djslcomm_switch.Messages
         logit(stack)
     End Sub
 
@@ -256,7 +256,7 @@ Public Class frmelneTor
         Close()
     End Sub
 
-    Private Sub comm_scene_request(scene As djslComm.rqScene, senderName As String) Handles djslcomm_switch.comm_scene_request
+    Private Sub comm_scene_request(scene As lorvitroComm.rqScene, senderName As String) Handles djslcomm_switch.comm_scene_request
         If scene IsNot Nothing AndAlso scene.Scene IsNot Nothing AndAlso scene.Scene.ShowCues IsNot Nothing Then
             Dim deviceCue As ShowCue = Nothing
             For Each sc As Object In scene.Scene.ShowCues
@@ -289,7 +289,7 @@ Public Class frmelneTor
 #Region " Commands "
 
     Private Sub Service_Command_ControlMode()
-        logit("controlmode enabled", djslMessages.djslMessage.eSeverity.debug)
+        logit("controlmode enabled", lorvitroMessages.lorvitroMessage.eSeverity.msInfo)
 
         With Buttone
             .Enabled = True
@@ -320,7 +320,7 @@ Public Class frmelneTor
     End Sub
 
     Private Sub Service_Command_Ready()
-        logit("before ready: position(" & Me.Location.ToString & ") current size(" & Me.Size.ToString & ")", djslMessages.djslMessage.eSeverity.debug)
+        logit("before ready: position(" & Me.Location.ToString & ") current size(" & Me.Size.ToString & ")", lorvitroMessages.lorvitroMessage.eSeverity.msInfo)
 
         ButtonH.Hide()
         Buttonm.Hide()
@@ -333,7 +333,7 @@ Public Class frmelneTor
         Me.FormBorderStyle = FormBorderStyle.FixedDialog
         Me.Text = ""
         Service_Command_Ready_special()
-        logit("after ready: position(" & Me.Location.ToString & ") current size(" & Me.Size.ToString & ")", djslMessages.djslMessage.eSeverity.debug)
+        logit("after ready: position(" & Me.Location.ToString & ") current size(" & Me.Size.ToString & ")", lorvitroMessages.lorvitroMessage.eSeverity.msInfo)
     End Sub
 
     Private Sub Service_Command_Reposition(Optional notify As Boolean = True)
@@ -359,8 +359,8 @@ Public Class frmelneTor
     End Sub
 
     Private Sub Service_Command_Status()
-        logit("--Status--", djslMessages.djslMessage.eSeverity.debug, True)
-        Dim stack As New djslMessages(Me.Name)
+        logit("--Status--", lorvitroMessages.lorvitroMessage.eSeverity.msInfo, True)
+        Dim stack As New lorvitroMessages(Me.Name)
 
         stack.StoreTitled("version", My.Application.Info.Version.ToString, "Service_Command_Status")
         stack.StoreTitled("build", Trim(My.Resources.BuildData.Replace(vbCr, "").Replace(vbLf, "")), "Service_Command_Status")
@@ -376,7 +376,7 @@ Public Class frmelneTor
 #Region " Service "
 
     Private Sub [Exit]()
-        logit("exit", djslMessages.djslMessage.eSeverity.debug)
+        logit("exit", lorvitroMessages.lorvitroMessage.eSeverity.msInfo)
         Me.Close()
     End Sub
 
@@ -386,22 +386,22 @@ Public Class frmelneTor
 
     Private Sub Service_Command_Reposition_special(notify As Boolean)
         If notify Then
-            logit("responding with activate", djslMessages.djslMessage.eSeverity.debug)
+            logit("responding with activate", lorvitroMessages.lorvitroMessage.eSeverity.msInfo)
             djslcomm_switch.Respond_Command_Activate(Me.Text, "")
         End If
     End Sub
 
-    Private Sub Service_Command_Status_special(stack As djslMessages)
+    Private Sub Service_Command_Status_special(stack As lorvitroMessages)
         If HIDRelay IsNot Nothing Then
             stack.Chain(HIDRelay.Status, "Service_Command_Status_special")
-            For Each msg In HIDRelay.djslMessages
-                stack.StoreTitled("HIDRelay queue", msg.ToFormat(djslMessages.djslMessage.ePresentationFormat.text, 0), "Service_Command_Status_special")
+            For Each msg In HIDRelay.lorvitroMessages
+                stack.StoreTitled("HIDRelay queue", msg.ToFormat(lorvitroMessages.lorvitroMessage.ePresentationFormat.pfMessage, 0), "Service_Command_Status_special")
             Next
         Else
             stack.Store("hid not connected", "Service_Command_Status_special")
         End If
 
-        Dim ports = New WinEnviron.Ports(WinEnviron.Ports.PortType.hid, "*")
+        Dim ports = New WinEnviron.Ports(WinEnviron.Ports.PortType.ptHID, "*")
         stack.Chain(ports.Status, "Service_Command_Status_special")
 
         stack.Chain(repository.Status, "Service_Command_Status_special")
@@ -425,7 +425,7 @@ Public Class frmelneTor
             logit(currentConfig.Status)
             currentConfig.Initialize_Buttons(gbscenes)
         Else
-            logit("device control/presets not loaded", djslMessages.djslMessage.eSeverity.warning)
+            logit("device control/presets not loaded", lorvitroMessages.lorvitroMessage.eSeverity.msWarn)
         End If
     End Sub
 
@@ -444,7 +444,7 @@ Public Class frmelneTor
         MessageBox.Show(message, caption, MessageBoxButtons.OK)
     End Sub
     Private Sub Form_Closing(sender As Object, e As FormClosingEventArgs) Handles MyBase.FormClosing
-        logit("closing", djslMessages.djslMessage.eSeverity.debug)
+        logit("closing", lorvitroMessages.lorvitroMessage.eSeverity.msInfo)
         ' Relay and comm are shut down before the logger so their shutdown messages are still
         ' recorded.
         HIDRelay_Term()
@@ -468,7 +468,7 @@ Public Class frmelneTor
         ' Without KeyPreview the form never sees Ctrl+V while a button has focus.
         Me.KeyPreview = True 'else control-V won't work as form KeyPress event disabled 
 
-        logit("ctrl-v for diag mode enabled", djslMessages.djslMessage.eSeverity.debug)
+        logit("ctrl-v for diag mode enabled", lorvitroMessages.lorvitroMessage.eSeverity.msInfo)
         ' Control mode is turned on here only when the form was not launched by a client.
         If Not djslcomm_switch.Client_Launched Then Service_Command_ControlMode()
 
@@ -501,7 +501,7 @@ Public Class frmelneTor
 
         ' Without a config the scene buttons keep their designer defaults.
         If currentConfig Is Nothing Then
-            logit("device control/presets not loaded", djslMessages.djslMessage.eSeverity.err)
+            logit("device control/presets not loaded", lorvitroMessages.lorvitroMessage.eSeverity.msError)
             Exit Sub
         End If
 
@@ -566,7 +566,7 @@ Public Class frmelneTor
     Private Sub Manage_USB()
         '   prompt for desired hiddevice if more than one available
 
-        Dim response As New djslMessages(Me.Name, djslMessages.djslMessage.eMessageType.Response)
+        Dim response As New lorvitroMessages(Me.Name, lorvitroMessages.lorvitroMessage.eMessageType.General)
         Dim slct As String = String.Empty
         Dim wrk As New Dictionary(Of String, Device)
 
@@ -585,7 +585,7 @@ Public Class frmelneTor
         Dim ports = New WinEnviron.Ports()
         Dim matcheddevices As New List(Of String)
 
-        For Each port In ports.Ports
+        For Each port In ports.PortList
             ' A port matches only when its name equals a device type name such as usbrelay4,
             ' ignoring case.
             If wrk.ContainsKey(port.Name.ToLower) Then
@@ -602,7 +602,7 @@ Public Class frmelneTor
 
         Select Case matcheddevices.Count
             Case 0
-                logit("no matching usb devices found", djslMessages.djslMessage.eSeverity.warning)
+                logit("no matching usb devices found", lorvitroMessages.lorvitroMessage.eSeverity.msWarn)
             Case 1
                 switchDevice = wrk.Item(matcheddevices.Item(0).ToString.ToLower)
                 slct = matcheddevices.Item(0).ToString
@@ -619,7 +619,7 @@ Public Class frmelneTor
 
 
         If switchDevice Is Nothing Then
-            logit("no device selected", djslMessages.djslMessage.eSeverity.warning)
+            logit("no device selected", lorvitroMessages.lorvitroMessage.eSeverity.msWarn)
             lblstate.Text = HIDRelay.State
             lblstate.BackColor = Color.LightPink
             LblName.Text = "unknown/unknown"
@@ -629,7 +629,7 @@ Public Class frmelneTor
         End If
 
         If HIDRelay IsNot Nothing AndAlso HIDRelay.IsConnected Then
-            logit("resetting HID", djslMessages.djslMessage.eSeverity.debug)
+            logit("resetting HID", lorvitroMessages.lorvitroMessage.eSeverity.msInfo)
             ' An eight-zero 8-channel cue goes to the board before a new HIDRelay replaces the
             ' connected one.
             Service_Switch(New USBRelay8Cue("0,0,0,0,0,0,0,0")) 'reset relay
@@ -661,7 +661,7 @@ Public Class frmelneTor
         ' This check comes before _value is touched, so an ignored cue leaves the display
         ' unchanged.
         If HIDRelay Is Nothing OrElse Not HIDRelay.IsConnected Then
-            logit("switch command ignored - no device connected", djslMessages.djslMessage.eSeverity.err)
+            logit("switch command ignored - no device connected", lorvitroMessages.lorvitroMessage.eSeverity.msError)
             Return
         End If
         ' Only 4- and 8-channel relay cues set _value; any other cue type returns without
@@ -678,7 +678,7 @@ Public Class frmelneTor
 
         End Select
 
-        logit("service_switch request:" & _value.ToString, djslMessages.djslMessage.eSeverity.debug)
+        logit("service_switch request:" & _value.ToString, lorvitroMessages.lorvitroMessage.eSeverity.msInfo)
 
         lblValue.Text = _value.ToString
 
@@ -716,8 +716,8 @@ Public Class frmelneTor
         ' Slot 1 must hold an 8-channel cue, or CType throws.
         Dim biux As USBRelay8Cue = CType(entry.ShowCues.DevicecueBySlot(1), USBRelay8Cue)
 
-        ' Only cues whose action is exe are sent to the relay.
-        If biux.Action = ShowCue.eCueAction.exe Then Service_Switch(biux) 'generic handler for all mods to bypass 
+        ' Only cues whose action is Show are sent to the relay.
+        If biux.Action = ShowCue.eCueAction.Show Then Service_Switch(biux) 'generic handler for all mods to bypass 
 
     End Sub
 
