@@ -1200,6 +1200,7 @@ Public Class lorvitroIPC
         Private packetcount As Integer
         Private pipename As String
         Private running As Boolean
+        Private listening As NamedPipeServerStream
         Private WithEvents worker As BackgroundWorker
 
         Public Sub New(ByVal iname As String)
@@ -1223,13 +1224,15 @@ Public Class lorvitroIPC
         End Property
 
         ''' <summary>
-        ''' The worker checks the cleared running flag only after its current connection ends.
+        ''' The worker checks the cleared running flag after its current connection ends; the
+        ''' instance waiting for one is closed, so the pipe name is given up at once.
         ''' </summary>
         Public Sub Close()
             If Not (worker Is Nothing) AndAlso worker.IsBusy Then
                 Raise_Message("worker busy, CancelAsync")
                 running = False
                 worker.CancelAsync()
+                listening?.Dispose()
             End If
         End Sub
 
@@ -1264,8 +1267,10 @@ Public Class lorvitroIPC
                     Using pipeserver = If(nextserver, New NamedPipeServerStream(threadpipename, PipeDirection.[In], -1))
                         nextserver = Nothing
                         worker.ReportProgress(0, "Waiting for client connection...")
+                        listening = pipeserver
                         pipeserver.WaitForConnection()
                         nextserver = New NamedPipeServerStream(threadpipename, PipeDirection.[In], -1)
+                        listening = nextserver
                         worker.ReportProgress(0, "Client connected.")
 
                         Using pipereader = New StreamReader(pipeserver, Encoding.Unicode)
