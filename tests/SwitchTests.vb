@@ -67,7 +67,8 @@ Public Class SwitchTests
     End Sub
 
     <Fact>
-    Public Sub ClientCuesSceneAndExitDriveTheServersBoard()
+    Public Sub ClientCuesSceneCommandsAndExitDriveTheServer()
+        Threading.SynchronizationContext.SetSynchronizationContext(New WindowsFormsSynchronizationContext())
         Using parent As New Form
             Dim client As New lorvitroClient_Switch(parent)
             Try
@@ -80,6 +81,15 @@ Public Class SwitchTests
                 Dim scene As New Scenes.ScenesEntry With {.ShowCues = New ShowCues With {.DeviceCues = {New USBRelay8Cue("Show|0,1,1,0") With {.Slot = 1}}}}
                 client.Request_Scene(scene)
                 Assert.True(LogTests.WaitFor(Function() Board() = 6, 15))
+                Dim responses As New List(Of String)
+                AddHandler client.comm_message_response, Sub(rs, sender) responses.Add(rs.Message)
+                client.Request_Command_Status(True)
+                client.Request_Command_Ready(True)
+                client.Request_Command_Minimize(True)
+                client.Request_Command_ControlMode(True)
+                client.Request_Command_Reposition(True)
+                Assert.True(LogTests.WaitFor(Function() responses.Count >= 5, 15), String.Join("|", responses))
+                Assert.Equal({"cControlMode", "cMinimize", "cReady", "cReposition", "cStatus"}, responses.Select(Function(r) r.Split(" "c)(2)).OrderBy(Function(c) c))
                 client.Request_Command_Exit()
                 Assert.True(LogTests.WaitFor(Function() Board() = 0, 15))
             Finally
@@ -147,6 +157,20 @@ Public Class SwitchTests
                       Assert.Equal("5", Ctl(Of Label)(form, "lblValue").Text)
                       Assert.Equal(Color.LimeGreen, Ctl(Of Button)(form, "R3").BackColor)
                   End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub WithoutABoardThePanelShowsNoDevice()
+        Environment.SetEnvironmentVariable("HIDRELAY_BOARD", "none")
+        Dim form As New elneTor.frmelneTor()
+        Try
+            form.Show()
+            Assert.Equal("unknown/unknown", Ctl(Of Label)(form, "LblName").Text)
+            Assert.Equal(Color.LightPink, Ctl(Of Label)(form, "lblstate").BackColor)
+        Finally
+            form.Close()
+            LogTests.Kill("renneFen.exe")
+        End Try
     End Sub
 
     <Fact>

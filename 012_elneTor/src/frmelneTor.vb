@@ -603,6 +603,7 @@ Public Class frmelneTor
         Select Case matcheddevices.Count
             Case 0
                 logit("no matching usb devices found", lorvitroMessages.lorvitroMessage.eSeverity.msWarn)
+                switchDevice = Nothing
             Case 1
                 switchDevice = wrk.Item(matcheddevices.Item(0).ToString.ToLower)
                 slct = matcheddevices.Item(0).ToString
