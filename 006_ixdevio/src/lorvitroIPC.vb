@@ -800,6 +800,8 @@ Public Class lorvitroIPC
         Try
             ' Start the process to create a new instance of PartnerApp
             partnerProcess.Start()
+            ' Its pid is known from here on, before the new process shows its name to a lookup.
+            Me.Server.Pid = partnerProcess.Id
 
             Raise_Message("Successfully launched new process: " & exePath, lorvitroMessages.lorvitroMessage.eSeverity.msInfo, lorvitroMessages.lorvitroMessage.eMessageType.Verbose)
             Me.Server.State = eState.Pending
