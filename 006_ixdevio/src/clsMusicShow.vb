@@ -131,7 +131,9 @@ Partial Public Class clsMusicShow
         Try
             Dim rawSection As String = helpsection.ToString()
             Dim anchorFragment As String = If(Not String.IsNullOrWhiteSpace(rawSection), "#" & rawSection.TrimStart("#"c), "")
-            Dim helpUri As String = New Uri("file:///" & helpFilePath.Replace("\"c, "/"c)).AbsoluteUri & anchorFragment
+            ' A rooted path makes a file URI by itself; "file:///" before a path that starts with "/"
+            ' gave four slashes, which Uri refuses.
+            Dim helpUri As String = New Uri(helpFilePath.Replace("\"c, "/"c)).AbsoluteUri & anchorFragment
             Dim browserPath As String = WinEnviron.GetDefaultBrowserPath()
             If browserPath <> "cmd.exe" AndAlso File.Exists(browserPath) Then
                 Process.Start(browserPath, $"""{helpUri}""")
