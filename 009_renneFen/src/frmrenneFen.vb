@@ -149,8 +149,8 @@ Friend Class frmrenneFen
         End If
     End Sub
     ''' <summary>
-    ''' Copies the selected range, or every filtered message when nothing is selected, in itemized
-    ''' format. Failures, including a busy clipboard, are logged rather than thrown.
+    ''' Copies the selected range, or every filtered message when nothing is selected, in full
+    ''' format (time, source, text). Failures, including a busy clipboard, are logged rather than thrown.
     ''' </summary>
     Private Sub CopyAllInScopeToClipboard()
         Try
@@ -792,8 +792,8 @@ Friend Class frmrenneFen
             With _config
                 Dim result As DialogResult
 
-                ' AndAlso binds tighter than OrElse. This prompts on SaveOnError with an error, on
-                ' SaveOnDemand with any message, or on any verbose message whatever the save type.
+                ' AndAlso binds tighter than OrElse. This prompts on Prompt_If_Error with an error, on
+                ' Prompt_If_Any with any message, or on any verbose message whatever the save type.
                 If .SaveType = eSaveType.Prompt_If_Error AndAlso _containserror OrElse
                    (.SaveType = eSaveType.Prompt_If_Any AndAlso _Any OrElse _containsverbose) Then
                     Using New clsCenteredMsgBox(Me)
