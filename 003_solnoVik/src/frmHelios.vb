@@ -26,15 +26,15 @@ Public Class frmHelios
     Private HeliosTaskCts As CancellationTokenSource = Nothing
 
     Public WithEvents dmx As lorvitroClient_DMX
-    Sub dmx_init(Optional ByVal clientname As String = "", Optional ByVal diagmode As lorvitroComm.eDiagMode = lorvitroComm.eDiagMode.notset)
+    Sub dmx_init(Optional ByVal clientname As String = "", Optional ByVal diagmode As lorvitroComm.eDiagMode = lorvitroComm.eDiagMode.dmNormal)
         ' dmx stays Nothing when no device file supports DMX. dmx_term checks for that.
-        If modHelpers.SupportDMX(showcontrol.showsupport.DeviceFiles) Then
-            dmx = New lorvitroClient_DMX(Me, clientname, diagmode, False, True)
-        Else : logit("DMX not supported by devices, DMX client not initialized", lorvitroMessage.eSeverity.Warning)
+        If showcontrol.SupportDMX() Then
+            dmx = New lorvitroClient_DMX(Me, clientname, diagmode, False)
+        Else : logit("DMX not supported by devices, DMX client not initialized", lorvitroMessages.lorvitroMessage.eSeverity.msWarn)
         End If
     End Sub
-    Private Sub dmx_message_handler(message As lorvitroMessage) Handles dmx.Message
-        logit(message)
+    Private Sub dmx_message_handler(stack As lorvitroMessages) Handles dmx.Messages
+        logit(stack)
     End Sub
     Private Sub dmx_message_response(msg As lorvitroComm.rsMessage, senderName As String) Handles dmx.comm_message_response
         logit("message " & msg.Message)
@@ -44,7 +44,7 @@ Public Class frmHelios
             Try
                 dmx.Term()
             Catch ex As Exception
-                logit(New lorvitroMessage($"Error during DMX teardown: {ex.Message}", lorvitroMessage.eSeverity.Error))
+                logit($"Error during DMX teardown: {ex.Message}", lorvitroMessages.lorvitroMessage.eSeverity.msError)
             End Try
         End If
     End Sub
@@ -57,11 +57,11 @@ Public Class frmHelios
         If forcemsg OrElse Not WinEnviron.InstalledDriver("WINUSB") OrElse
             (WinEnviron.isWindows(WinEnviron.eWindowsVersion.Win10) AndAlso Not WinEnviron.InstalledDriver("FTDIBUS")) Then
 
-            logit("forcemsg:" & forcemsg.ToString & " winusb:" & WinEnviron.InstalledDriver("WINUSB").ToString & " ftdibus:" & WinEnviron.InstalledDriver("FTDIBUS").ToString, lorvitroMessage.eSeverity.Error)
+            logit("forcemsg:" & forcemsg.ToString & " winusb:" & WinEnviron.InstalledDriver("WINUSB").ToString & " ftdibus:" & WinEnviron.InstalledDriver("FTDIBUS").ToString, lorvitroMessages.lorvitroMessage.eSeverity.msError)
 
             Dim msg As String = ""
             If Not WinEnviron.InstalledDriver("WINUSB") Then
-                logit("WINUSB driver not installed", lorvitroMessage.eSeverity.Error)
+                logit("WINUSB driver not installed", lorvitroMessages.lorvitroMessage.eSeverity.msError)
                 msg = "WINUSB driver not installed, Helios will be unavailable" & vbCrLf &
                     "Either download & run from the Zadig website @" & vbCrLf &
                     "zadig.akeo.ie." & vbCrLf &
@@ -71,7 +71,7 @@ Public Class frmHelios
                     "Select WINUSB (should be default) as driver and click 'Install Driver'" & vbCrLf
             End If
             If WinEnviron.isWindows(WinEnviron.eWindowsVersion.Win10) AndAlso Not WinEnviron.InstalledDriver("FTDIBUS") Then
-                logit("FTDIBUS driver not installed", lorvitroMessage.eSeverity.Error)
+                logit("FTDIBUS driver not installed", lorvitroMessages.lorvitroMessage.eSeverity.msError)
                 msg = msg & "FTDIBUS driver not installed, DMX will be unavailable" & vbCrLf &
                   "Either download & install from the ftdi website @" & vbCrLf &
                  "https://ftdichip.com/drivers/." & vbCrLf &
@@ -83,15 +83,15 @@ Public Class frmHelios
         End If
         HeliosController = New HeliosController()
         Dim iCount As Integer = HeliosController.OpenDevices()
-        logit("helios count:" & iCount.ToString, lorvitroMessage.eSeverity.Normal)
+        logit("helios count:" & iCount.ToString, lorvitroMessages.lorvitroMessage.eSeverity.msInfo)
         If iCount > 0 Then
             For iIndex As Integer = 0 To iCount - 1
-                logit("name:" & HeliosController.GetName(iIndex) & " firmware:" & HeliosController.GetFirmwareVersion(iIndex).ToString & " status:" & HeliosController.DeviceStatus(iIndex).ToString, lorvitroMessage.eSeverity.Normal)
+                logit("name:" & HeliosController.GetName(iIndex) & " firmware:" & HeliosController.GetFirmwareVersion(iIndex).ToString & " status:" & HeliosController.DeviceStatus(iIndex).ToString, lorvitroMessages.lorvitroMessage.eSeverity.msInfo)
             Next
             ' Only device 0 is used. This matches HELIOSID and the literal 0 used for the shutter
             ' and StopOutput calls.
             Dim heliosdevice As HeliosDac.HeliosDevice = HeliosController.GetDevice(0)
-            logit("helios using " & heliosdevice.GetName & "/" & heliosdevice.GetFirmwareVersion.ToString, lorvitroMessage.eSeverity.Normal)
+            logit("helios using " & heliosdevice.GetName & "/" & heliosdevice.GetFirmwareVersion.ToString, lorvitroMessages.lorvitroMessage.eSeverity.msInfo)
             With LabelStatus : .Text = "Open/Connected" : .BackColor = Color.LightGreen : End With
             LabelSerialNumber.Text = "DAC" & heliosdevice.GetFirmwareVersion.ToString
             LabelDescripton.Text = heliosdevice.GetName
@@ -105,30 +105,30 @@ Public Class frmHelios
     ''' The display is stopped before CloseDevices so no frame is written to a closed device.
     ''' </summary>
     Private Sub Helios_Term()
-        Dim heliosCue As New clsHeliosCue
-        heliosCue.Action = clsDeviceCue.eCueAction.End
+        Dim heliosCue As New HeliosCue
+        heliosCue.Action = ShowCue.eCueAction.Stop
         Service_Command_Helios_Sync(heliosCue)
         HeliosController.CloseDevices()
     End Sub
     Public WithEvents logger As lorvitroClient_Log
-    Private Sub logger_init(Optional ByVal clientname As String = "", Optional ByVal diagmode As lorvitroComm.eDiagMode = lorvitroComm.eDiagMode.notset, Optional realtimelogging As Boolean = False)
+    Private Sub logger_init(Optional ByVal clientname As String = "", Optional ByVal diagmode As lorvitroComm.eDiagMode = lorvitroComm.eDiagMode.dmNormal, Optional realtimelogging As Boolean = False)
 
         ' The handlers are attached before the logger exists. logit drops messages while logger is
         ' Nothing.
         AddHandler Application.ThreadException, AddressOf Global_ThreadException_Handler
         AddHandler AppDomain.CurrentDomain.UnhandledException, AddressOf Global_UnhandledException_Handler
-        logger = New lorvitroClient_Log(Me, clientname, diagmode, realtimelogging, True, Nothing)
+        logger = New lorvitroClient_Log(Me, clientname, diagmode, realtimelogging, Nothing)
         logger.FlushStartupEvents()
 
     End Sub
 
     <Obsolete("Legacy raw response handler. Transition to comm_message_response or comm_command_response when raiseTypedEvents is True.")>
-    Private Sub logger_Response_handler(packet As lorvitroIPC.Packet) Handles logger.Response
+    Private Sub logger_Response_handler(packet As lorvitroIPC.Packet)
 
     End Sub
 
     Private Sub logger_Term()
-        logit("terminating logger", lorvitroMessage.eSeverity.Normal)
+        logit("terminating logger", lorvitroMessages.lorvitroMessage.eSeverity.msInfo)
         Try
             If logger IsNot Nothing Then logger.Term()
         Catch ex As Exception
@@ -137,21 +137,21 @@ Public Class frmHelios
 
     End Sub
 
-    Public Sub logit(ByVal message As lorvitroMessage, Optional ByVal responsereq As Boolean = False)
+    Public Sub logit(ByVal message As lorvitroMessages.lorvitroMessage, Optional ByVal responsereq As Boolean = False)
         If logger IsNot Nothing Then
-            logger.logit(message, responsereq)
+            logger.Logit(message)
         End If
     End Sub
 
     Public Sub logit(ByVal message As String,
-                     Optional ByVal severity As lorvitroMessage.eSeverity = lorvitroMessage.eSeverity.Normal,
+                     Optional ByVal severity As lorvitroMessages.lorvitroMessage.eSeverity = lorvitroMessages.lorvitroMessage.eSeverity.msInfo,
                      Optional ByVal responsereq As Boolean = False)
-        logit(New lorvitroMessage(message, severity), responsereq)
+        If logger IsNot Nothing Then logger.Logit(message, severity)
     End Sub
 
-    Public Sub logit(ByVal stack As lorvitroStack, Optional ByVal severity As lorvitroMessage.eSeverity = lorvitroMessage.eSeverity.Normal)
+    Public Sub logit(ByVal stack As lorvitroMessages, Optional ByVal severity As lorvitroMessages.lorvitroMessage.eSeverity = lorvitroMessages.lorvitroMessage.eSeverity.msInfo)
         If stack IsNot Nothing Then
-            For Each msg In stack.Messages(False)
+            For Each msg In stack
                 logit(msg)
             Next
         End If
@@ -178,8 +178,8 @@ Public Class frmHelios
     Private Sub Process_Global_Exception(ex As Exception, context As String)
 
         Dim msg As String = $"Unhandled Exception ({context}): {ex.Message}"
-        logit(New lorvitroMessage(msg, lorvitroMessage.eSeverity.Error))
-        logit(New lorvitroMessage($"Global Exception Stack Trace: {ex.StackTrace}", lorvitroMessage.eSeverity.Error))
+        logit(msg, lorvitroMessages.lorvitroMessage.eSeverity.msError)
+        logit($"Global Exception Stack Trace: {ex.StackTrace}", lorvitroMessages.lorvitroMessage.eSeverity.msError)
         ' Messages are saved before Environment.Exit because the process ends at that call.
         If logger IsNot Nothing Then logger.Save_Messages()
 
@@ -188,11 +188,11 @@ Public Class frmHelios
     End Sub
 #End Region
     Public WithEvents djslcomm_helios As lorvitroComm_Helios
-    Private Sub comm_message(ByVal message As lorvitroMessage) Handles djslcomm_helios.Message
-        logit(message)
+    Private Sub comm_message(ByVal stack As lorvitroMessages) Handles djslcomm_helios.Messages
+        logit(stack)
     End Sub
-    Private Sub comm_Init(Optional ByVal diagmode As lorvitroComm.eDiagMode = lorvitroComm.eDiagMode.notset)
-        djslcomm_helios = New lorvitroComm_Helios(diagmode, False, True)
+    Private Sub comm_Init(Optional ByVal diagmode As lorvitroComm.eDiagMode = lorvitroComm.eDiagMode.dmNormal)
+        djslcomm_helios = New lorvitroComm_Helios(diagmode, False)
         djslcomm_helios.Initialize()
     End Sub
 
@@ -209,7 +209,7 @@ Public Class frmHelios
             djslcomm_helios = Nothing
         End If
     End Sub
-    Private heliosconfig As clsHeliosConfig
+    Private heliosconfig As HeliosConfig
     Private Sub comm_command_request(cmd As lorvitroComm.rqCommand, senderName As String) Handles djslcomm_helios.comm_command_request
         Dim responsetext As String = ""
 
@@ -220,26 +220,26 @@ Public Class frmHelios
         End If
         Select Case cmd.Command
 
-            Case lorvitroComm.eStdCommand.Exit
+            Case lorvitroComm.eStdCommand.cExit
                 Service_Command_Exit()
 
-            Case lorvitroComm.eStdCommand.Status
+            Case lorvitroComm.eStdCommand.cStatus
                 Service_Command_Status()
 
-            Case lorvitroComm.eStdCommand.Reposition
+            Case lorvitroComm.eStdCommand.cReposition
                 Service_Command_Reposition(True)
 
-            Case lorvitroComm.eStdCommand.Activate
+            Case lorvitroComm.eStdCommand.cReady
                 Service_Command_Ready()
 
-            Case lorvitroComm.eStdCommand.ControlMode
+            Case lorvitroComm.eStdCommand.cControlMode
                 Service_Command_ControlMode()
 
-            Case lorvitroComm.eStdCommand.Minimize
+            Case lorvitroComm.eStdCommand.cMinimize
                 Service_Command_Minimize()
 
             Case Else
-                logit("unsupported command received:" & cmd.Command.ToString, lorvitroMessage.eSeverity.Warning)
+                logit("unsupported command received:" & cmd.Command.ToString, lorvitroMessages.lorvitroMessage.eSeverity.msWarn)
         End Select
 
         SendResponse(responsetext, senderName)
@@ -320,12 +320,12 @@ Public Class frmHelios
     Private Sub Service_Command_Status()
         logit("--Status--", , True)
 
-        Dim stack As New lorvitroStack
-        stack.PushStatus("version", My.Application.Info.Version.ToString, 21)
-        stack.PushStatus("build", Trim(My.Resources.BuildData.Replace(vbCr, "").Replace(vbLf, "")), 21)
-        stack.PushStatus("form", "position(" & Me.Location.ToString & ") current size(" & Me.Size.ToString & ")", 21)
+        Dim stack As New lorvitroMessages
+        stack.StoreTitled("version", My.Application.Info.Version.ToString)
+        stack.StoreTitled("build", Trim(My.Resources.BuildData.Replace(vbCr, "").Replace(vbLf, "")))
+        stack.StoreTitled("form", "position(" & Me.Location.ToString & ") current size(" & Me.Size.ToString & ")")
         'add our framework info
-        stack.PushStatus("runtime", "framework description: " & RuntimeInformation.FrameworkDescription, 21)
+        stack.StoreTitled("runtime", "framework description: " & RuntimeInformation.FrameworkDescription)
         Service_Command_Status_special(stack)
         logit(stack)
     End Sub
@@ -340,12 +340,12 @@ Public Class frmHelios
     End Sub
     Private Sub Service_Command_Reposition_special()
     End Sub
-    Private Sub Service_Command_Status_special(stack As lorvitroStack)
+    Private Sub Service_Command_Status_special(stack As lorvitroMessages)
         'add your own details here
-        stack.PushStatus("Helios", "Name(" & LabelDescripton.Text & ") Status(" & LabelStatus.Text & ") Ser(" & LabelSerialNumber.Text & ")", 21)
-        stack.PushStatus("winusb installed:" & WinEnviron.InstalledDriver("WINUSB").ToString, "", 21)
-        stack.Push(djslcomm_helios.Status, lorvitroMessage.eSeverity.Normal)
-        stack.Push(WinEnviron.PortInfo(), lorvitroMessage.eSeverity.Normal)
+        stack.StoreTitled("Helios", "Name(" & LabelDescripton.Text & ") Status(" & LabelStatus.Text & ") Ser(" & LabelSerialNumber.Text & ")")
+        stack.StoreTitled("winusb installed:" & WinEnviron.InstalledDriver("WINUSB").ToString, "")
+        stack.Store(djslcomm_helios.Status)
+        stack.Store(WinEnviron.PortInfo(), lorvitroMessages.lorvitroMessage.eSeverity.msInfo)
     End Sub
 
     Private Sub Buttone_Click(sender As Object, e As EventArgs) Handles Buttone.Click
@@ -353,7 +353,7 @@ Public Class frmHelios
     End Sub
 
     Private Sub Buttonhelp_Click(sender As Object, e As EventArgs) Handles Buttonhelp.Click
-        clsMusicShow.ShowHelp("Helios", "")
+        clsMusicShow.ShowHelp(clsMusicShow.eHelpSection.Helios)
     End Sub
 
     Private Sub ButtonH_Click(sender As Object, e As EventArgs) Handles ButtonH.Click
@@ -385,9 +385,9 @@ Public Class frmHelios
     Private Sub Buttonconfigload_Click(sender As Object, e As EventArgs) Handles Buttonconfigload.Click
         ' The field is replaced before the load check, so a failed load also drops the earlier
         ' config. In that case the buttons are not rebuilt.
-        heliosconfig = New clsHeliosConfig(String.Empty)
-        If Not heliosconfig.IsLoaded Then
-            logit("device control/presets not loaded", lorvitroMessage.eSeverity.Warning)
+        heliosconfig = ShowRepository.Current.PromptHeliosConfig(Me)
+        If heliosconfig Is Nothing Then
+            logit("device control/presets not loaded", lorvitroMessages.lorvitroMessage.eSeverity.msWarn)
             Exit Sub
         End If
         logit(heliosconfig.Status)
@@ -395,8 +395,8 @@ Public Class frmHelios
         heliosconfig.Initialize_Buttons(gbscenes)
     End Sub
     Private Sub Buttont_Click(sender As Object, e As EventArgs)
-        Dim heliosCue As New clsHeliosCue
-        heliosCue.Action = clsDeviceCue.eCueAction.Load
+        Dim heliosCue As New HeliosCue
+        heliosCue.Action = ShowCue.eCueAction.Load
         heliosCue.ConfigFile = "C:\Music Show\Helios\2heart.cfg.xml"
         logit(heliosCue.Status)
 
@@ -415,20 +415,20 @@ Public Class frmHelios
         Try
             Helios_Term()
         Catch ex As Exception
-            logit(New lorvitroMessage($"Catastrophic hardware teardown error during HeliosTerm: {ex.Message}", lorvitroMessage.eSeverity.Error))
-            logit(New lorvitroMessage($"Teardown Stack Trace: {ex.StackTrace}", lorvitroMessage.eSeverity.Error))
+            logit($"Catastrophic hardware teardown error during HeliosTerm: {ex.Message}", lorvitroMessages.lorvitroMessage.eSeverity.msError)
+            logit($"Teardown Stack Trace: {ex.StackTrace}", lorvitroMessages.lorvitroMessage.eSeverity.msError)
         End Try
 
         ' 2. Teardown External Communications (Logger, DMX, Pipelines)
         Try
             dmx_term()
         Catch ex As Exception
-            logit(New lorvitroMessage($"Error during DMX teardown: {ex.Message}", lorvitroMessage.eSeverity.Error))
+            logit($"Error during DMX teardown: {ex.Message}", lorvitroMessages.lorvitroMessage.eSeverity.msError)
         End Try
         Try
             comm_Term()
         Catch ex As Exception
-            logit(New lorvitroMessage($"Error during communication teardown: {ex.Message}", lorvitroMessage.eSeverity.Error))
+            logit($"Error during communication teardown: {ex.Message}", lorvitroMessages.lorvitroMessage.eSeverity.msError)
         End Try
         Try
             logger_Term()
@@ -439,12 +439,13 @@ Public Class frmHelios
     End Sub
     ''' <summary>
     ''' The logger starts first so later steps can log. The comm object must exist before
-    ''' Client_Launched is read. showcontrol must exist before dmx_init, which reads
-    ''' showcontrol.showsupport.
+    ''' Client_Launched is read. showcontrol must exist before Form_Settings and dmx_init, which
+    ''' read the show repository.
     ''' </summary>
     Private Sub Form_Load(ByVal sender As Object, ByVal e As EventArgs) Handles MyBase.Load
         logger_init()
         comm_Init()
+        showcontrol = New ShowRepository
         'set arguments for charm, configuration and logging
         Form_Settings()
 
@@ -455,7 +456,6 @@ Public Class frmHelios
         'if we were not launched by the main, we can allow control
         If Not djslcomm_helios.Client_Launched Then Service_Command_ControlMode()
 
-        showcontrol = New clsShowControl
         dmx_init()
         'check for at least one helios
         Helios_Init(False)
@@ -472,23 +472,23 @@ Public Class frmHelios
         ' The size is captured before any Ready command changes the border. Reposition restores
         ' it.
         _originalsize = Me.Size             'preserve the form size as is
-        ' Falls back to the music show master file when the setting is empty or the file does not
-        ' exist.
-        If Not My.Settings.ControlFile = "" AndAlso IO.File.Exists(My.Settings.ControlFile) Then
-            heliosconfig = New clsHeliosConfig(My.Settings.ControlFile)
+        ' Falls back to the music show master config when the setting is empty or names no
+        ' config, and to a new config (its placeholder scenes) when that is missing too.
+        If Not My.Settings.ControlFile = "" AndAlso showcontrol.ExistsHeliosConfig(My.Settings.ControlFile) Then
+            heliosconfig = showcontrol.GetHeliosConfig(My.Settings.ControlFile)
         Else
-            logit("no master control file in settings, loading " & ixdeVio.clsMusicShow.MUSICSHOWHELIOSMASTER)
-            heliosconfig = New clsHeliosConfig(ixdeVio.clsMusicShow.MUSICSHOWHELIOSMASTER)
+            logit("no master control file in settings, loading " & ShowRepository.MUSICSHOWHELIOSCONFIG)
+            heliosconfig = showcontrol.GetHeliosConfig(ShowRepository.MUSICSHOWHELIOSCONFIG)
         End If
-        If Not heliosconfig.IsLoaded Then
-            logit("device control/presets not loaded", lorvitroMessage.eSeverity.Error)
-            logit(heliosconfig.Stack, lorvitroMessage.eSeverity.Error)
+        If heliosconfig Is Nothing Then
+            logit("device control/presets not loaded", lorvitroMessages.lorvitroMessage.eSeverity.msError)
+            heliosconfig = New HeliosConfig
         End If
         'buttons are created by the number of scenes in the device lists file, the first n scenes in the dmx master file
         heliosconfig.Initialize_Buttons(gbscenes)
     End Sub
     Private ildaconfig As clsILDA.Helios
-    Private showcontrol As clsShowControl
+    Private showcontrol As ShowRepository
     Private ilda As clsILDA
     ''' <summary>
     ''' This parameter shadows the field of the same name. Calling with no argument shows "-na-" in
@@ -504,7 +504,7 @@ Public Class frmHelios
             Exit Sub
         End If
         Dim _MusicShow As New clsMusicShow
-        Labelilda.Text = "ILDA: " & filepart(ildaconfig.ILDA, True)
+        Labelilda.Text = "ILDA: " & filepart(ildaconfig.ILDATarget.ILDAFile, True)
         LabelScreenRate.Text = "ScanRate: " & ildaconfig.TargetScannerPpsRate
         LabelDisplayCount.Text = "Loop: " & ildaconfig.Loop
         LabelScale.Text = "Scale: " & ildaconfig.Scale
@@ -533,7 +533,7 @@ Public Class frmHelios
     End Sub
 
     'undo any helios actions synchronously
-    Private Sub Service_Command_Helios_Sync(ByVal helioscue As clsHeliosCue)
+    Private Sub Service_Command_Helios_Sync(ByVal helioscue As HeliosCue)
         logit(helioscue.Status)
         'if helios is already working, stop it
         If HeliosTask IsNot Nothing AndAlso Not HeliosTask.IsCompleted Then
@@ -543,7 +543,7 @@ Public Class frmHelios
             Try
                 'sync
                 If Not HeliosTask.Wait(3000) Then
-                    logit("Service_Command_Helios_Sync Warning: Task wait timed out.", lorvitroMessage.eSeverity.Warning)
+                    logit("Service_Command_Helios_Sync Warning: Task wait timed out.", lorvitroMessages.lorvitroMessage.eSeverity.msWarn)
                 End If
 
             Catch ex As AggregateException
@@ -571,8 +571,8 @@ Public Class frmHelios
 
     Private Sub Service_Command_Off()
         logit("sending off")
-        Dim heliosCue As New clsHeliosCue
-        heliosCue.Action = clsDeviceCue.eCueAction.End
+        Dim heliosCue As New HeliosCue
+        heliosCue.Action = ShowCue.eCueAction.Stop
         Service_Command_Helios(heliosCue)
         ' The cue call is not awaited, so it can return while the cancelled display is still
         ' stopping. The shutter is also closed directly here.
@@ -678,7 +678,7 @@ Public Class frmHelios
                             Me.HeliosController.WriteFrame(HELIOSID, ildaconfig.TargetScannerPpsRate, framepoints, 0)
                         Else
                             ' If helios fails to respond within the timeout period, log the error and stop the output
-                            logit("Helios_Display timeout waiting for ready signal, stopping output", lorvitroMessage.eSeverity.Error)
+                            logit("Helios_Display timeout waiting for ready signal, stopping output", lorvitroMessages.lorvitroMessage.eSeverity.msError)
                             ' A device that never becomes ready ends the whole display, not just
                             ' this frame. The shutter is closed in Finally.
                             keepLooping = False
@@ -692,8 +692,8 @@ Public Class frmHelios
         Catch ex As OperationCanceledException
             'do nothing
         Catch ex As Exception
-            logit("Helios_DisplayEx Message:" & ex.Message, lorvitroMessage.eSeverity.Error)
-            logit("Helios_DisplayEx Stack:" & ex.StackTrace, lorvitroMessage.eSeverity.Error)
+            logit("Helios_DisplayEx Message:" & ex.Message, lorvitroMessages.lorvitroMessage.eSeverity.msError)
+            logit("Helios_DisplayEx Stack:" & ex.StackTrace, lorvitroMessages.lorvitroMessage.eSeverity.msError)
         Finally
             ' 5. Guaranteed Cleanup
             logit("Helios_Display closing shutter")
@@ -713,7 +713,7 @@ Public Class frmHelios
         If rqdevicecues.RespReq Then
             responsetext = "request devicecommands received"
         End If
-        Await Service_Command_Helios(rqdevicecues.DeviceCues.DevicecueOfByDeviceName(Of clsHeliosCue)("Helios"))
+        Await Service_Command_Helios(rqdevicecues.DeviceCues.DevicecueOfByDeviceName(Of HeliosCue)("Helios"))
 
         SendResponse(responsetext, senderName)
     End Sub
@@ -724,25 +724,25 @@ Public Class frmHelios
             responsetext = "request heliosscene received"
         End If
         ' A scene without a Helios cue leaves the current display running.
-        If scene.Scene.DeviceCues.DevicecueExists(Of clsHeliosCue)() Then
-            Await Service_Command_Helios(scene.Scene.DeviceCues.DevicecueOfByDeviceName(Of clsHeliosCue)("Helios"))
+        If scene.Scene.ShowCues.DevicecueExists(Of HeliosCue)() Then
+            Await Service_Command_Helios(scene.Scene.ShowCues.DevicecueOfByDeviceName(Of HeliosCue)("Helios"))
         End If
         SendResponse(responsetext, senderName)
     End Sub
 
     'for testing
     Private Async Sub Buttong_Click(sender As Object, e As EventArgs)
-        Dim heliosCue As New clsHeliosCue
-        heliosCue.Action = clsDeviceCue.eCueAction.Off
+        Dim heliosCue As New HeliosCue
+        heliosCue.Action = ShowCue.eCueAction.Gradient
         Await Service_Command_Helios(heliosCue)
     End Sub
     Private Async Sub btnilda_Click(sender As Object, e As EventArgs) Handles btnilda.Click
         ' An empty file name means nothing was chosen, and no cue is sent.
-        Dim ilda As String = showcontrol.showsupport.HeliosFile(False, Nothing).File
-        If ilda = "" Then logit("no ilda file selected", lorvitroMessage.eSeverity.Warning) : Exit Sub
+        Dim ilda As String = showcontrol.PromptHeliosEntry(Me)?.EntityName
+        If ilda = "" Then logit("no ilda file selected", lorvitroMessages.lorvitroMessage.eSeverity.msWarn) : Exit Sub
         logit("selected ilda:" & ilda)
-        Dim heliosCue As New clsHeliosCue
-        heliosCue.Action = clsDeviceCue.eCueAction.Load
+        Dim heliosCue As New HeliosCue
+        heliosCue.Action = ShowCue.eCueAction.Load
         heliosCue.ConfigFile = ilda
         Await Service_Command_Helios(heliosCue)
     End Sub
@@ -751,16 +751,16 @@ Public Class frmHelios
     ''' </summary>
     Private Async Sub Buttonscene_Click(sender As Object, e As EventArgs) Handles Buttonscene1.Click, Buttonscene2.Click, Buttonscene3.Click, Buttonscene4.Click, Buttonscene5.Click, Buttonscene6.Click, Buttonscene7.Click, Buttonscene8.Click
         logit("preset clicked:" & sender.tag.ToString)
-        Dim scene As clsScenes.clsScenesEntry
+        Dim scene As Scenes.ScenesEntry
         'handle scene button
         scene = heliosconfig.SceneList.Scenes.ScenesEntries(CInt(sender.tag))
         logit(scene.Status)
         'notify server of scene change so that messages are forwarded to the dmx client.
         dmx.Request_Scene(scene, False)
-        Await Service_Command_Helios(scene.DeviceCues.DevicecueOfByDeviceName(Of clsHeliosCue)("Helios"))
+        Await Service_Command_Helios(scene.ShowCues.DevicecueOfByDeviceName(Of HeliosCue)("Helios"))
 
     End Sub
-    Private Async Function Service_Command_Helios(ByVal helioscue As clsHeliosCue, Optional ByVal optimize As Boolean = True) As Task
+    Private Async Function Service_Command_Helios(ByVal helioscue As HeliosCue, Optional ByVal optimize As Boolean = True) As Task
         ' Only one display may drive the device at a time, so a running display is cancelled and
         ' awaited before any new frames are built. Its Finally block closes the shutter and stops
         ' output before this continues.
@@ -783,13 +783,13 @@ Public Class frmHelios
         End If
 
         ' End only stops the running display. No frames are built and nothing new starts.
-        If helioscue.Action = clsDeviceCue.eCueAction.End Then GoTo HeliosExit
+        If helioscue.Action = ShowCue.eCueAction.Stop Then GoTo HeliosExit
         ' To hold the calculated pattern
         Dim _dacframes As New List(Of HeliosPoint())
 
         Select Case helioscue.Action
                 ' Testing 30 frames
-            Case clsDeviceCue.eCueAction.Test
+            Case ShowCue.eCueAction.Test
                 Dim scanSpeed As Integer = 0
                 Dim frameheight As Integer = 0
 
@@ -841,10 +841,10 @@ Public Class frmHelios
 
                 'case for using an ilda config file to create a Helios frame files with preoptimized jump behavior 
                 'to better suit the helios and not blast your retinas
-            Case clsDeviceCue.eCueAction.Load
+            Case ShowCue.eCueAction.Load, ShowCue.eCueAction.Show, ShowCue.eCueAction.Play
                 ' Replaces the shared config, so its FPS, scan rate and loop count apply to this
                 ' display and to the labels.
-                ildaconfig = clsShowSupport.Current.GetHelios(helioscue.ConfigFile, Nothing)
+                ildaconfig = ShowRepository.Current.GetHelios(helioscue.ConfigFile)
                 logit("Service_Command_Helios request_command_helios ilda")
                 logit(ildaconfig.Status)
                 Labels(ildaconfig)
@@ -857,7 +857,7 @@ Public Class frmHelios
                     Dim last As HeliosPoint? = Nothing 'Use Nullable"Of HeliosPoint" for the last point tracking
 
                     ' 1. Load the ILDA data
-                    Dim ilda As New clsILDA(ildaconfig.ILDA)
+                    Dim ilda As New clsILDA(If(ildaconfig.ILDATarget.ILDAType = clsILDA.ILDATarget.eILDAType.Multi, ShowRepository.Current.GetILDAMulti(ildaconfig.ILDATarget.ILDAFile), ShowRepository.Current.GetILDASingle(ildaconfig.ILDATarget.ILDAFile)))
 
                     ' 2. Optimize
                     If optimize Then ilda.Optimize(ildaconfig)
@@ -926,7 +926,7 @@ Public Class frmHelios
                         If ildapoints.Length > 0 Then last = ildapoints.Last
                     Next
 
-            Case clsDeviceCue.eCueAction.Off
+            Case ShowCue.eCueAction.Gradient
                 'channel movement on /off test pattern
                 Dim scanSpeed As Integer
                 Dim frameheight As Integer
@@ -1022,7 +1022,7 @@ Public Class frmHelios
             ' starting one.
             Case Else
                 logit("Service_Command_Helios helios command not supported:" & helioscue.CommandString,
-                      lorvitroMessage.eSeverity.Error)
+                      lorvitroMessages.lorvitroMessage.eSeverity.msError)
                 GoTo HeliosExit
         End Select
 
