@@ -38,9 +38,9 @@ Public Class HeliosTests
         Return GetType(solnoVik.frmHelios).GetField(name, Flags).GetValue(form)
     End Function
 
-    Private Sub Cue(action As ShowCue.eCueAction, Optional config As String = "")
+    Private Sub Cue(action As ShowCue.eCueAction)
         Dim rq As New lorvitroComm.rqDeviceCues
-        rq.DeviceCues.Devicecue_Update(New HeliosCue With {.Action = action, .ConfigFile = config})
+        rq.DeviceCues.Devicecue_Update(New HeliosCue With {.Action = action})
         Run("comm_devicecues_request", rq, "tests")
     End Sub
 
@@ -125,33 +125,10 @@ Public Class HeliosTests
         Assert.Equal({"shutter", "0", "True"}, Record().Last(Function(r) r(0) = "shutter"))
     End Sub
 
-    ''' <summary>
-    ''' A scene request with a Show cue on a Helios config: its ILDA file, scaled to the config's
-    ''' scale, at its point rate, played its loop count and then stopped.
-    ''' </summary>
     <Fact>
     Public Sub SceneWithHeliosConfigDrawsItsIldaFile()
-        Dim name = "heliostest_" & Guid.NewGuid().ToString("N").Substring(0, 8)
-        Dim folder = ShowRepository.MUSICSHOWILDASINGLE.Replace("\"c, Path.DirectorySeparatorChar)
-        Directory.CreateDirectory(folder)
-        Dim ild = Path.Combine(folder, name & ".ild")
-        ' Two frames (ILDA format 5): a blanked start point and a red line, then a green point.
-        File.WriteAllBytes(ild, IldaFile({({-16000, 0, &H40, 0, 0, 0}), ({16000, 0, 0, 0, 0, 255}), ({16000, 16000, &H80, 0, 0, 255})},
-                                         {({0, 0, &H80, 0, 255, 0})}))
-        cleanup.Add(ild)
-        Dim repo As New ShowRepository
-        Dim entry = repo.NewHeliosEntry()
-        Dim helios = entry.GetTypedObject(Of clsILDA.Helios)()
-        helios.EntityName = name
-        helios.ILDATarget = New clsILDA.ILDATarget With {.ILDAFile = name, .ILDAType = clsILDA.ILDATarget.eILDAType.Single}
-        helios.Scale = 50 : helios.TargetScannerPpsRate = 12000 : helios.FPS = 20 : helios.Loop = 1
-        Assert.True(repo.Commit(entry))
-        cleanup.Add(entry.FullPath)
-
-        Dim rq As New lorvitroComm.rqScene
-        rq.Scene.ShowCues.Devicecue_Update(New HeliosCue With {.Action = ShowCue.eCueAction.Show, .ConfigFile = name})
-        Run("comm_scene_request", rq, "tests")
-
+        Dim name = NewHeliosConfig()
+        Scene(name)
         WaitFor(Function() Closed(Record()))
         Dim frames = HeliosTests.Frames().GroupBy(Function(f) String.Join(",", f.Skip(4))).Select(Function(g) g.First).ToList
         Assert.Equal(2, frames.Count)
@@ -165,6 +142,48 @@ Public Class HeliosTests
         Assert.Equal({0, 0, 0, 0}, Point(frames(1), 0).Skip(2))
         Assert.Equal("ILDA: " & name, DirectCast(GetField("_Labelilda"), Label).Text)
     End Sub
+
+    ''' <summary>A sweep after a config leaves the config's own rate for its next showing.</summary>
+    <Fact>
+    Public Sub ConfigKeepsItsRateAfterASweep()
+        Dim name = NewHeliosConfig()
+        Scene(name)
+        WaitFor(Function() Closed(Record()))
+        Cue(ShowCue.eCueAction.Gradient)
+        WaitFor(Function() Frames.Any(Function(f) f(4) = "1003"))
+        Scene(name)
+        WaitFor(Function() Closed(Record()) AndAlso Frames.Last()(4) <> "1003")
+        Assert.Equal("12000", Frames.Last()(2))
+    End Sub
+
+    Private Sub Scene(config As String)
+        Dim rq As New lorvitroComm.rqScene
+        rq.Scene.ShowCues.Devicecue_Update(New HeliosCue With {.Action = ShowCue.eCueAction.Show, .ConfigFile = config})
+        Run("comm_scene_request", rq, "tests")
+    End Sub
+
+    ''' <summary>
+    ''' A Helios config in the show repository on a new two-frame ILDA file: a blanked start point
+    ''' and a red line, then one green point; scale 50, 12000 points a second, 20 fps, played once.
+    ''' </summary>
+    Private Function NewHeliosConfig() As String
+        Dim name = "heliostest_" & Guid.NewGuid().ToString("N").Substring(0, 8)
+        Dim folder = ShowRepository.MUSICSHOWILDASINGLE.Replace("\"c, Path.DirectorySeparatorChar)
+        Directory.CreateDirectory(folder)
+        Dim ild = Path.Combine(folder, name & ".ild")
+        File.WriteAllBytes(ild, IldaFile({({-16000, 0, &H40, 0, 0, 0}), ({16000, 0, 0, 0, 0, 255}), ({16000, 16000, &H80, 0, 0, 255})},
+                                         {({0, 0, &H80, 0, 255, 0})}))
+        cleanup.Add(ild)
+        Dim repo As New ShowRepository
+        Dim entry = repo.NewHeliosEntry()
+        Dim helios = entry.GetTypedObject(Of clsILDA.Helios)()
+        helios.EntityName = name
+        helios.ILDATarget = New clsILDA.ILDATarget With {.ILDAFile = name, .ILDAType = clsILDA.ILDATarget.eILDAType.Single}
+        helios.Scale = 50 : helios.TargetScannerPpsRate = 12000 : helios.FPS = 20 : helios.Loop = 1
+        Assert.True(repo.Commit(entry))
+        cleanup.Add(entry.FullPath)
+        Return name
+    End Function
 
     ''' <summary>An ILDA format 5 file: per point X, Y, status, blue, green, red; then the end header.</summary>
     Private Shared Function IldaFile(ParamArray frames As Integer()()()) As Byte()

@@ -842,9 +842,10 @@ Public Class frmHelios
                 'case for using an ilda config file to create a Helios frame files with preoptimized jump behavior 
                 'to better suit the helios and not blast your retinas
             Case ShowCue.eCueAction.Load, ShowCue.eCueAction.Show, ShowCue.eCueAction.Play
-                ' Replaces the shared config, so its FPS, scan rate and loop count apply to this
-                ' display and to the labels.
-                ildaconfig = ShowRepository.Current.GetHelios(helioscue.ConfigFile)
+                ' Replaces the shared config with a copy of the repository's, so its FPS, scan rate
+                ' and loop count apply to this display and to the labels, and later Test or Off cues
+                ' change only the copy.
+                ildaconfig = ShowRepository.Current.GetHelios(helioscue.ConfigFile).Clone
                 logit("Service_Command_Helios request_command_helios ilda")
                 logit(ildaconfig.Status)
                 Labels(ildaconfig)
