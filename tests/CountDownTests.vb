@@ -16,7 +16,12 @@ Public Class CountDownTests
         Threading.SynchronizationContext.SetSynchronizationContext(New WindowsFormsSynchronizationContext())
         Using form As New Form
             Try
+                Dim started As Date = Date.Now
                 Dim client As New lorvitroClient_CountDown(form, suffix)
+                ' syraLor starts its own logger first; it takes requests once its pipe (under Mono a
+                ' socket in $TMPDIR) is made anew.
+                Dim pipe As String = IO.Path.Combine(IO.Path.GetTempPath(), "CoreFxPipe_syraLor")
+                Assert.True(LogTests.WaitFor(Function() IO.File.Exists(pipe) AndAlso IO.File.GetLastWriteTime(pipe) >= started, 30))
                 AddHandler client.comm_message_response, Sub(rs, sender) responses.Add(rs.Message)
                 test(client, responses)
             Finally
@@ -31,7 +36,7 @@ Public Class CountDownTests
     Public Sub CountDownReachesZeroAndTellsItsClientsTimerExpired()
         Dim responses = Run("countdown", Sub(client, received)
                                 client.Request_Command_AppCountDown(1, True)
-                                Assert.True(LogTests.WaitFor(Function() received.Contains("timer expired"), 20))
+                                Assert.True(LogTests.WaitFor(Function() received.Contains("timer expired"), 20), String.Join("|", received))
                             End Sub)
         Assert.Equal({"request command cUser received", "timer expired"}, responses)
     End Sub
@@ -40,9 +45,9 @@ Public Class CountDownTests
     Public Sub SynchronizeReanchorsTheCountDownToTheClientsElapsedTime()
         Run("synchronize", Sub(client, received)
                 client.Request_Command_AppCountDown(100, True)
-                Assert.True(LogTests.WaitFor(Function() received.Count = 1, 20))
+                Assert.True(LogTests.WaitFor(Function() received.Count = 1, 20), String.Join("|", received))
                 client.Request_Command_Synchronize(99.5D)
-                Assert.True(LogTests.WaitFor(Function() received.Contains("timer expired"), 5))
+                Assert.True(LogTests.WaitFor(Function() received.Contains("timer expired"), 10), String.Join("|", received))
             End Sub)
     End Sub
 

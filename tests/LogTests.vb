@@ -11,13 +11,14 @@ Public Class LogTests
     Friend Shared ReadOnly Bin As String = IO.Path.GetDirectoryName(GetType(lorvitroIPC).Assembly.Location)
 
     ''' <summary>
-    ''' Kills every process running the given program from bin; True when one was running.
+    ''' Kills every process running the given program from bin, and waits until it is gone (a
+    ''' dying server would still be found by the next client); True when one was running.
     ''' </summary>
     Friend Shared Function Kill(exe As String) As Boolean
         Dim found As Boolean = False
         For Each p In Process.GetProcesses()
             Try
-                If IO.File.ReadAllText($"/proc/{p.Id}/cmdline").Contains(IO.Path.Combine(Bin, exe)) Then p.Kill() : found = True
+                If IO.File.ReadAllText($"/proc/{p.Id}/cmdline").Contains(IO.Path.Combine(Bin, exe)) Then p.Kill() : p.WaitForExit() : found = True
             Catch
             End Try
         Next

@@ -1243,8 +1243,10 @@ Public Class lorvitroIPC
             With worker
                 .WorkerSupportsCancellation = True
                 .WorkerReportsProgress = True
-                .RunWorkerAsync(Me.pipename)
+                ' Set first: a worker that starts at once must find it set, or it leaves its loop
+                ' before listening.
                 running = True
+                .RunWorkerAsync(Me.pipename)
             End With
             Raise_Message("worker instantiated")
         End Sub
