@@ -628,15 +628,16 @@ Public Class lorvitroIPC
 
     ''' <summary>
     ''' Processes whose program name is name, ignoring case. Under Mono every managed program is
-    ''' named "mono", so there the name is taken from the .exe on its command line; given with
-    ''' its folder, that .exe must be in this program's folder, where partners are started from.
-    ''' A process that exits while being read is skipped.
+    ''' named "mono", so there the name is taken from the .exe on its command line, and as Mono
+    ''' keeps named pipes in $TMPDIR only a program with this one's TMPDIR can be reached. A
+    ''' process that exits while being read is skipped.
     ''' </summary>
     Private Shared Function ProcessesByName(name As String) As Process()
         Return Process.GetProcesses().Where(Function(proc)
                                                 Try
                                                     If WinEnviron.isWindows Then Return String.Equals(proc.ProcessName, name, StringComparison.OrdinalIgnoreCase)
-                                                    Return File.ReadAllText($"/proc/{proc.Id}/cmdline").Split(Chr(0)).Any(Function(arg) arg.EndsWith(".exe", StringComparison.OrdinalIgnoreCase) AndAlso String.Equals(Path.GetFileNameWithoutExtension(arg), name, StringComparison.OrdinalIgnoreCase) AndAlso (Not Path.IsPathRooted(arg) OrElse Path.GetDirectoryName(arg) = My.Application.Info.DirectoryPath))
+                                                    Return File.ReadAllText($"/proc/{proc.Id}/cmdline").Split(Chr(0)).Any(Function(arg) arg.EndsWith(".exe", StringComparison.OrdinalIgnoreCase) AndAlso String.Equals(Path.GetFileNameWithoutExtension(arg), name, StringComparison.OrdinalIgnoreCase)) AndAlso
+                                                        File.ReadAllText($"/proc/{proc.Id}/environ").Split(Chr(0)).Where(Function(v) v.StartsWith("TMPDIR=")).DefaultIfEmpty("TMPDIR=").First() = "TMPDIR=" & Environment.GetEnvironmentVariable("TMPDIR")
                                                 Catch
                                                     Return False
                                                 End Try
