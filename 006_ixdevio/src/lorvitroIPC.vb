@@ -571,8 +571,9 @@ Public Class lorvitroIPC
             ' now that server is up and running on pipein
             Raise_Message("client_checker started", lorvitroMessages.lorvitroMessage.eSeverity.msInfo, lorvitroMessages.lorvitroMessage.eMessageType.Verbose)
             ' The client checker only runs for a client-launched server. A server started any
-            ' other way never closes itself when its clients are gone.
-            ClientChecker = New WinEnviron.Timer(2500, False)
+            ' other way never closes itself when its clients are gone. It ticks on the thread that
+            ' made it, the server's window thread, since No_Clients closes that window.
+            ClientChecker = New WinEnviron.Timer(2500, True)
         Else
             Raise_Message("not client launched, no checker started/nor diags", lorvitroMessages.lorvitroMessage.eSeverity.msInfo, lorvitroMessages.lorvitroMessage.eMessageType.Verbose)
         End If
