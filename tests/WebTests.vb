@@ -30,14 +30,24 @@ Public Class WebTests
         Directory.Delete(_folder, True)
     End Sub
 
+    ''' <summary>
+    ''' Copies each folder of the show (a mount point here or in CI) to another, and removes it.
+    ''' </summary>
+    Private Shared Sub MoveFolders(source As String, target As String)
+        For Each folder In Directory.GetDirectories(source)
+            FileIO.FileSystem.CopyDirectory(folder, Path.Combine(target, Path.GetFileName(folder)))
+            Directory.Delete(folder, True)
+        Next
+    End Sub
+
     <Fact>
     Public Sub FirstRunDownloadsTheNewContentUnpacksItAndTheRepositoryLoadsIt()
         Dim show As String = ShowRepository.MUSICSHOW.TrimEnd("\"c)
-        Dim aside As String = show & ".webtest"
+        Dim aside As String = Path.Combine(_folder, "show")
         Directory.CreateDirectory(Path.Combine(_folder, "Songs"))
-        File.WriteAllText(Path.Combine(_folder, "Songs", "Arrived.Song.xml"), "<Song><EntityName>Arrived</EntityName><Length>12</Length></Song>")
+        File.WriteAllText(Path.Combine(_folder, "Songs", "Arrived.Song.xml"), "<Song><Length>12</Length><EntityName>Arrived</EntityName></Song>")
         ZipFile.CreateFromDirectory(Path.Combine(_folder, "Songs"), Path.Combine(_folder, "content_20991231.zip"), CompressionLevel.Fastest, True)
-        Directory.Move(show, aside)
+        MoveFolders(show, aside)
         Try
             Threading.SynchronizationContext.SetSynchronizationContext(New WindowsFormsSynchronizationContext())
             Using owner As New frmShow
@@ -48,8 +58,10 @@ Public Class WebTests
             Assert.True(File.Exists(ShowRepository.MUSICSHOWSUPPORTCONTENT & "content_20991231.zip"))
             Assert.Equal(12, New ShowRepository().GetSong("Arrived").Length)
         Finally
-            If Directory.Exists(show) Then Directory.Delete(show, True)
-            Directory.Move(aside, show)
+            For Each folder In Directory.GetDirectories(show)
+                Directory.Delete(folder, True)
+            Next
+            MoveFolders(aside, show)
         End Try
     End Sub
 

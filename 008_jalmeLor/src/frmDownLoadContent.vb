@@ -111,13 +111,13 @@ Public Class frmDownLoadContent
         Try
             Dim isFreshInstall As Boolean = True
             ' The workspace counts as a fresh install when the extract folder is missing, empty,
-            ' or holds only the support folder. Paths are compared lower-cased, with the support
-            ' path's trailing backslash trimmed.
-            Dim targetWorkspace As String = MUSICSHOWSUPPORT.TrimEnd("\"c).ToLower()
+            ' or holds only the support folder. Folder names are compared lower-cased (a listing of
+            ' a path built with "\" joins its entries differently under Mono).
+            Dim targetWorkspace As String = folderpart(MUSICSHOWSUPPORT, 0).ToLower()
             If Directory.Exists(extractFolder) Then
                 Dim workspaceDirectories = Directory.GetDirectories(extractFolder)
                 For Each dir As String In workspaceDirectories
-                    If dir.ToLower() <> targetWorkspace Then
+                    If folderpart(dir, 0).ToLower() <> targetWorkspace Then
                         isFreshInstall = False
                         Exit For
                     End If
@@ -203,7 +203,7 @@ Public Class frmDownLoadContent
                                    ' recursively before unpacking, so old show folders do not mix
                                    ' with the new content.
                                    For Each dir As String In existingDirectories
-                                       If dir.ToLower() <> targetWorkspace Then
+                                       If folderpart(dir, 0).ToLower() <> targetWorkspace Then
                                            Me.m_MainForm.logit($"[Extractor] Deleting old directory: '{dir}'", ixdevio.lorvitroMessages.lorvitroMessage.eSeverity.msInfo, False)
                                            Directory.Delete(dir, True)
                                        End If
