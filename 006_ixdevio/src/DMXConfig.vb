@@ -18,7 +18,7 @@ Public Class DMXConfig
     ''' Order 101 places this element after the base elements numbered 1 and 2.
     ''' </summary>
     <XmlElement("DMX", Order:=101)>
-    Public Property DMX As DMXRepository.clsDMX
+    Public Property DMX As New DMXRepository.clsDMX
 #End Region
 
     <XmlIgnore>

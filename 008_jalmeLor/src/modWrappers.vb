@@ -52,6 +52,8 @@ Public Module modWrappers
             ' a PromptResult, or result.Title is read from Nothing.
             If String.IsNullOrEmpty(_config.EntityName) Then
                 _config.EntityName = result.Title
+                ' The slots entry (-3) that SceneList.Create adds: the device columns read it.
+                _config.SceneList.Scenes.Scene_Update(New ixdevio.Scenes.ScenesEntry With {.Elapsed = -3})
             End If
 
 
@@ -406,6 +408,7 @@ Public Module modWrappers
             ' Only a new, unnamed scene reads result.Title, so result must be supplied then.
             If String.IsNullOrEmpty(_scene.EntityName) Then
                 _scene.EntityName = result.Title
+                _scene.Create()
             End If
 
         End Sub

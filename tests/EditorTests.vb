@@ -1,0 +1,133 @@
+Imports ixdevio
+Imports Xunit
+
+''' <summary>
+''' The show editors of jalmeLor and cyvoVan, created and opened as frmSupport opens them; their
+''' modal prompts and message boxes are answered by a timer, as a person would.
+''' </summary>
+<Collection("renneFen")>
+Public Class EditorTests
+    Implements IDisposable
+
+    ''' <summary>
+    ''' Answers each new modal form with the first waiting step whose key is in its caption; a step
+    ''' acts on the form (picks a list item, types, presses a button). A form no step fits is
+    ''' cancelled. Seen notes every caption.
+    ''' </summary>
+    Friend Class Script
+        Implements IDisposable
+        Public ReadOnly Seen As New List(Of String)
+        Private ReadOnly steps As New List(Of KeyValuePair(Of String, Action(Of Form)))
+        Private ReadOnly handled As New HashSet(Of Form)
+        Private WithEvents timer As New Timer With {.Interval = 100}
+        Public Sub New()
+            For Each f As Form In Application.OpenForms : handled.Add(f) : Next
+            timer.Start()
+        End Sub
+        Public Function [On](key As String, a As Action(Of Form)) As Script
+            steps.Add(New KeyValuePair(Of String, Action(Of Form))(key, a))
+            Return Me
+        End Function
+        Private Sub timer_Tick(sender As Object, e As EventArgs) Handles timer.Tick
+            Dim top As Form = Application.OpenForms.Cast(Of Form)().LastOrDefault(Function(f) f.Visible AndAlso f.Modal)
+            If top Is Nothing OrElse handled.Contains(top) Then Exit Sub
+            handled.Add(top)
+            Seen.Add(top.Text)
+            Dim i As Integer = steps.FindIndex(Function(st) top.Text.Contains(st.Key))
+            If i < 0 Then top.DialogResult = DialogResult.Cancel : Exit Sub
+            Dim a = steps(i).Value
+            steps.RemoveAt(i)
+            a(top)
+        End Sub
+        Public Sub Dispose() Implements IDisposable.Dispose
+            timer.Dispose()
+        End Sub
+    End Class
+
+    ''' <summary>Picks the list item that starts with text and presses OK.</summary>
+    Friend Shared Function Pick(text As String) As Action(Of Form)
+        Return Sub(f)
+                   Dim list = All(Of ListBox)(f).First()
+                   list.SelectedItem = list.Items.Cast(Of Object).First(Function(i) i.ToString.StartsWith(text))
+                   f.DialogResult = DialogResult.OK
+               End Sub
+    End Function
+
+    ''' <summary>Types text in the prompt's box and presses OK.</summary>
+    Friend Shared Function Type(text As String) As Action(Of Form)
+        Return Sub(f)
+                   Dim box = All(Of TextBox)(f).FirstOrDefault()
+                   If box IsNot Nothing Then box.Text = text Else All(Of NumericUpDown)(f).First().Value = CDec(text)
+                   f.DialogResult = DialogResult.OK
+               End Sub
+    End Function
+
+    ''' <summary>Closes the dialog (a message box) with the given answer.</summary>
+    Friend Shared Function Press(answer As DialogResult) As Action(Of Form)
+        Return Sub(f) f.DialogResult = answer
+    End Function
+
+    Friend Shared Function All(Of T As Control)(root As Control) As IEnumerable(Of T)
+        Return root.Controls.Cast(Of Control)().SelectMany(Function(c) All(Of T)(c).Concat(If(TypeOf c Is T, {DirectCast(c, T)}, {})))
+    End Function
+
+    Private Shared ReadOnly made As New List(Of String)
+
+    Public Sub New()
+        Threading.SynchronizationContext.SetSynchronizationContext(New WindowsFormsSynchronizationContext())
+        ' As modMain.Main and frmSupport_Load start them: the product (trial, no key), then the
+        ' repositories.
+        If clsMusicShow.Product.Current Is Nothing Then jalmeLor.modMain.product = New clsMusicShow.Product(New ApplicationServices.ApplicationBase(), "", Date.Today, False)
+        If jalmeLor.modMain.ShowRepository Is Nothing Then
+            jalmeLor.modMain.ShowRepository = New ShowRepository()
+            jalmeLor.modMain.InitDMXRepository(Nothing)
+            ' Without a shipped DMX config the editors get a new one, as frmShow would have one.
+            If jalmeLor.modMain.DMXRepository Is Nothing Then jalmeLor.modMain.DMXRepository = New DMXRepository(ShowRepository.Current.NewDMXConfigEntry())
+        End If
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        For Each f In made
+            If IO.File.Exists(f) Then IO.File.Delete(f)
+        Next
+        made.Clear()
+        LogTests.Kill("renneFen.exe")
+    End Sub
+
+    ''' <summary>
+    ''' Opens frmScene as frmSupport does for the kind, and runs shown once it is up.
+    ''' </summary>
+    Private Shared Sub RunEditor(kind As ShowRepository.eEntryType, script As Script, Optional shown As Action(Of jalmeLor.frmScene) = Nothing)
+        Using editor As New jalmeLor.frmScene(), s As Script = script
+            editor.SetupEditor(kind, "")
+            AddHandler editor.Shown, Sub() If shown IsNot Nothing Then shown(editor)
+            editor.ShowDialog()
+        End Using
+    End Sub
+
+    <Theory>
+    <InlineData(ShowRepository.eEntryType.Song)>
+    <InlineData(ShowRepository.eEntryType.SceneList)>
+    <InlineData(ShowRepository.eEntryType.Scene)>
+    <InlineData(ShowRepository.eEntryType.AVConfig)>
+    <InlineData(ShowRepository.eEntryType.ShowConfig)>
+    <InlineData(ShowRepository.eEntryType.SwitchConfig)>
+    <InlineData(ShowRepository.eEntryType.HeliosConfig)>
+    <InlineData(ShowRepository.eEntryType.DMXConfig)>
+    Public Sub SceneEditorMakesNewEntrySavesAndLoadsIt(kind As ShowRepository.eEntryType)
+        Dim title As String = "edtest " & Guid.NewGuid().ToString("N").Substring(0, 6)
+        RunEditor(kind, New Script().On("Music Show", Pick("New")).On("Title", Type(title)).On("Length", Type("2:00")).On("", Press(DialogResult.OK)).On("Confirm Exit", Press(DialogResult.Yes)),
+                  Sub(editor)
+                      editor.btnSave.PerformClick()
+                      editor.btnEnd.PerformClick()
+                  End Sub)
+        Dim saved As ShowRepository.ShowEntry = ShowRepository.Current(kind)(title)
+        made.Add(saved.FullPath)
+        Assert.True(IO.File.Exists(saved.FullPath), saved.FullPath)
+        RunEditor(kind, New Script().On("Music Show", Pick("Load")).On("Select", Pick(title)).On("Confirm Exit", Press(DialogResult.Yes)),
+                  Sub(editor)
+                      Assert.Equal(title, editor.tbTitle.Text)
+                      editor.btnEnd.PerformClick()
+                  End Sub)
+    End Sub
+End Class
