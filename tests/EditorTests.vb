@@ -130,4 +130,69 @@ Public Class EditorTests
                       editor.btnEnd.PerformClick()
                   End Sub)
     End Sub
+    ''' <summary>
+    ''' Right-clicks a grid cell of the editor (row -1 is the header) and clicks an item of the
+    ''' menu that opens.
+    ''' </summary>
+    Private Shared Sub CellMenu(editor As jalmeLor.frmScene, row As Integer, col As Integer, menu As String, Optional item As Integer = 0)
+        Dim flags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
+        GetType(jalmeLor.frmScene).GetMethod("dgvScenes_CellMouseClick", flags).Invoke(editor, {editor.dgvScenes, New DataGridViewCellMouseEventArgs(col, row, 1, 1, New MouseEventArgs(MouseButtons.Right, 1, 1, 1, 0))})
+        Dim strip = DirectCast(GetType(jalmeLor.frmScene).GetField("_" & menu, flags).GetValue(editor), ContextMenuStrip)
+        strip.Close()
+        strip.Items(item).PerformClick()
+    End Sub
+
+    <Fact>
+    Public Sub SongCellOpensCueEditorAndItsCueLandsInTheGridAndTheFile()
+        Dim title As String = "edtest " & Guid.NewGuid().ToString("N").Substring(0, 6)
+        Dim cell As String = Nothing
+        Dim script = New Script().On("Music Show", Pick("New")).On("Title", Type(title)).On("Length", Type("2:00")).On("Select Device", Pick(ShowRepository.MUSICSHOWDEVICECAMERA)).
+            On("Cue Editor", Sub(f)
+                                 Dim cue = DirectCast(f, jalmeLor.frmCue)
+                                 cue.rbshow.Checked = True
+                                 cue.btnsave.PerformClick()
+                             End Sub).On("", Press(DialogResult.OK)).On("Confirm Exit", Press(DialogResult.Yes))
+        RunEditor(ShowRepository.eEntryType.Song, script,
+                  Sub(editor)
+                      CellMenu(editor, -1, 2, "cmsDeviceHeader")
+                      Assert.Equal(ShowRepository.MUSICSHOWDEVICECAMERA, editor.dgvScenes.Columns(2).HeaderText)
+                      Dim start As Integer = editor.dgvScenes.Rows.Cast(Of DataGridViewRow).First(Function(r) CStr(r.Cells(0).Value).StartsWith("START (")).Index
+                      CellMenu(editor, start, 2, "cmsDeviceCell")
+                      cell = CStr(editor.dgvScenes.Rows(start).Cells(2).Value)
+                      editor.btnSave.PerformClick()
+                      editor.btnEnd.PerformClick()
+                  End Sub)
+        Dim saved As ShowRepository.ShowEntry = ShowRepository.Current(ShowRepository.eEntryType.Song)(title)
+        made.Add(saved.FullPath)
+        Assert.Equal("S-Cam1", cell)
+        Dim song As String = IO.File.ReadAllText(saved.FullPath)
+        Assert.Contains("CameraCue", song)
+        Assert.Contains("<Action>Show</Action>", song)
+    End Sub
+
+    <Fact>
+    Public Sub DMXCueEditorSetsABarSavesAsCueFileSelectsItPreviewsAndSaves()
+        Dim dev As New Device
+        dev.Create("edtest dmx " & Guid.NewGuid().ToString("N").Substring(0, 6), 4, Device.eDeviceType.dmx, 1)
+        Dim cuename As String = "edtest cue " & Guid.NewGuid().ToString("N").Substring(0, 6)
+        Using script = New Script().On("Cue Name", Type(cuename)).On("Select", Pick(cuename)),
+              editor As New cyvoVan.frmCueDMX(New DMXCue With {.DeviceName = dev.EntityName, .Slot = 3}, dev)
+            AddHandler editor.Shown, Sub()
+                                         ' Channel 2 to 200: its bar is inverted.
+                                         editor.vsb02.Value = 255 - 200
+                                         GetType(cyvoVan.frmCueDMX).GetMethod("VSB_Scroll_Handler", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(editor, {editor.vsb02, New ScrollEventArgs(ScrollEventType.EndScroll, 55)})
+                                         editor.btnboardsaveascue.PerformClick()
+                                         made.Add(ShowRepository.Current(ShowRepository.eEntryType.DMXCue, dev.EntityName)(cuename).FullPath)
+                                         editor.vsb02.Value = 255
+                                         editor.btncueselect.PerformClick()
+                                         Assert.Equal(55, editor.vsb02.Value)
+                                         editor.btnpreview.PerformClick()
+                                         editor.Btnboardsave.PerformClick()
+                                     End Sub
+            Assert.Equal(DialogResult.OK, editor.ShowDialog())
+            Dim result = Assert.IsType(Of DMXCue)(editor.ResultCue)
+            Assert.Equal(ShowCue.eCueAction.Play, result.Action)
+            Assert.Equal("0,200,0,0", result.DMXString)
+        End Using
+    End Sub
 End Class
