@@ -56,8 +56,8 @@ Public Class EditorTests
     ''' <summary>Types text in the prompt's box and presses OK.</summary>
     Friend Shared Function Type(text As String) As Action(Of Form)
         Return Sub(f)
-                   Dim box = All(Of TextBox)(f).FirstOrDefault()
-                   If box IsNot Nothing Then box.Text = text Else All(Of NumericUpDown)(f).First().Value = CDec(text)
+                   Dim number = All(Of NumericUpDown)(f).FirstOrDefault()
+                   If number IsNot Nothing Then number.Value = CDec(text) Else All(Of TextBox)(f).First().Text = text
                    f.DialogResult = DialogResult.OK
                End Sub
     End Function
@@ -194,5 +194,41 @@ Public Class EditorTests
             Assert.Equal(ShowCue.eCueAction.Play, result.Action)
             Assert.Equal("0,200,0,0", result.DMXString)
         End Using
+    End Sub
+
+    Private Shared Sub Click(form As Form, grid As DataGridView, handler As String, row As Integer, col As Integer)
+        form.GetType().GetMethod(handler, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(form, {grid, New DataGridViewCellMouseEventArgs(col, row, 1, 1, New MouseEventArgs(MouseButtons.Left, 1, 1, 1, 0))})
+    End Sub
+
+    <Fact>
+    Public Sub SetListEditorPicksSongCommandAndDelaySavesAndAsksBeforeLosingChanges()
+        Dim songtitle As String = "edtest song " & Guid.NewGuid().ToString("N").Substring(0, 6)
+        Dim song As ShowRepository.ShowEntry = ShowRepository.Current.NewSongEntry()
+        song.GetTypedObject(Of Song)().Create(songtitle, 120)
+        Assert.True(ShowRepository.Current.Commit(song))
+        made.Add(song.FullPath)
+        Dim title As String = "edtest " & Guid.NewGuid().ToString("N").Substring(0, 6)
+        Using script = New Script().On("Music Show", Pick("New")).On("Title", Type(title)).On("Length", Type("2")).On("Select Song", Pick(songtitle)).
+                           On("Edit Command", Pick("Timed")).On("Edit Delay", Type("0:05")).On("Save Changes", Press(DialogResult.Cancel)).On("Save Changes", Press(DialogResult.No)).On("", Press(DialogResult.OK)),
+              editor As New jalmeLor.frmSetList()
+            AddHandler editor.Shown, Sub()
+                                         Click(editor, editor.dgvSongs, "dgvSongs_CellMouseClick", 0, 3)
+                                         Click(editor, editor.dgvSongs, "dgvSongs_CellMouseClick", 0, 1)
+                                         Click(editor, editor.dgvSongs, "dgvSongs_CellMouseClick", 0, 2)
+                                         editor.btnSave.PerformClick()
+                                         made.Add(ShowRepository.Current(ShowRepository.eEntryType.SetList)(title).FullPath)
+                                         ' A change not saved: closing asks, Cancel keeps the editor open, No leaves.
+                                         Click(editor, editor.dgvSongs, "dgvSongs_CellMouseClick", 1, 1)
+                                         editor.ButtonEnd.PerformClick()
+                                         Assert.True(editor.Visible)
+                                         editor.ButtonEnd.PerformClick()
+                                     End Sub
+            editor.ShowDialog()
+            Assert.Equal({"Music Show", "SetList Title", "SetList Length", "Select Song", "Edit Command", "Edit Delay", "", "Edit Command", "Save Changes", "Save Changes"}, script.Seen)
+        End Using
+        Dim saved = ShowRepository.Current(ShowRepository.eEntryType.SetList)(title).GetTypedObject(Of SetList)().EntriesArray
+        Assert.Equal(songtitle, saved(0).SongFile)
+        Assert.Equal(SetList.SetListEntry.eSetListAction.Timed, saved(0).PlayCommand)
+        Assert.Equal(5D, saved(0).PlayDelay)
     End Sub
 End Class
