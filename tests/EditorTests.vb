@@ -231,4 +231,42 @@ Public Class EditorTests
         Assert.Equal(SetList.SetListEntry.eSetListAction.Timed, saved(0).PlayCommand)
         Assert.Equal(5D, saved(0).PlayDelay)
     End Sub
+
+    Private Shared Sub Invoke(target As Object, method As String, ParamArray args As Object())
+        target.GetType().GetMethod(method, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(target, args)
+    End Sub
+
+    <Fact>
+    Public Sub DeviceEditorMakesADeviceEditsChannelFunctionAndRangePicksAnAddressAndSaves()
+        Dim title As String = "edtest dev " & Guid.NewGuid().ToString("N").Substring(0, 6)
+        Dim address As Integer = DMXRepository.Current.DMXAvailableAddress(40) + 10
+        Dim right = New MouseEventArgs(MouseButtons.Right, 1, 1, 1, 0)
+        Using script = New Script().On("Music Show", Pick("New")).On("Title", Type(title)).On("Length", Type("2")).On("Edit Channel", Type("dimmer")).
+                           On("Channel(1)", Sub(f) f.BeginInvoke(Sub()
+                                                                     Invoke(f, "dgvranges_CellMouseClick", DirectCast(f, jalmeLor.frmRange).dgvranges, New DataGridViewCellMouseEventArgs(1, 0, 1, 1, right))
+                                                                     DirectCast(f, jalmeLor.frmRange).btnSave.PerformClick()
+                                                                 End Sub)).On("Edit Range", Type("100")).
+                           On("Select DMX Address", Sub(f)
+                                                        Dim board = DirectCast(f, cyvoVan.frmDMXBoard)
+                                                        Dim label = EditorTests.All(Of Label)(board).First(Function(l) Equals(l.Tag, address))
+                                                        Invoke(board, "ChannelLabel_MouseClick", label, New MouseEventArgs(MouseButtons.Left, 1, 1, 1, 0))
+                                                        board.btnsave.PerformClick()
+                                                    End Sub).On("", Press(DialogResult.OK)),
+              editor As New jalmeLor.frmdevice()
+            AddHandler editor.Shown, Sub()
+                                         Invoke(editor, "dgvChannels_CellMouseClick", editor.dgvChannels, New DataGridViewCellMouseEventArgs(1, 0, 1, 1, right))
+                                         Invoke(editor, "dgvChannels_CellMouseClick", editor.dgvChannels, New DataGridViewCellMouseEventArgs(2, 0, 1, 1, right))
+                                         Invoke(editor.tbAddress, "OnClick", EventArgs.Empty)
+                                         editor.btnSave.PerformClick()
+                                         editor.Buttonend.PerformClick()
+                                     End Sub
+            editor.ShowDialog()
+        End Using
+        Dim saved As ShowRepository.ShowEntry = ShowRepository.Current(ShowRepository.eEntryType.Device)(title)
+        made.Add(saved.FullPath)
+        Dim dev As Device = saved.GetTypedObject(Of Device)()
+        Assert.Equal(address, dev.DeviceAddress)
+        Assert.Equal("dimmer", dev.Channels.Channel(1).ChannelFunction)
+        Assert.Equal(100, dev.Channels.Channel(1).Ranges(0).End)
+    End Sub
 End Class

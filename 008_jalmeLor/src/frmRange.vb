@@ -53,15 +53,17 @@ Public Class frmRange
     }
     With dgvranges
       .AutoGenerateColumns = False
-      .DataSource = EditableRanges
+      ' The new-row placeholder goes first and the list is bound after the columns exist: Mono's
+      ' grid throws when a column is added over rows.
+      .AllowUserToAddRows = False
       .Columns.Clear()
       .Columns.Add(StartColumn)
       .Columns.Add(EndColumn)
       .Columns.Add(DescriptionColumn)
+      .DataSource = EditableRanges
       ' All edits go through prompts and menus, so NormalizeRanges runs after every change to
       ' Start or End.
       .ReadOnly = True
-      .AllowUserToAddRows = False
       .AllowUserToDeleteRows = False
       .RowHeadersVisible = False
       .SelectionMode = DataGridViewSelectionMode.CellSelect
