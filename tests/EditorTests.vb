@@ -269,4 +269,36 @@ Public Class EditorTests
         Assert.Equal("dimmer", dev.Channels.Channel(1).ChannelFunction)
         Assert.Equal(100, dev.Channels.Channel(1).Ranges(0).End)
     End Sub
+
+    <Fact>
+    Public Sub ValidateReportsABrokenEntry()
+        Dim broken As String = IO.Path.Combine(ShowRepository.MUSICSHOWSONGS.Replace("\", "/"), "edtest broken " & Guid.NewGuid().ToString("N").Substring(0, 6) & ".Song.xml")
+        IO.File.WriteAllText(broken, "<Song><Length>not a number</Length>")
+        made.Add(broken)
+        ' The show layout's Reports folder, where the report goes.
+        IO.Directory.CreateDirectory(ShowRepository.MUSICSHOWSUPPORTREPORTS.Replace("\", "/"))
+        Dim repository As New ShowRepository()
+        Try
+            ' What frmSupport's Validate button shows (its form cannot load here: the licence reads
+            ' the version of the test host, the entry assembly).
+            Dim report As String = ShowRepository.Current.Validate(lorvitroBase.eValidateType.Deep)
+            made.Add(report)
+            Assert.Contains(IO.File.ReadAllLines(report), Function(l) l.Contains(IO.Path.GetFileName(broken)) AndAlso l.Contains("Failed"))
+        Finally
+            jalmeLor.modMain.ShowRepository = repository
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub PatchMapShowsEachPatchedDeviceOnItsChannels()
+        Dim patch = DMXRepository.Current.DMXMaps().First()
+        Using board As New cyvoVan.frmDMXBoard(Nothing, 0), script = New Script()
+            AddHandler board.Shown, Sub() board.ButtonEnd.PerformClick()
+            board.ShowDialog()
+            Assert.Equal("DMX Universe Patch Map (512 Channels)", board.Text)
+            Dim label = All(Of Label)(board).First(Function(l) Equals(l.Tag, patch.StartAddress))
+            Assert.NotEqual(Drawing.Color.LightGray, label.BackColor)
+            Assert.Contains(All(Of Control)(board), Function(c) c.Text.Contains(patch.DeviceName))
+        End Using
+    End Sub
 End Class
