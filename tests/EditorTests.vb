@@ -301,4 +301,18 @@ Public Class EditorTests
             Assert.Contains(All(Of Control)(board), Function(c) c.Text.Contains(patch.DeviceName))
         End Using
     End Sub
+
+    <Fact>
+    Public Sub DMXSDValidatesPendingAndValidatedLists()
+        Using script = New Script().On("Select Device", Pick("")).On("Validate Pending", Press(DialogResult.OK)).On("Validate Validated", Press(DialogResult.OK)),
+              sd As New cyvoVan.frmDMXSD()
+            AddHandler sd.Shown, Sub()
+                                     sd.btnvalidatepend.PerformClick()
+                                     sd.btnvalidatevalid.PerformClick()
+                                     sd.btnEnd.PerformClick()
+                                 End Sub
+            sd.ShowDialog()
+            Assert.Equal({"Select Device", "Validate Pending", "Validate Validated"}, script.Seen)
+        End Using
+    End Sub
 End Class
