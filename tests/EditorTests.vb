@@ -48,7 +48,7 @@ Public Class EditorTests
     Friend Shared Function Pick(text As String) As Action(Of Form)
         Return Sub(f)
                    Dim list = All(Of ListBox)(f).First()
-                   list.SelectedItem = list.Items.Cast(Of Object).First(Function(i) i.ToString.StartsWith(text))
+                   list.SelectedItem = list.Items.Cast(Of Object).FirstOrDefault(Function(i) i.ToString.StartsWith(text))
                    f.DialogResult = DialogResult.OK
                End Sub
     End Function
@@ -314,5 +314,51 @@ Public Class EditorTests
             sd.ShowDialog()
             Assert.Equal({"Select Device", "Validate Pending", "Validate Validated"}, script.Seen)
         End Using
+    End Sub
+
+    ''' <summary>
+    ''' Writes a one-frame ILDA file (format 5, two points, then the closing header).
+    ''' </summary>
+    Private Shared Function WriteIlda(folder As String) As String
+        Dim path As String = IO.Path.Combine(folder.Replace("\", "/"), "ed" & Guid.NewGuid().ToString("N").Substring(0, 6) & ".ild")
+        Dim header = Function(records As Integer) Text.Encoding.ASCII.GetBytes("ILDA").Concat({0, 0, 0, 5}.Select(Function(b) CByte(b))).Concat(Text.Encoding.ASCII.GetBytes("edtest  edtest  ")).Concat({0, CByte(records), 0, 0, 0, 1, 0, 0}.Select(Function(b) CByte(b)))
+        Dim points As Byte() = {&HD1, &H20, &HD1, &H20, 0, 0, &HFF, 0, &H2E, &HE0, &H2E, &HE0, &H80, 0, &HFF, 0}
+        IO.File.WriteAllBytes(path, header(2).Concat(points).Concat(header(0)).ToArray())
+        made.Add(path)
+        Return path
+    End Function
+
+    <Fact>
+    Public Sub DMXSDTakesASingleFrameThroughPendingAndValidatedThenDeletesIt()
+        Dim ilda As String = WriteIlda(ShowRepository.MUSICSHOWILDASINGLE)
+        Dim name As String = IO.Path.GetFileName(ilda)
+        Dim pending As String = IO.Path.Combine(ShowRepository.MUSICSHOWDMXSDPENDING.Replace("\", "/"), name)
+        Dim validated As String = IO.Path.Combine(ShowRepository.MUSICSHOWDMXSDVALIDATED.Replace("\", "/"), name)
+        made.Add(pending)
+        made.Add(validated)
+        ' The show layout's Pending and Validated folders.
+        IO.Directory.CreateDirectory(IO.Path.GetDirectoryName(pending))
+        IO.Directory.CreateDirectory(IO.Path.GetDirectoryName(validated))
+        Using script = New Script().On("Select Device", Pick("")).On("Select", Pick(IO.Path.GetFileNameWithoutExtension(name))).On("Select", Pick(IO.Path.GetFileNameWithoutExtension(name))).
+                           On("Select", Pick(IO.Path.GetFileNameWithoutExtension(name))).On("Confirm Delete", Press(DialogResult.Yes)).
+                           On("Target SD Card Required", Press(DialogResult.Cancel)).On("Invalid DMX SD Configuration", Press(DialogResult.OK)),
+              sd As New cyvoVan.frmDMXSD()
+            AddHandler sd.Shown, Sub()
+                                     sd.btnsinglepreview.PerformClick()
+                                     sd.btnsingletopend.PerformClick()
+                                     Assert.True(IO.File.Exists(pending), pending)
+                                     sd.btnpreviewpend.PerformClick()
+                                     sd.btnmovetovalid.PerformClick()
+                                     Assert.True(IO.File.Exists(validated) AndAlso Not IO.File.Exists(pending), validated)
+                                     ' Build SD: with no card labelled for the show in a drive, it asks for one.
+                                     sd.btnbuildvalid.PerformClick()
+                                     sd.btnpreviewvalid.PerformClick()
+                                     sd.btndeletevalid.PerformClick()
+                                     sd.btnEnd.PerformClick()
+                                 End Sub
+            sd.ShowDialog()
+            Assert.Contains("Target SD Card Required", script.Seen)
+        End Using
+        Assert.False(IO.File.Exists(validated), validated)
     End Sub
 End Class
