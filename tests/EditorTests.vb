@@ -361,4 +361,28 @@ Public Class EditorTests
         End Using
         Assert.False(IO.File.Exists(validated), validated)
     End Sub
+
+    <Fact>
+    Public Sub HeliosConfigMakesAConfigForAnIldaFileEditsItSavesAndHandsBackItsCue()
+        Dim ilda As String = WriteIlda(ShowRepository.MUSICSHOWILDASINGLE)
+        Dim name As String = IO.Path.GetFileNameWithoutExtension(ilda)
+        Dim fps = clsILDA.IldaDefaultSettings.FPS
+        Dim saved As String = Nothing
+        Using script = New Script().On("Select", Pick(name)).On(fps.Name, Type("25")).On("Helios ILDA", Press(DialogResult.OK)),
+              editor As New jalmeLor.frmHeliosConfig(New HeliosCue With {.DeviceName = ShowRepository.MUSICSHOWDEVICEHELIOS, .Slot = 2})
+            AddHandler editor.Shown, Sub()
+                                         editor.btnnewsingle.PerformClick()
+                                         Invoke(editor.tbfps, "OnClick", EventArgs.Empty)
+                                         editor.ButtonSave.PerformClick()
+                                         saved = editor.lblconfigfile.Text
+                                         made.Add(saved.Replace("\", "/"))
+                                         editor.ButtonExit.PerformClick()
+                                     End Sub
+            Assert.Equal(DialogResult.OK, editor.ShowDialog())
+            Dim cue = Assert.IsType(Of HeliosCue)(DirectCast(editor, IDeviceCueEditor).ResultCue)
+            Assert.Equal(2, cue.Slot)
+            Assert.Contains(name, cue.ConfigFile)
+        End Using
+        Assert.Contains("<FPS>25</FPS>", IO.File.ReadAllText(saved.Replace("\", "/")))
+    End Sub
 End Class
