@@ -1239,7 +1239,8 @@ ByRef statusMessage As String
 
         End Sub
         ''' <summary>
-        ''' Uses the Windows shell's numeric-aware comparison from shlwapi.
+        ''' Uses the Windows shell's numeric-aware comparison from shlwapi; elsewhere the same order
+        ''' is made here: runs of digits compare as numbers, the rest ignoring case.
         ''' </summary>
         Public Class LogicalStringComparer
             Implements IComparer, IComparer(Of String)
@@ -1256,7 +1257,15 @@ ByRef statusMessage As String
 
             Public Function Compare(ByVal x As String, ByVal y As String) As Integer Implements System.Collections.Generic.IComparer(Of String).Compare
 
-                Return StrCmpLogicalW(x, y)
+                If WinEnviron.isWindows() Then Return StrCmpLogicalW(x, y)
+                Dim xs() As String = Text.RegularExpressions.Regex.Split(If(x, ""), "(\d+)")
+                Dim ys() As String = Text.RegularExpressions.Regex.Split(If(y, ""), "(\d+)")
+                For i As Integer = 0 To Math.Min(xs.Length, ys.Length) - 1
+                    ' Split keeps the digit runs at the odd indexes.
+                    Dim c As Integer = If(i Mod 2 = 1, Double.Parse(xs(i)).CompareTo(Double.Parse(ys(i))), String.Compare(xs(i), ys(i), StringComparison.OrdinalIgnoreCase))
+                    If c <> 0 Then Return c
+                Next
+                Return xs.Length.CompareTo(ys.Length)
 
             End Function
 

@@ -64,7 +64,7 @@ Public Class frmdmx
         ' continues and still creates the ENTTEC instance.
         If forcemsg OrElse (WinEnviron.isWindows(WinEnviron.eWindowsVersion.any) AndAlso Not WinEnviron.InstalledDriver("FTDIBUS")) Then
 
-            logit("FTDIBUS driver not installed", lorvitroMessages.lorvitroMessage.eSeverity.Error)
+            logit("FTDIBUS driver not installed", lorvitroMessages.lorvitroMessage.eSeverity.msError)
 
             MessageBox.Show("FTDIBUS driver not installed, DMX will be unavailable" & vbCrLf &
                         "Either download & install from the ftdi website @" & vbCrLf &
@@ -84,7 +84,7 @@ Public Class frmdmx
 
             If enttec.IsOpen Then
 
-                logit("enttec using " & enttec.SerialNumber & "/" & enttec.Description, lorvitroMessages.lorvitroMessage.eSeverity.Information)
+                logit("enttec using " & enttec.SerialNumber & "/" & enttec.Description, lorvitroMessages.lorvitroMessage.eSeverity.msInfo)
 
                 With LabelStatus
                     .Text = "Open/Connected"
@@ -96,7 +96,7 @@ Public Class frmdmx
 
             Else
 
-                logit(enttec.Status, lorvitroMessages.lorvitroMessage.eSeverity.Warning)
+                logit(enttec.Status, lorvitroMessages.lorvitroMessage.eSeverity.msWarn)
 
                 With LabelStatus
                     .Text = "Error/Invalid"
@@ -110,7 +110,7 @@ Public Class frmdmx
 
         Else
 
-            logit(enttec.Status, lorvitroMessages.lorvitroMessage.eSeverity.Warning)
+            logit(enttec.Status, lorvitroMessages.lorvitroMessage.eSeverity.msWarn)
 
             With LabelStatus
                 .Text = "Error/Invalid"
@@ -130,7 +130,7 @@ Public Class frmdmx
 
     Private Sub enttec_OpenError(errormessage As String) Handles enttec.OpenError
 
-        logit("enttec error:" & errormessage, lorvitroMessages.lorvitroMessage.eSeverity.Error)
+        logit("enttec error:" & errormessage, lorvitroMessages.lorvitroMessage.eSeverity.msError)
 
     End Sub
 
@@ -138,13 +138,13 @@ Public Class frmdmx
 
         If enttec IsNot Nothing Then
 
-            logit("shutting down dmx", lorvitroMessages.lorvitroMessage.eSeverity.Information)
+            logit("shutting down dmx", lorvitroMessages.lorvitroMessage.eSeverity.msInfo)
 
             enttec.Close(True)
 
         Else
 
-            logit("enttec was not initialized", lorvitroMessages.lorvitroMessage.eSeverity.Error)
+            logit("enttec was not initialized", lorvitroMessages.lorvitroMessage.eSeverity.msError)
 
         End If
 
@@ -154,7 +154,7 @@ Public Class frmdmx
     Public WithEvents logger As lorvitroClient_Log
 
     Private Sub logger_init(Optional clientname As String = "",
-                            Optional diagmode As lorvitroComm.eDiagMode = lorvitroComm.eDiagMode.none,
+                            Optional diagmode As lorvitroComm.eDiagMode = lorvitroComm.eDiagMode.dmNormal,
                             Optional realtimelogging As Boolean = False)
 
         ' The global handlers are attached before the logger exists. They only write to the log
@@ -170,7 +170,7 @@ Public Class frmdmx
 
     Private Sub logger_Term()
 
-        logit("terminating logger", lorvitroMessages.lorvitroMessage.eSeverity.Information)
+        logit("terminating logger", lorvitroMessages.lorvitroMessage.eSeverity.msInfo)
 
         ' Failures while terminating the logger are swallowed, since there is nowhere left to
         ' report them.
@@ -199,7 +199,7 @@ Public Class frmdmx
     End Sub
 
     Public Overloads Sub logit(ByVal message As String,
-                   Optional ByVal severity As lorvitroMessages.lorvitroMessage.eSeverity = lorvitroMessages.lorvitroMessage.eSeverity.Information,
+                   Optional ByVal severity As lorvitroMessages.lorvitroMessage.eSeverity = lorvitroMessages.lorvitroMessage.eSeverity.msInfo,
                    Optional ByVal responsereq As Boolean = False)
 
         If logger IsNot Nothing Then
@@ -211,7 +211,7 @@ Public Class frmdmx
     End Sub
 
     Public Overloads Sub logit(ByVal stack As lorvitroMessages,
-                   Optional ByVal severity As lorvitroMessages.lorvitroMessage.eSeverity = lorvitroMessages.lorvitroMessage.eSeverity.Information)
+                   Optional ByVal severity As lorvitroMessages.lorvitroMessage.eSeverity = lorvitroMessages.lorvitroMessage.eSeverity.msInfo)
 
         If stack IsNot Nothing AndAlso logger IsNot Nothing Then
 
@@ -252,9 +252,9 @@ Public Class frmdmx
 
         If logger IsNot Nothing Then
 
-            logger.Logit(errorMsg, lorvitroMessages.lorvitroMessage.eSeverity.Error, "Process_Global_Exception")
+            logger.Logit(errorMsg, lorvitroMessages.lorvitroMessage.eSeverity.msError, "Process_Global_Exception")
 
-            logger.Logit(String.Format("Global Exception Stack Trace: {0}", ex.StackTrace), lorvitroMessages.lorvitroMessage.eSeverity.Error, "Process_Global_Exception")
+            logger.Logit(String.Format("Global Exception Stack Trace: {0}", ex.StackTrace), lorvitroMessages.lorvitroMessage.eSeverity.msError, "Process_Global_Exception")
 
             logger.Save_Messages()
 
@@ -276,7 +276,7 @@ Public Class frmdmx
 
     End Sub
 
-    Private Sub comm_Init(Optional diagmode As lorvitroComm.eDiagMode = lorvitroComm.eDiagMode.none)
+    Private Sub comm_Init(Optional diagmode As lorvitroComm.eDiagMode = lorvitroComm.eDiagMode.dmNormal)
 
         djslcomm_dmx = New lorvitroComm_DMX(diagmode, False)
 
@@ -324,31 +324,31 @@ Public Class frmdmx
 
         Select Case cmd.Command
 
-            Case lorvitroComm.eStdCommand.Term
+            Case lorvitroComm.eStdCommand.cExit
 
                 Service_Command_Exit()
 
-            Case lorvitroComm.eStdCommand.status
+            Case lorvitroComm.eStdCommand.cStatus
 
                 Service_Command_Status()
 
-            Case lorvitroComm.eStdCommand.Reset
+            Case lorvitroComm.eStdCommand.cReposition
 
                 Service_Command_Reposition()
 
-            Case lorvitroComm.eStdCommand.ready
+            Case lorvitroComm.eStdCommand.cReady
 
                 Service_Command_Ready()
 
-            Case lorvitroComm.eStdCommand.control
+            Case lorvitroComm.eStdCommand.cControlMode
 
                 Service_Command_ControlMode()
 
-            Case lorvitroComm.eStdCommand.Minimize
+            Case lorvitroComm.eStdCommand.cMinimize
 
                 Service_Command_Minimize()
 
-            Case lorvitroComm.eStdCommand.Parameter
+            Case lorvitroComm.eStdCommand.cUser
 
                 ' Only the exact, case-sensitive text "OFF" is acted on. Any other parameter is
                 ' ignored without a log entry.
@@ -358,13 +358,13 @@ Public Class frmdmx
 
                 End If
 
-            Case lorvitroComm.eStdCommand.ShowSchedule
+            Case lorvitroComm.eStdCommand.cResetShowRepository
 
                 logit("resetting ShowRepository")
 
                 showrepo.Rebuild()
 
-            Case lorvitroComm.eStdCommand.DMXSchedule
+            Case lorvitroComm.eStdCommand.cResetDMXRepository
 
                 logit("resetting DMXRepository (& showrepository)")
 
@@ -374,7 +374,7 @@ Public Class frmdmx
 
             Case Else
 
-                logit("unsupported command received:" & cmd.Command.ToString, lorvitroMessages.lorvitroMessage.eSeverity.Warning)
+                logit("unsupported command received:" & cmd.Command.ToString, lorvitroMessages.lorvitroMessage.eSeverity.msWarn)
 
         End Select
 
@@ -505,7 +505,7 @@ Public Class frmdmx
 
     Private Sub Service_Command_Status()
 
-        logit("--Status--", lorvitroMessages.lorvitroMessage.eSeverity.Information, True)
+        logit("--Status--", lorvitroMessages.lorvitroMessage.eSeverity.msInfo, True)
 
         Dim stack As New lorvitroMessages(Me.Name)
 
@@ -586,8 +586,10 @@ Public Class frmdmx
             cue = New DMXCue
             ' The ILDA entry is wrapped as an update cue, so it goes through the same buffer path
             ' as cues from the show controller.
-            cue.Action = ShowCue.eCueAction.e_update
+            cue.Action = ShowCue.eCueAction.Play
             cue.DMXString = entry.DMXString
+            ' The SD entry's channels are the laser's: UpdateDMXBuffer places them at its address.
+            cue.DeviceName = ShowRepository.Current.GetDMXSDDevice(Me).EntityName
 
             showcues.Devicecue_Update(cue)
 
@@ -619,7 +621,7 @@ Public Class frmdmx
 
         Else
 
-            logit("no config selected", lorvitroMessages.lorvitroMessage.eSeverity.Warning)
+            logit("no config selected", lorvitroMessages.lorvitroMessage.eSeverity.msWarn)
 
         End If
 
@@ -660,7 +662,7 @@ Public Class frmdmx
         ' reads the universe from DMXRepository.Current.
         logger_init()
 
-        comm_Init(lorvitroComm.eDiagMode.none)
+        comm_Init(lorvitroComm.eDiagMode.dmNormal)
 
         showrepo = New ShowRepository
 
@@ -747,7 +749,7 @@ Public Class frmdmx
 
         Else
 
-            logit("device control/presets not loaded", lorvitroMessages.lorvitroMessage.eSeverity.Error)
+            logit("device control/presets not loaded", lorvitroMessages.lorvitroMessage.eSeverity.msError)
 
         End If
 

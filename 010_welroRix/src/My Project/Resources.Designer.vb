@@ -1,0 +1,27 @@
+Option Strict On
+Option Explicit On
+
+Namespace My.Resources
+
+    <Global.System.Runtime.CompilerServices.CompilerGeneratedAttribute(),
+     Global.Microsoft.VisualBasic.HideModuleNameAttribute()>
+    Friend Module Resources
+
+        Private resourceMan As Global.System.Resources.ResourceManager
+
+        Friend ReadOnly Property ResourceManager() As Global.System.Resources.ResourceManager
+            Get
+                If Object.ReferenceEquals(resourceMan, Nothing) Then
+                    resourceMan = New Global.System.Resources.ResourceManager("welroRix.Resources", GetType(Resources).Assembly)
+                End If
+                Return resourceMan
+            End Get
+        End Property
+
+        Friend ReadOnly Property BuildData() As String
+            Get
+                Return ResourceManager.GetString("BuildData")
+            End Get
+        End Property
+    End Module
+End Namespace
