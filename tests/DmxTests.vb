@@ -1,0 +1,213 @@
+Imports System.Reflection
+Imports ixdevio
+Imports welroRix
+Imports Xunit
+
+''' <summary>
+''' The DMX server's form, driven through its own handlers (as its comm events and buttons call
+''' them), with its repositories and ENTTEC interface on the ftd2xx stand-in, whose record shows
+''' what went out on the line.
+''' </summary>
+Public Class DmxTests
+    Implements IDisposable
+
+    Private ReadOnly name As String = "dmxt_" & Guid.NewGuid().ToString("N").Substring(0, 6)
+    Private ReadOnly files As New List(Of String)
+    Private ReadOnly repo As New ShowRepository()
+    Private ReadOnly form As frmdmx
+    Private Shared ReadOnly Record As String = IO.Path.Combine(IO.Path.GetTempPath(), "ftd2xx-frames.txt")
+
+    Public Sub New()
+        AddDevice(name, Device.eDeviceType.dmx, 40)
+        AddConfig(name, "warm", "Play|10,20,30")
+        ' The SD config is content the program reads (and has no save for): written here when absent.
+        Dim sdconfig = ShowRepository.MUSICSHOWDMXSD & DMXRepository.clsDMXSD.clsDMXSDConfig.FILENAME & DMXRepository.clsDMXSD.clsDMXSDConfig.XMLSUFFIX
+        If Not IO.File.Exists(sdconfig) Then
+            IO.Directory.CreateDirectory(ShowRepository.MUSICSHOWDMXSD)
+            Call New DMXRepository.clsDMXSD.clsDMXSDConfig With {.EntityName = DMXRepository.clsDMXSD.clsDMXSDConfig.FILENAME,
+                .ChannelCount = 4, .ModeChannel = 1, .ModeValue = 200, .FolderChannel = 2, .FileChannel = 3}.SaveToXmlFile(sdconfig)
+            files.Add(sdconfig)
+            repo.Rebuild()
+        End If
+        welroRix.My.MySettings.Default.DMXConfig = name
+        form = New frmdmx()
+        GetType(frmdmx).GetField("showrepo", BindingFlags.NonPublic Or BindingFlags.Instance).SetValue(form, repo)
+        Invoke("Form_Settings")
+        Invoke("enttec_Init")
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Invoke("enttec_Term")
+        form.Dispose()
+        For Each f In files
+            IO.File.Delete(f)
+        Next
+        IO.File.Delete(Record)
+    End Sub
+
+    Private Sub AddDevice(devicename As String, type As Device.eDeviceType, address As Integer)
+        Dim entry = repo.NewDeviceEntry()
+        entry.GetTypedObject(Of Device)().Create(devicename, 3, type, address)
+        Commit(entry)
+    End Sub
+
+    Private Sub AddConfig(configname As String, scenename As String, cue As String)
+        Dim entry = repo.NewDMXConfigEntry()
+        Dim config = entry.GetTypedObject(Of DMXConfig)()
+        config.EntityName = configname
+        config.DMX = New DMXRepository.clsDMX
+        config.SceneList.Scenes.ScenesEntries(1).EntityName = scenename
+        config.SceneList.Scenes.ScenesEntries(1).ShowCues.Devicecue_Update(New DMXCue(cue, name))
+        Commit(entry)
+    End Sub
+
+    Private Sub Commit(entry As ShowRepository.ShowEntry)
+        Assert.True(repo.Commit(entry))
+        files.Add(entry.FullPath)
+    End Sub
+
+    Private Function Invoke(method As String, ParamArray args() As Object) As Object
+        Dim m = GetType(frmdmx).GetMethod(method, BindingFlags.NonPublic Or BindingFlags.Public Or BindingFlags.Instance)
+        Return m.Invoke(form, args.Concat(Enumerable.Repeat(Type.Missing, m.GetParameters.Length - args.Length)).ToArray())
+    End Function
+
+    Private Sub Click(button As Control, handler As String)
+        Invoke(handler, button, EventArgs.Empty)
+    End Sub
+
+    ''' <summary>
+    ''' The channel values of the last whole frame the device received, from the given address on.
+    ''' </summary>
+    Private Shared Function Sent(address As Integer, count As Integer) As String
+        Threading.Thread.Sleep(600)
+        Dim frame = IO.File.ReadAllLines(Record).Last(Function(l) l.Split(","c).Length = 512)
+        Return String.Join(",", frame.Substring(frame.IndexOf("ch=") + 3).Split(","c).Skip(address - 1).Take(count))
+    End Function
+
+    ''' <summary>
+    ''' Runs action while a timer answers the modal windows it opens, one step per window.
+    ''' </summary>
+    Private Shared Sub WithPrompts(action As Action, ParamArray steps() As Func(Of Form, Boolean))
+        Dim done = 0
+        Using timer As New Timer With {.Interval = 150}
+            AddHandler timer.Tick, Sub()
+                                       Dim top = Application.OpenForms.Cast(Of Form).LastOrDefault()
+                                       If done < steps.Length AndAlso top IsNot Nothing AndAlso steps(done)(top) Then done += 1
+                                   End Sub
+            timer.Start()
+            action()
+        End Using
+        Assert.Equal(steps.Length, done)
+    End Sub
+
+    Private Shared Function Pick(item As String) As Func(Of Form, Boolean)
+        Return Function(f)
+                   Dim list = f.Controls.OfType(Of ListBox).FirstOrDefault()
+                   If list Is Nothing OrElse Not list.Items.Contains(item) Then Return False
+                   list.SelectedItem = item
+                   f.DialogResult = DialogResult.OK
+                   Return True
+               End Function
+    End Function
+
+    <Fact>
+    Public Sub InterfaceLabelsShowTheOpenDevice()
+        Assert.Equal("Open/Connected", form.LabelStatus.Text)
+        Assert.Equal("EN055123", form.LabelSerialNumber.Text)
+        Assert.Equal("Open DMX USB", form.LabelDescripton.Text)
+    End Sub
+
+    <Fact>
+    Public Sub SceneAndDeviceCueRequestsSetTheirChannels()
+        Dim scene As New Scenes.ScenesEntry
+        scene.ShowCues.Devicecue_Update(New DMXCue("Play|1,2,3", name))
+        Invoke("comm_scene_request", New lorvitroComm.rqScene With {.Scene = scene}, "jalmeLor")
+        Assert.Equal("1,2,3", Sent(40, 3))
+
+        Dim cues As New ShowCues
+        cues.Devicecue_Update(New DMXCue("Play|250,251", name))
+        Invoke("comm_devicecues_request", New lorvitroComm.rqDeviceCues With {.DeviceCues = cues}, "jalmeLor")
+        Assert.Equal("250,251,0", Sent(40, 3))
+    End Sub
+
+    <Fact>
+    Public Sub UserOffClearsTheOutput()
+        Click(form.Buttonscene1, "Buttonscene_Click")
+        Assert.Equal("10,20,30", Sent(40, 3))
+        Invoke("comm_command_request", New lorvitroComm.rqCommand(lorvitroComm.eStdCommand.cUser, "OFF"), "jalmeLor")
+        Assert.Equal("0,0,0", Sent(40, 3))
+    End Sub
+
+    <Fact>
+    Public Sub DMXResetReloadsTheConfigForThePresets()
+        IO.File.WriteAllText(files(1), IO.File.ReadAllText(files(1)).Replace("10,20,30", "7,8,9"))
+        Invoke("comm_command_request", New lorvitroComm.rqCommand(lorvitroComm.eStdCommand.cResetDMXRepository), "jalmeLor")
+        Click(form.Buttonscene1, "Buttonscene_Click")
+        Assert.Equal("7,8,9", Sent(40, 3))
+    End Sub
+
+    <Fact>
+    Public Sub LoadChoosesAConfigAndRelabelsThePresets()
+        AddConfig(name & "b", "cold", "Play|5,5,5")
+        WithPrompts(Sub() Click(form.Buttonconfigload, "Buttonconfigload_Click"), Pick(name & "b"))
+        Assert.Equal("cold", form.Buttonscene1.Text)
+        Click(form.Buttonscene1, "Buttonscene_Click")
+        Assert.Equal("5,5,5", Sent(40, 3))
+    End Sub
+
+    <Fact>
+    Public Sub IldaSendsTheSDEntryToTheLaser()
+        AddDevice(name & "l", Device.eDeviceType.dmxsd, 60)
+        Dim ild = IO.Path.Combine(ShowRepository.MUSICSHOWDMXSDSDCARD.Replace("\", "/"), name & ".ild")
+        IO.Directory.CreateDirectory(IO.Path.GetDirectoryName(ild))
+        IO.File.WriteAllBytes(ild, New Byte(31) {})
+        files.Add(ild)
+        repo.Rebuild()
+        Invoke("Load_DMXRepository")
+        Dim mode = repo.GetDMXSDConfig(DMXRepository.clsDMXSD.clsDMXSDConfig.FILENAME).ModeValue
+        WithPrompts(Sub() Click(form.ButtonILDA, "Buttonilda_Click"), Pick(name), Pick(name & "l"))
+        Assert.Equal(mode.ToString, Sent(60, 1))
+    End Sub
+
+    <Fact>
+    Public Sub BoardEditGoesOut()
+        Dim edit = Function(f As Form)
+                       Dim labels = TryCast(f.GetType.GetField("_channelLabels", BindingFlags.NonPublic Or BindingFlags.Instance)?.GetValue(f), Label())
+                       If labels Is Nothing OrElse labels(40) Is Nothing Then Return False
+                       f.BeginInvoke(Sub() f.GetType.GetMethod("ChannelLabel_MouseClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(f, {labels(40), New MouseEventArgs(MouseButtons.Right, 1, 0, 0, 0)}))
+                       Return True
+                   End Function
+        Dim answer = Function(f As Form)
+                         Dim box = f.Controls.OfType(Of NumericUpDown).FirstOrDefault()
+                         If box Is Nothing Then Return False
+                         box.Value = 77
+                         f.DialogResult = DialogResult.OK
+                         Return True
+                     End Function
+        Dim close = Function(f As Form)
+                        If TypeOf f IsNot cyvoVan.frmDMXBoard Then Return False
+                        f.Close()
+                        Return True
+                    End Function
+        WithPrompts(Sub() Click(form.btnboard, "btnboard_Click"), Function(f) TypeOf f Is cyvoVan.frmDMXBoard AndAlso edit(f), answer, close)
+        Assert.Equal("0,77", Sent(40, 2))
+    End Sub
+
+    <Fact>
+    Public Sub ReadyAndControlModeCommandsSetTheWindow()
+        Invoke("comm_command_request", New lorvitroComm.rqCommand(lorvitroComm.eStdCommand.cReady), "jalmeLor")
+        Assert.Equal("", form.Text)
+        Assert.Equal(FormBorderStyle.FixedDialog, form.FormBorderStyle)
+        Invoke("comm_command_request", New lorvitroComm.rqCommand(lorvitroComm.eStdCommand.cControlMode), "jalmeLor")
+        Assert.Equal("welroRix", form.Text)
+        Assert.Equal(FormBorderStyle.FixedSingle, form.FormBorderStyle)
+    End Sub
+
+    <Fact>
+    Public Sub SDFileNamesSortByTheirNumbers()
+        Dim names As New List(Of String) From {"F10.ild", "f2.ild", "F1.ild"}
+        names.Sort(New DMXRepository.clsDMXSD.LogicalStringComparer)
+        Assert.Equal({"F1.ild", "f2.ild", "F10.ild"}, names)
+    End Sub
+
+End Class
