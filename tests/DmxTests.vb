@@ -11,15 +11,21 @@ Imports Xunit
 Public Class DmxTests
     Implements IDisposable
 
-    Private ReadOnly name As String = "dmxt_" & Guid.NewGuid().ToString("N").Substring(0, 6)
+    Friend ReadOnly name As String = "dmxt_" & Guid.NewGuid().ToString("N").Substring(0, 6)
     Private ReadOnly files As New List(Of String)
     Private ReadOnly repo As New ShowRepository()
     Private ReadOnly form As frmdmx
     Private Shared ReadOnly Record As String = IO.Path.Combine(IO.Path.GetTempPath(), "ftd2xx-frames.txt")
 
     Public Sub New()
+        Me.New(True)
+    End Sub
+
+    ' Without the form: the show data only, with the default DMX config a started welroRix falls back to.
+    Friend Sub New(withform As Boolean)
         AddDevice(name, Device.eDeviceType.dmx, 40)
         AddConfig(name, "warm", "Play|10,20,30")
+        If Not repo.ExistsDMXConfigEntry(ShowRepository.MUSICSHOWDMXCONFIG) Then AddConfig(ShowRepository.MUSICSHOWDMXCONFIG, "warm", "Play|10,20,30")
         ' The SD config is content the program reads (and has no save for): written here when absent.
         Dim sdconfig = ShowRepository.MUSICSHOWDMXSD & DMXRepository.clsDMXSD.clsDMXSDConfig.FILENAME & DMXRepository.clsDMXSD.clsDMXSDConfig.XMLSUFFIX
         If Not IO.File.Exists(sdconfig) Then
@@ -29,6 +35,7 @@ Public Class DmxTests
             files.Add(sdconfig)
             repo.Rebuild()
         End If
+        If Not withform Then Return
         welroRix.My.MySettings.Default.DMXConfig = name
         form = New frmdmx()
         GetType(frmdmx).GetField("showrepo", BindingFlags.NonPublic Or BindingFlags.Instance).SetValue(form, repo)
@@ -37,8 +44,10 @@ Public Class DmxTests
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
-        Invoke("enttec_Term")
-        form.Dispose()
+        If form IsNot Nothing Then
+            Invoke("enttec_Term")
+            form.Dispose()
+        End If
         For Each f In files
             IO.File.Delete(f)
         Next
@@ -78,9 +87,11 @@ Public Class DmxTests
     ''' <summary>
     ''' The channel values of the last whole frame the device received, from the given address on.
     ''' </summary>
-    Private Shared Function Sent(address As Integer, count As Integer) As String
-        Threading.Thread.Sleep(600)
-        Dim frame = IO.File.ReadAllLines(Record).Last(Function(l) l.Split(","c).Length = 512)
+    Friend Shared Function Sent(address As Integer, count As Integer, Optional wait As Integer = 600) As String
+        Threading.Thread.Sleep(wait)
+        If Not IO.File.Exists(Record) Then Return ""
+        Dim frame = IO.File.ReadAllLines(Record).LastOrDefault(Function(l) l.Split(","c).Length = 512)
+        If frame Is Nothing Then Return ""
         Return String.Join(",", frame.Substring(frame.IndexOf("ch=") + 3).Split(","c).Skip(address - 1).Take(count))
     End Function
 
@@ -208,6 +219,32 @@ Public Class DmxTests
         Dim names As New List(Of String) From {"F10.ild", "f2.ild", "F1.ild"}
         names.Sort(New DMXRepository.clsDMXSD.LogicalStringComparer)
         Assert.Equal({"F1.ild", "f2.ild", "F10.ild"}, names)
+    End Sub
+
+End Class
+
+''' <summary>
+''' welroRix started from bin by a real DMX client over the real IPC, as the main program starts it.
+''' </summary>
+Public Class DmxIpcTests
+
+    <Fact>
+    Public Sub ClientStartsWelroRixWhichSendsTheSceneAndClearsWhenTheClientLeaves()
+        Threading.SynchronizationContext.SetSynchronizationContext(New WindowsFormsSynchronizationContext())
+        Using data As New DmxTests(False), owner As New Form
+            Try
+                Dim client As New lorvitroClient_DMX(owner, "dmxtest")
+                Dim scene As New Scenes.ScenesEntry
+                scene.ShowCues.Devicecue_Update(New DMXCue("Play|11,22,33", data.name))
+                client.Request_Scene(scene)
+                Assert.True(LogTests.WaitFor(Function() DmxTests.Sent(40, 3, 0) = "11,22,33", 40), DmxTests.Sent(40, 3, 0))
+                client.Term()
+                Assert.True(LogTests.WaitFor(Function() DmxTests.Sent(40, 3, 0) = "0,0,0", 10))
+            Finally
+                LogTests.Kill("welroRix.exe")
+                LogTests.Kill("renneFen.exe")
+            End Try
+        End Using
     End Sub
 
 End Class
