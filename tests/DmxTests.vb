@@ -23,24 +23,29 @@ Public Class DmxTests
 
     ' Without the form: the show data only, with the default DMX config a started welroRix falls back to.
     Friend Sub New(withform As Boolean)
-        AddDevice(name, Device.eDeviceType.dmx, 40)
-        AddConfig(name, "warm", "Play|10,20,30")
-        If Not repo.ExistsDMXConfigEntry(ShowRepository.MUSICSHOWDMXCONFIG) Then AddConfig(ShowRepository.MUSICSHOWDMXCONFIG, "warm", "Play|10,20,30")
-        ' The SD config is content the program reads (and has no save for): written here when absent.
-        Dim sdconfig = ShowRepository.MUSICSHOWDMXSD & DMXRepository.clsDMXSD.clsDMXSDConfig.FILENAME & DMXRepository.clsDMXSD.clsDMXSDConfig.XMLSUFFIX
-        If Not IO.File.Exists(sdconfig) Then
-            IO.Directory.CreateDirectory(ShowRepository.MUSICSHOWDMXSD)
-            Call New DMXRepository.clsDMXSD.clsDMXSDConfig With {.EntityName = DMXRepository.clsDMXSD.clsDMXSDConfig.FILENAME,
-                .ChannelCount = 4, .ModeChannel = 1, .ModeValue = 200, .FolderChannel = 2, .FileChannel = 3}.SaveToXmlFile(sdconfig)
-            files.Add(sdconfig)
-            repo.Rebuild()
-        End If
-        If Not withform Then Return
-        welroRix.My.MySettings.Default.DMXConfig = name
-        form = New frmdmx()
-        GetType(frmdmx).GetField("showrepo", BindingFlags.NonPublic Or BindingFlags.Instance).SetValue(form, repo)
-        Invoke("Form_Settings")
-        Invoke("enttec_Init")
+        If withform Then form = New frmdmx()
+        Try
+            AddDevice(name, Device.eDeviceType.dmx, 40)
+            AddConfig(name, "warm", "Play|10,20,30")
+            If Not repo.ExistsDMXConfigEntry(ShowRepository.MUSICSHOWDMXCONFIG) Then AddConfig(ShowRepository.MUSICSHOWDMXCONFIG, "warm", "Play|10,20,30")
+            ' The SD config is content the program reads (and has no save for): written here when absent.
+            Dim sdconfig = ShowRepository.MUSICSHOWDMXSD & DMXRepository.clsDMXSD.clsDMXSDConfig.FILENAME & DMXRepository.clsDMXSD.clsDMXSDConfig.XMLSUFFIX
+            If Not IO.File.Exists(sdconfig) Then
+                IO.Directory.CreateDirectory(ShowRepository.MUSICSHOWDMXSD)
+                Call New DMXRepository.clsDMXSD.clsDMXSDConfig With {.EntityName = DMXRepository.clsDMXSD.clsDMXSDConfig.FILENAME,
+                    .ChannelCount = 4, .ModeChannel = 1, .ModeValue = 200, .FolderChannel = 2, .FileChannel = 3}.SaveToXmlFile(sdconfig)
+                files.Add(sdconfig)
+                repo.Rebuild()
+            End If
+            If Not withform Then Return
+            welroRix.My.MySettings.Default.DMXConfig = name
+            GetType(frmdmx).GetField("showrepo", BindingFlags.NonPublic Or BindingFlags.Instance).SetValue(form, repo)
+            Invoke("Form_Settings")
+            Invoke("enttec_Init")
+        Catch
+            Dispose()
+            Throw
+        End Try
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
@@ -230,21 +235,25 @@ Public Class DmxIpcTests
 
     <Fact>
     Public Sub ClientStartsWelroRixWhichSendsTheSceneAndClearsWhenTheClientLeaves()
-        Threading.SynchronizationContext.SetSynchronizationContext(New WindowsFormsSynchronizationContext())
         Using data As New DmxTests(False), owner As New Form
+            ' A plain context, so the pipe workers report on pool threads: Mono's WindowsFormsSynchronizationContext
+            ' posts through one control made on the first thread that used it, which may be another test's.
+            Threading.SynchronizationContext.SetSynchronizationContext(New Threading.SynchronizationContext())
             Try
                 Dim client As New lorvitroClient_DMX(owner, "dmxtest")
+                ' Cues go once welroRix has opened the device, the last step of its start.
+                Assert.True(LogTests.WaitFor(Function() DmxTests.Sent(40, 3, 0) <> "", 40))
                 Dim scene As New Scenes.ScenesEntry
                 scene.ShowCues.Devicecue_Update(New DMXCue("Play|11,22,33", data.name))
                 client.Request_Scene(scene)
-                Assert.True(LogTests.WaitFor(Function() DmxTests.Sent(40, 3, 0) = "11,22,33", 40), DmxTests.Sent(40, 3, 0))
+                Assert.True(LogTests.WaitFor(Function() DmxTests.Sent(40, 3, 0) = "11,22,33", 10), DmxTests.Sent(40, 3, 0))
                 Dim responses As New List(Of String)
                 AddHandler client.comm_message_response, Sub(rs, sender) responses.Add(rs.Message)
                 client.Request_Command_Status(True)
                 client.Request_Command_Ready(True)
                 client.Request_Command_ResetDMXRepository(True)
                 Assert.True(LogTests.WaitFor(Function() responses.Count >= 3, 20), String.Join("|", responses))
-                Assert.Equal({"request command cStatus received", "request command cReady received", "request command cResetDMXRepository received"}, responses)
+                Assert.Equal({"request command cReady received", "request command cResetDMXRepository received", "request command cStatus received"}, responses.OrderBy(Function(r) r))
                 client.Term()
                 Assert.True(LogTests.WaitFor(Function() DmxTests.Sent(40, 3, 0) = "0,0,0", 10))
             Finally
