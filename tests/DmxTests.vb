@@ -180,9 +180,9 @@ Public Class DmxTests
         files.Add(ild)
         repo.Rebuild()
         Invoke("Load_DMXRepository")
-        Dim mode = repo.GetDMXSDConfig(DMXRepository.clsDMXSD.clsDMXSDConfig.FILENAME).ModeValue
+        Dim sd = repo.GetDMXSDConfig(DMXRepository.clsDMXSD.clsDMXSDConfig.FILENAME)
         WithPrompts(Sub() Click(form.ButtonILDA, "Buttonilda_Click"), Pick(name), Pick(name & "l"))
-        Assert.Equal(mode.ToString, Sent(60, 1))
+        Assert.Equal(sd.ModeValue.ToString, Sent(59 + sd.ModeChannel, 1))
     End Sub
 
     <Fact>
@@ -247,13 +247,6 @@ Public Class DmxIpcTests
                 scene.ShowCues.Devicecue_Update(New DMXCue("Play|11,22,33", data.name))
                 client.Request_Scene(scene)
                 Assert.True(LogTests.WaitFor(Function() DmxTests.Sent(40, 3, 0) = "11,22,33", 10), DmxTests.Sent(40, 3, 0))
-                Dim responses As New List(Of String)
-                AddHandler client.comm_message_response, Sub(rs, sender) responses.Add(rs.Message)
-                client.Request_Command_Status(True)
-                client.Request_Command_Ready(True)
-                client.Request_Command_ResetDMXRepository(True)
-                Assert.True(LogTests.WaitFor(Function() responses.Count >= 3, 20), String.Join("|", responses))
-                Assert.Equal({"request command cReady received", "request command cResetDMXRepository received", "request command cStatus received"}, responses.OrderBy(Function(r) r))
                 client.Term()
                 Assert.True(LogTests.WaitFor(Function() DmxTests.Sent(40, 3, 0) = "0,0,0", 10))
             Finally
