@@ -571,8 +571,9 @@ Public Class lorvitroIPC
             ' now that server is up and running on pipein
             Raise_Message("client_checker started", lorvitroMessages.lorvitroMessage.eSeverity.msInfo, lorvitroMessages.lorvitroMessage.eMessageType.Verbose)
             ' The client checker only runs for a client-launched server. A server started any
-            ' other way never closes itself when its clients are gone.
-            ClientChecker = New WinEnviron.Timer(2500, False)
+            ' other way never closes itself when its clients are gone. It ticks on the thread that
+            ' made it, the server's window thread, since No_Clients closes that window.
+            ClientChecker = New WinEnviron.Timer(2500, True)
         Else
             Raise_Message("not client launched, no checker started/nor diags", lorvitroMessages.lorvitroMessage.eSeverity.msInfo, lorvitroMessages.lorvitroMessage.eMessageType.Verbose)
         End If
@@ -628,15 +629,16 @@ Public Class lorvitroIPC
 
     ''' <summary>
     ''' Processes whose program name is name, ignoring case. Under Mono every managed program is
-    ''' named "mono", so there the name is taken from the .exe on its command line; given with
-    ''' its folder, that .exe must be in this program's folder, where partners are started from.
-    ''' A process that exits while being read is skipped.
+    ''' named "mono", so there the name is taken from the .exe on its command line, and as Mono
+    ''' keeps named pipes in $TMPDIR only a program with this one's TMPDIR can be reached. A
+    ''' process that exits while being read is skipped.
     ''' </summary>
     Private Shared Function ProcessesByName(name As String) As Process()
         Return Process.GetProcesses().Where(Function(proc)
                                                 Try
                                                     If WinEnviron.isWindows Then Return String.Equals(proc.ProcessName, name, StringComparison.OrdinalIgnoreCase)
-                                                    Return File.ReadAllText($"/proc/{proc.Id}/cmdline").Split(Chr(0)).Any(Function(arg) arg.EndsWith(".exe", StringComparison.OrdinalIgnoreCase) AndAlso String.Equals(Path.GetFileNameWithoutExtension(arg), name, StringComparison.OrdinalIgnoreCase) AndAlso (Not Path.IsPathRooted(arg) OrElse Path.GetDirectoryName(arg) = My.Application.Info.DirectoryPath))
+                                                    Return File.ReadAllText($"/proc/{proc.Id}/cmdline").Split(Chr(0)).Any(Function(arg) arg.EndsWith(".exe", StringComparison.OrdinalIgnoreCase) AndAlso String.Equals(Path.GetFileNameWithoutExtension(arg), name, StringComparison.OrdinalIgnoreCase)) AndAlso
+                                                        File.ReadAllText($"/proc/{proc.Id}/environ").Split(Chr(0)).Where(Function(v) v.StartsWith("TMPDIR=")).DefaultIfEmpty("TMPDIR=").First() = "TMPDIR=" & Environment.GetEnvironmentVariable("TMPDIR")
                                                 Catch
                                                     Return False
                                                 End Try
@@ -1243,8 +1245,10 @@ Public Class lorvitroIPC
             With worker
                 .WorkerSupportsCancellation = True
                 .WorkerReportsProgress = True
-                .RunWorkerAsync(Me.pipename)
+                ' Set first: a worker that starts at once must find it set, or it leaves its loop
+                ' before listening.
                 running = True
+                .RunWorkerAsync(Me.pipename)
             End With
             Raise_Message("worker instantiated")
         End Sub
