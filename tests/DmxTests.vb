@@ -247,6 +247,13 @@ Public Class DmxIpcTests
                 scene.ShowCues.Devicecue_Update(New DMXCue("Play|11,22,33", data.name))
                 client.Request_Scene(scene)
                 Assert.True(LogTests.WaitFor(Function() DmxTests.Sent(40, 3, 0) = "11,22,33", 10), DmxTests.Sent(40, 3, 0))
+                Dim responses As New Concurrent.ConcurrentQueue(Of String)
+                AddHandler client.comm_message_response, Sub(rs, sender) responses.Enqueue(rs.Message)
+                client.Request_Command_Status(True)
+                client.Request_Command_Ready(True)
+                client.Request_Command_ResetDMXRepository(True)
+                Assert.True(LogTests.WaitFor(Function() responses.Count >= 3, 20), String.Join("|", responses))
+                Assert.Equal({"request command cReady received", "request command cResetDMXRepository received", "request command cStatus received"}, responses.OrderBy(Function(r) r))
                 client.Term()
                 Assert.True(LogTests.WaitFor(Function() DmxTests.Sent(40, 3, 0) = "0,0,0", 10))
             Finally
