@@ -221,8 +221,9 @@ Public Class lorvitroIPC
             ' from Clients. Reading Status or Client_Count therefore prunes the list.
             Dim DeadClients As New List(Of String)
 
-            ' checks off clients to make sure they are still active
-            For Each check In Clients
+            ' checks off clients to make sure they are still active; a copy of the list, as the
+            ' receiving thread may register a client while the checker's timer thread runs here
+            For Each check In Clients.ToList()
                 If check.Value.Pid = 0 Then
                     DeadClients.Add(check.Key)
                 Else
@@ -383,7 +384,7 @@ Public Class lorvitroIPC
                 cnt = checkcnt
                 Raise_Message("client count:" & Clients.Count.ToString, lorvitroMessages.lorvitroMessage.eSeverity.msInfo, lorvitroMessages.lorvitroMessage.eMessageType.Verbose)
                 Dim cntr As Integer = -1
-                For Each check In Clients
+                For Each check In Clients.ToList()
                     cntr += 1
 
                     Raise_Message(CMDHEADER & cntr.ToString & ") " & check.Value.DiagMessage, lorvitroMessages.lorvitroMessage.eSeverity.msInfo, lorvitroMessages.lorvitroMessage.eMessageType.Verbose)

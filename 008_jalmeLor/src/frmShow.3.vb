@@ -728,6 +728,9 @@ Partial Public Class frmShow
         _scene = ShowRepository.Current.PromptScene(Me)
         If _scene IsNot Nothing Then
             lblscenefile.Text = "file:" & _lorvitroData.filepart(_scene.XMLFile, True)
+            ' A single scene's cues are its entry at 0 (its start), the one Scene_Manage sends.
+            _sceneindex = 0
+            _ScenesEntry = _scene.Scenes.Entry(_sceneindex)
             ' _active is switched before Scene_Manage runs, so the single scene becomes the active
             ' source.
             _active = eActive.eScene

@@ -221,11 +221,11 @@ Partial Public Class frmShow
                 Return True
             ElseIf keyData = Keys.PageDown Then
                 _sceneindex += 1
-                Scene_Manage()
+                SceneList_Manage()
                 Return True
             ElseIf keyData = Keys.PageUp Then
                 _sceneindex -= 1
-                Scene_Manage()
+                SceneList_Manage()
                 Return True
             End If
         End If
@@ -363,8 +363,8 @@ Partial Public Class frmShow
                 btnsetnext.Enabled = False
             End If
 
-            UcSet1.SelectSong(_setindex + 1)
-            Song_Manage(eSongCommand.scLoad, entry.Song.XMLFile)
+            UcSet1.SelectSong(_setindex)
+            Song_Manage(eSongCommand.scLoad, entry.SongFile)
 
             If action = eListDelayType.dtPlay AndAlso entry.PlayCommand = SetList.SetListEntry.eSetListAction.Timed Then
                 _listdelaytype = eListDelayType.dtPlay
@@ -684,7 +684,8 @@ Partial Public Class frmShow
     Private Sub UcSet1_SongChange(index As Integer) Handles UcSet1.SongChange
 
         logit("ucSongChange:" & index.ToString, eSeverity.msInfo, False)
-        _setindex = index
+        ' The control gives the zero-based row; set positions are 1-based.
+        _setindex = index + 1
         ' A song picked in the set control is loaded with its entry's play rule, so a delayed
         ' start still counts down.
         SetList_Manage(eListDelayType.dtPlay)

@@ -153,6 +153,7 @@ Public Class ucSceneList
         ' Keeps the selection changes made during loading from raising SceneChange.
         _raise = False
         LoadScenes(scenes)
+        ListView.Enabled = True
         _raise = True
     End Sub
 
@@ -184,7 +185,7 @@ Public Class ucSceneList
             _raise = False
             ListView.Items(_elapsedtoindex(elapsed)).Selected = True
             ListView.Items(_elapsedtoindex(elapsed)).EnsureVisible()
-            _raise = False
+            _raise = True
         End If
     End Sub
 End Class
