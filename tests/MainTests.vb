@@ -34,15 +34,22 @@ Public Class MainTests
         _app = Process.Start(info)
     End Sub
 
-    Private Shared Function Xdo(args As String) As String()
-        Using p = Process.Start(New ProcessStartInfo("xdotool", args) With {.UseShellExecute = False, .RedirectStandardOutput = True})
+    ''' <summary>
+    ''' The X display xdotool works on; Nothing for the test's own.
+    ''' </summary>
+    Friend Shared Display As String
+
+    Friend Shared Function Xdo(args As String, Optional tool As String = "xdotool") As String()
+        Dim info As New ProcessStartInfo(tool, args) With {.UseShellExecute = False, .RedirectStandardOutput = True}
+        If Display IsNot Nothing Then info.EnvironmentVariables("DISPLAY") = Display
+        Using p = Process.Start(info)
             Dim out = p.StandardOutput.ReadToEnd()
             p.WaitForExit()
             Return out.Split({ChrW(10)}, StringSplitOptions.RemoveEmptyEntries)
         End Using
     End Function
 
-    Private Shared Function Shown(title As String) As Boolean
+    Friend Shared Function Shown(title As String) As Boolean
         Return Xdo($"search --name ""^{title}$""").Any()
     End Function
 

@@ -423,7 +423,9 @@ Imports System.Xml.Serialization
           '''<summary>
           ''' Round the fraction up to the next quarter
           '''</summary>
-          _whole = Math.Truncate(elapsedtime)
+          ' Floor, not Truncate: a time before the start (-1.75) keeps its quarter instead of
+          ' jumping past 0, the start entry.
+          _whole = Math.Floor(elapsedtime)
           _fraction = elapsedtime - _whole
           ' A fraction of exactly zero is kept, so whole keys such as the markers -2 or 32768 pass
           ' through unchanged. Any fraction above 0.5 becomes 0.75, so 3.1 gives 3.25 and 3.8
