@@ -255,6 +255,20 @@ Public Class ShowTests
     End Sub
 
     <Fact>
+    Public Sub SupportRePosReachesTheSheetServer()
+        With _show
+            Dim sheet = MainTests.Xdo("search --name ""^lanvoZo$""")(0)
+            MainTests.Xdo($"windowmove --sync {sheet} 300 500")
+            .Click(.Button("Support"))
+            ' The RePos buttons from the left: log, av, switch, countdown, show, sheet.
+            Assert.True(LogTests.WaitFor(Function() .Button("RePos", 5, "lorvitroSupport") IsNot Nothing, 20))
+            .Click(.Button("RePos", 5, "lorvitroSupport"))
+            Assert.True(LogTests.WaitFor(Function() ShowApp.Geometry(sheet).Location = Point.Empty, 20))
+            .Click(.Button("End", toplevel:="lorvitroSupport"))
+        End With
+    End Sub
+
+    <Fact>
     Public Sub UpdatesVersionSaysABuildVelopackDidNotInstallIsInDevelopment()
         With _show
             .Click(.Button("Updates"))
