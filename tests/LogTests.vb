@@ -52,10 +52,38 @@ Public Class LogTests
                 client.Request_Command_ControlMode(True)
                 client.Request_Command_Reposition(True)
                 Assert.True(WaitFor(Function() responses.Count >= 6, 20), String.Join("|", responses))
-                Assert.Equal({"rqconfig received", "request command cStatus received", "request command cReady received", "request command cMinimize received", "request command cControlMode received", "request command cReposition received"}, responses)
+                ' Each once; back-to-back responses may arrive in another order than sent.
+                Assert.Equal({"request command cControlMode received", "request command cMinimize received", "request command cReady received", "request command cReposition received", "request command cStatus received", "rqconfig received"}, responses.OrderBy(Function(r) r, StringComparer.Ordinal))
 
                 client.Term()
                 Assert.True(WaitFor(Function() Not Kill("renneFen.exe"), 10))
+            Finally
+                Kill("renneFen.exe")
+            End Try
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' A busy client: its messages must not queue up behind a window redraw per message.
+    ''' </summary>
+    <Fact>
+    Public Sub BurstOfClientMessagesIsTakenInWithoutBacklog()
+        Dim responses As New List(Of String)
+        Threading.SynchronizationContext.SetSynchronizationContext(New WindowsFormsSynchronizationContext())
+        Using form As New Form
+            Try
+                Dim config As New lorvitroComm_Log.rqConfig("logtest", lorvitroComm_Log.eLogDest.lForm, ShowRepository.MUSICSHOWSUPPORTREPORTS, lorvitroComm_Log.eSaveType.Never, False, True)
+                Dim client As New lorvitroClient_Log(form, "logburst", customConfig:=config)
+                AddHandler client.comm_message_response, Sub(rs, sender) responses.Add(rs.Message)
+                Assert.True(WaitFor(Function() responses.Count >= 1, 20))
+                For i = 1 To 300
+                    client.Logit("burst " & i)
+                Next
+                Dim watch = Stopwatch.StartNew()
+                client.Request_Command_Ready(True)
+                Assert.True(WaitFor(Function() responses.Count >= 2, 60))
+                Assert.InRange(watch.Elapsed.TotalSeconds, 0, 5)
+                client.Term()
             Finally
                 Kill("renneFen.exe")
             End Try
@@ -101,7 +129,7 @@ Public Class LogTests
                                     End Sub
             form.Show()
             Dim lines As Func(Of Integer) = Function() form.applog.Lines.Count(Function(l) l <> "")
-            Assert.True(lines() > 0)
+            Assert.True(WaitFor(Function() lines() > 0, 5))
             ' Its own lines come from application renneFen, source frmrenneFen.
             form.TextBoxFilter.Text = "rmrenne*"
             Assert.Equal(0, lines())

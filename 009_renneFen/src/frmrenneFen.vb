@@ -407,12 +407,18 @@ Friend Class frmrenneFen
         applog.AppendText(Format(msg.TimeStamp, "HH:mm:ss.fff") & " " & sourceStr & " " & msg.MessageAttr.mchar & " ")
 
     End Sub
+    Private _redrawQueued As Boolean
     Private Sub AppLog_Add(message As lorvitroMessage)
 
         ' Only triggers a full redraw, since the message is already in _messages. While paused
-        ' nothing redraws, so the view stays put.
-        If Not _pause Then
-            UpdateVirtualLog()
+        ' nothing redraws, so the view stays put. One redraw is queued behind the messages already
+        ' waiting, so a busy client's burst costs one rebuild, not one each.
+        If Not _pause AndAlso Not _redrawQueued Then
+            _redrawQueued = True
+            BeginInvoke(Sub()
+                            _redrawQueued = False
+                            UpdateVirtualLog()
+                        End Sub)
         End If
 
     End Sub
