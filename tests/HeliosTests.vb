@@ -99,10 +99,13 @@ Public Class HeliosTests
         Cue(ShowCue.eCueAction.Test)
         WaitFor(Function() Frames.Count >= 2)
         Cue(ShowCue.eCueAction.Stop)
-        WaitFor(Function() Closed(Record()))
+        ' A frame already on its way to the DAC may still land just after the stop.
+        WaitFor(Function() Record().Any(Function(r) r(0) = "stop"))
+        WaitFor(Function() False, 0.3, False)
         Dim count = Frames.Count
         WaitFor(Function() False, 0.3, False)
         Assert.Equal(count, Frames.Count)
+        Assert.Equal({"shutter", "0", "True"}, Record().Last(Function(r) r(0) = "shutter"))
     End Sub
 
     <Fact>
