@@ -57,17 +57,20 @@ Public Class SheetChordTests
         Call_(frm, "comm_chord_request", Wire(rq), "jalmeLor")
     End Sub
 
-    ''' <summary>Moves while playing, holds on stop, moves again on resume.</summary>
-    Private Shared Sub PlayStopResume(frm As Form, play As Action, [stop] As Action, [resume] As Action)
+    ''' <summary>Moves while playing, holds on stop, moves again on resume, its end moved on by the stop.</summary>
+    Private Shared Sub PlayStopResume(frm As Form, play As Action, [stop] As Action, [resume] As Action, endField As String)
+        Dim endtime = Function() CDate(frm.GetType().GetField(endField, BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(frm))
         Dim pb = frm.Controls("pb1")
         play()
         Pump(600)
         Assert.True(pb.Top < 0, "scrolled up while playing")
         [stop]()
         Dim held = pb.Top
+        Dim ends = endtime()
         Pump(300)
         Assert.Equal(held, pb.Top)
         [resume]()
+        Assert.True(endtime() >= ends.AddMilliseconds(300), "the stop moves the end on")
         Pump(300)
         Assert.True(pb.Top < held, "scrolls on after resume")
         [stop]()
@@ -97,7 +100,7 @@ Public Class SheetChordTests
         Using frm = Open(Of lanvoZo.frmSheet)()
             Dim song = DemoSong()
             Sheet(frm, SA.a_Load, song)
-            PlayStopResume(frm, Sub() Sheet(frm, SA.a_Play, song), Sub() Sheet(frm, SA.a_Stop), Sub() Sheet(frm, SA.a_Resume))
+            PlayStopResume(frm, Sub() Sheet(frm, SA.a_Play, song), Sub() Sheet(frm, SA.a_Stop), Sub() Sheet(frm, SA.a_Resume), "_finaltime")
         End Using
     End Sub
 
@@ -138,7 +141,7 @@ Public Class SheetChordTests
         Using frm = Open(Of djslChord.frmChord)()
             Dim song = DemoSong()
             Chord(frm, CA.a_Load, song)
-            PlayStopResume(frm, Sub() Chord(frm, CA.a_Play, song), Sub() Chord(frm, CA.a_Stop), Sub() Chord(frm, CA.a_Resume))
+            PlayStopResume(frm, Sub() Chord(frm, CA.a_Play, song), Sub() Chord(frm, CA.a_Stop), Sub() Chord(frm, CA.a_Resume), "n_endtime")
         End Using
     End Sub
 

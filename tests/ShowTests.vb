@@ -164,6 +164,10 @@ Public Class ShowTests
             .Click(240, 31)
             .Pick("Song", "Songs", .Id)
             Assert.True(LogTests.WaitFor(Function() MainTests.Shown("file: " & .Id), 20), "step 1")
+            ' Load again, and OK with nothing picked: the loaded song stays.
+            .Click(240, 31)
+            Assert.True(LogTests.WaitFor(Function() MainTests.Shown("Select Song"), 20))
+            .Key("Select Song", "Return")
             .Click(372, 31)
             Assert.True(.Frame("11,12,13,14"), "step 2")
             Assert.True(.Frame("21,22,23,24"), "step 3")
@@ -194,15 +198,19 @@ Public Class ShowTests
     End Sub
 
     <Fact>
-    Public Sub SceneListSendsEachStepItsButtonsReach()
+    Public Sub SceneListSendsEachStepItsButtonsReachAndStopsAtItsLast()
         With _show
             .Click(25, 141)
             .Pick("SceneList", "SceneLists", "example")
             Assert.True(.Frame("255,128,0,255,128,64,200"))
             .Click(198, 139)
             Assert.True(.Frame("0,64,255,255,64,128,200"))
+            .Click(198, 139)
+            Assert.True(.Frame("0,0,0,0,128,128,0"))
+            ' The last step: > sends nothing more.
+            .Click(198, 139)
             .Click(168, 139)
-            Assert.True(.Frame("255,128,0,255,128,64,200"))
+            Assert.True(.Frame("0,64,255,255,64,128,200"))
         End With
     End Sub
 

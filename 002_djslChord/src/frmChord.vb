@@ -383,8 +383,8 @@ Public Class frmChord
     ''' action is a set of flags. a_Reset (clear), a_Load (draw), a_Play and a_Restart (scroll) are
     ''' tested with And, so they can be combined, and they run in this order. Scroll runs last
     ''' because it needs the new image height and _length. a_Stop and a_Resume are compared with =,
-    ''' so they act only when sent alone. a_Resume turns the timer back on without resetting the
-    ''' position or end time, so the next tick turns it off again if the end time has passed.
+    ''' so they act only when sent alone. a_Resume turns the timer back on at the position it stopped
+    ''' at, and moves the end time on by the time spent stopped.
     ''' </summary>
     Private Sub Service_Chord(ByVal rqchord As lorvitroComm_Chord.rqChord)
 
@@ -405,7 +405,7 @@ Public Class frmChord
 
 
         'stop scrolling if a_Stop is requested
-        If rqchord.action = lorvitroComm_Chord.eChordAction.a_Stop Then Timer_Scroll.Enabled = False
+        If rqchord.action = lorvitroComm_Chord.eChordAction.a_Stop Then Timer_Scroll.Enabled = False : n_stoppedat = Now
 
 
         'draw
@@ -504,11 +504,12 @@ Public Class frmChord
         '-------------------------------------------------------
         '   its been at least a second since we left draw 
         '-------------------------------------------------------
-        If rqchord.action = lorvitroComm_Chord.eChordAction.a_Resume Then Timer_Scroll.Enabled = True
+        If rqchord.action = lorvitroComm_Chord.eChordAction.a_Resume Then n_endtime = n_endtime.Add(Now - n_stoppedat) : Timer_Scroll.Enabled = True
 
     End Sub
 
     Dim n_endtime As Date 'end of scroll action as indicate by rqchord
+    Dim n_stoppedat As Date 'when a_Stop stopped the scroll
     Dim n_picmax As Integer 'picture length less picture box length
     Dim n_start As Integer 'last location bottom of picture box was associated with
     Dim n_rate As Integer '# distance (pixels) & # ticks - always zero if no ticks remain
@@ -542,7 +543,6 @@ Public Class frmChord
         '   we are done scrolling
         '-----------------------------------------
         If Now >= n_endtime Then
-            ' Also reached on the first tick after an a_Resume that comes after the end time.
             Me.logit("timer off")
             Timer_Scroll.Enabled = False
             Exit Sub '--\/

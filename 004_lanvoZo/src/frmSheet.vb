@@ -487,6 +487,7 @@ Public Class frmSheet
 
         If rqsheet.action = eSheetAction.a_Stop Then
             timer_scroll.Enabled = False
+            _stoppedat = Now
         End If
 
         ' Load, play/restart (scroll) and resume are tested bitwise, so combined actions work. Load runs before
@@ -511,11 +512,14 @@ Public Class frmSheet
         End If
 
         If (rqsheet.action And eSheetAction.a_Resume) <> 0 Then
+            ' The time spent stopped moves the end on, so the rest scrolls at the same speed.
+            _finaltime = _finaltime.Add(Now - _stoppedat)
             timer_scroll.Enabled = True
         End If
     End Sub
 
     Private _finaltime As Date
+    Private _stoppedat As Date
     Private _incrY As Integer
     Private _currY As Integer
     Private _remainingY As Integer

@@ -708,7 +708,7 @@ Partial Public Class clsMusicShow
             Catch ex As Exception
                 FlushMessages()
                 Push("Network Error during registration: " & ex.Message, lorvitroMessages.lorvitroMessage.eSeverity.msInfo, lorvitroMessages.lorvitroMessage.eMessageType.General, "RegisterEmailOnlineAsync")
-                Push("Target URL attempted: 'https://www.musicshow-subscribe.example/subscribe.php'", lorvitroMessages.lorvitroMessage.eSeverity.msInfo, lorvitroMessages.lorvitroMessage.eMessageType.General, "RegisterEmailOnlineAsync")
+                Push("Target URL attempted: '" & ShowRepository.WebUrl("https://www.musicshow-subscribe.example/subscribe.php") & "'", lorvitroMessages.lorvitroMessage.eSeverity.msInfo, lorvitroMessages.lorvitroMessage.eMessageType.General, "RegisterEmailOnlineAsync")
                 Push("Stack Trace: " & ex.StackTrace, lorvitroMessages.lorvitroMessage.eSeverity.msInfo, lorvitroMessages.lorvitroMessage.eMessageType.General, "RegisterEmailOnlineAsync")
                 Return False
             End Try

@@ -220,12 +220,10 @@ Partial Public Class frmShow
                 Song_Manage(eSongCommand.scClick)
                 Return True
             ElseIf keyData = Keys.PageDown Then
-                _sceneindex += 1
-                SceneList_Manage()
+                If btnscenesnext.Enabled Then btnScenesNext_Click(Nothing, EventArgs.Empty)
                 Return True
             ElseIf keyData = Keys.PageUp Then
-                _sceneindex -= 1
-                SceneList_Manage()
+                If btnscenesprev.Enabled Then btnScenesPrev_Click(Nothing, EventArgs.Empty)
                 Return True
             End If
         End If
@@ -256,7 +254,7 @@ Partial Public Class frmShow
         Else
             btnscenesprev.Enabled = True
         End If
-        If _sceneindex < _SceneList.Scenes.Count Then
+        If _sceneindex < _SceneList.Scenes.Length Then
             btnscenesnext.Enabled = True
         Else
             btnscenesnext.Enabled = False
@@ -407,13 +405,14 @@ Partial Public Class frmShow
                     Stop_Elapsed(True)
                     countdown_Request_Command_AppReset()
 
+                    Dim picked As Song
                     If String.IsNullOrEmpty(ientry) Then
-                        _Song = ShowRepository.Current.PromptSong(Nothing, False)
-                        If _Song Is Nothing Then Exit Sub
+                        picked = ShowRepository.Current.PromptSong(Nothing, False)
                     Else
-                        _Song = ShowRepository.Current.GetSong(ientry, False)
-                        If _Song Is Nothing Then Exit Sub
+                        picked = ShowRepository.Current.GetSong(ientry, False)
                     End If
+                    If picked Is Nothing Then Exit Sub
+                    _Song = picked
 
                     logit(_Song.Status, eSeverity.msInfo)
                     songlabel.Text = "file: " & _Song.EntityName
@@ -492,6 +491,9 @@ Partial Public Class frmShow
                     Start_Elapsed(CDec(_Song.Length))
                     countdown_Request_Command_AppCountUp()
                     Timer_Song.Enabled = True
+                    ' Sheet and chord go back to their top and scroll again when the song reaches 0.
+                    sheet_Song_Load(_Song, sheetsong)
+                    chord_Song_Load(_Song, sheetsong)
 
                 Case eSongCommand.scResume
                     btnsongStop.Visible = True
@@ -530,6 +532,10 @@ Partial Public Class frmShow
                     If _Song.Scenes.Scene_Exists(_sceneindex) Then
                         _ScenesEntry = _Song.Scenes.Entry(_sceneindex)
                         Scene_Manage()
+                    End If
+                    If _sceneindex = 0 Then
+                        sheet_Song_Play(_Song)
+                        chord_Song_Play(_Song)
                     End If
                     If CDbl(_sceneindex) >= _Song.Length Then
                         countdown_Request_Command_AppReset()

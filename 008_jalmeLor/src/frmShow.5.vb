@@ -99,7 +99,7 @@ Partial Public Class frmShow
                         cues.Devicecue_Update(New CameraCue With {
                             .DeviceName = "Camera",
                             .CameraName = cueToFire,
-                            .Action = If(_rnd.Next(2) = 0, ShowCue.eCueAction.Stop, ShowCue.eCueAction.Stop)
+                            .Action = If(_rnd.Next(2) = 0, ShowCue.eCueAction.Hide, ShowCue.eCueAction.Stop)
                         })
                         _cameraState = eCamState.Off
                         _activeCamera = String.Empty
@@ -179,7 +179,7 @@ Partial Public Class frmShow
                         cueLogs.Add($"Still:Show({still.EntityName})")
                     End If
                 Else
-                    cues.Devicecue_Update(New StillCue With {.DeviceName = "Still", .Action = ShowCue.eCueAction.Stop})
+                    cues.Devicecue_Update(New StillCue With {.DeviceName = "Still", .Action = ShowCue.eCueAction.Hide})
                     _stillActive = False
                     cueLogs.Add("Still:Hide")
                 End If
@@ -306,7 +306,7 @@ Partial Public Class frmShow
             ' camera name.
             blackouts.Devicecue_Update(New CameraCue With {.DeviceName = "Camera", .CameraName = "Camera0", .Action = ShowCue.eCueAction.Stop})
             blackouts.Devicecue_Update(New WMPCue With {.DeviceName = "WMP", .Action = ShowCue.eCueAction.Stop})
-            blackouts.Devicecue_Update(New StillCue With {.DeviceName = "Still", .Action = ShowCue.eCueAction.Stop})
+            blackouts.Devicecue_Update(New StillCue With {.DeviceName = "Still", .Action = ShowCue.eCueAction.Hide})
             blackouts.Devicecue_Update(New SlideCue With {.DeviceName = "Slide", .Action = ShowCue.eCueAction.Stop})
             blackouts.Devicecue_Update(New AudioCue With {.DeviceName = "Audio", .Action = ShowCue.eCueAction.Stop})
             blackouts.Devicecue_Update(New HeliosCue With {.DeviceName = "Helios", .Action = ShowCue.eCueAction.Stop})
