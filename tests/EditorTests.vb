@@ -124,19 +124,26 @@ Public Class EditorTests
         Dim saved As ShowRepository.ShowEntry = ShowRepository.Current(kind)(title)
         made.Add(saved.FullPath)
         Assert.True(IO.File.Exists(saved.FullPath), saved.FullPath)
-        RunEditor(kind, New Script().On("Music Show", Pick("Load")).On("Select", Pick(title)).On("Confirm Exit", Press(DialogResult.Yes)),
+        ' A new scene holds the entry its Load sends.
+        If kind = ShowRepository.eEntryType.Scene Then Assert.NotNull(saved.GetTypedObject(Of Scene)().Scenes.Entry(0))
+        ' Loaded and saved over itself: the old file goes to the backups first.
+        RunEditor(kind, New Script().On("Music Show", Pick("Load")).On("Select", Pick(title)).On("", Press(DialogResult.OK)).On("Confirm Exit", Press(DialogResult.Yes)),
                   Sub(editor)
                       Assert.Equal(title, editor.tbTitle.Text)
+                      editor.btnSave.PerformClick()
                       editor.btnEnd.PerformClick()
                   End Sub)
+        Dim backups = IO.Directory.GetFiles(ShowRepository.MUSICSHOWSUPPORTBACKUPS.Replace("\", "/"), title & ".*")
+        made.AddRange(backups)
+        Assert.NotEmpty(backups)
     End Sub
     ''' <summary>
-    ''' Right-clicks a grid cell of the editor (row -1 is the header) and clicks an item of the
-    ''' menu that opens.
+    ''' Right-clicks a grid cell of the editor (row -1 is the header, whose click Mono raises as a
+    ''' column header click) and clicks an item of the menu that opens.
     ''' </summary>
     Private Shared Sub CellMenu(editor As jalmeLor.frmScene, row As Integer, col As Integer, menu As String, Optional item As Integer = 0)
         Dim flags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
-        GetType(jalmeLor.frmScene).GetMethod("dgvScenes_CellMouseClick", flags).Invoke(editor, {editor.dgvScenes, New DataGridViewCellMouseEventArgs(col, row, 1, 1, New MouseEventArgs(MouseButtons.Right, 1, 1, 1, 0))})
+        Invoke(editor.dgvScenes, If(row = -1, "OnColumnHeaderMouseClick", "OnCellMouseClick"), New DataGridViewCellMouseEventArgs(col, row, 1, 1, New MouseEventArgs(MouseButtons.Right, 1, 1, 1, 0)))
         Dim strip = DirectCast(GetType(jalmeLor.frmScene).GetField("_" & menu, flags).GetValue(editor), ContextMenuStrip)
         strip.Close()
         strip.Items(item).PerformClick()
@@ -168,6 +175,20 @@ Public Class EditorTests
         Dim song As String = IO.File.ReadAllText(saved.FullPath)
         Assert.Contains("CameraCue", song)
         Assert.Contains("<Action>Show</Action>", song)
+    End Sub
+
+    <Fact>
+    Public Sub AudioCueEditorShowsTheStoredVolumeAndSavesTheOneSet()
+        Using editor As New jalmeLor.frmCue(New AudioCue With {.DeviceName = "Audio", .Slot = 1, .Volume = 80, .Action = ShowCue.eCueAction.Play}, Nothing), script = New Script()
+            AddHandler editor.Shown, Sub()
+                                         Assert.Equal("80", editor.lbvolume.Text)
+                                         editor.vsvolume.Value = 24
+                                         Invoke(editor, "vsvolume_Scroll", editor.vsvolume, New ScrollEventArgs(ScrollEventType.EndScroll, 24))
+                                         editor.btnsave.PerformClick()
+                                     End Sub
+            editor.ShowDialog()
+            Assert.Equal(76, DirectCast(editor.ResultCue, AudioCue).Volume)
+        End Using
     End Sub
 
     <Fact>

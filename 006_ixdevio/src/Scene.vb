@@ -81,9 +81,10 @@ Public Class Scene
     End Function
 
     Public Sub Create()
-        ' Adds one entry with Elapsed -3, the same first entry SceneList.Create adds; existing
-        ' entries are not cleared first.
+        ' Adds the entry with Elapsed -3, the same first entry SceneList.Create adds, and the entry at
+        ' 0 that the main window's Load sends; existing entries are not cleared first.
         Me.Scenes.Scene_Update(New Scenes.ScenesEntry With {.Elapsed = -3})
+        Me.Scenes.Scene_Update(New Scenes.ScenesEntry With {.Elapsed = 0})
     End Sub
 
 End Class

@@ -478,9 +478,10 @@ Public Class frmScene
     ''' <summary>
     ''' The order of the tests matters. The delay-row test runs first, so a right-click on a start
     ''' or end delay row opens the delay notice whatever the column. Header clicks (row -1) on
-    ''' device columns open the column menu. Device cells under an empty header get no menu.
+    ''' device columns open the column menu: Mono raises only ColumnHeaderMouseClick for them, Windows
+    ''' both events, which show the one menu. Device cells under an empty header get no menu.
     ''' </summary>
-    Private Sub dgvScenes_CellMouseClick(sender As Object, e As DataGridViewCellMouseEventArgs) Handles dgvScenes.CellMouseClick
+    Private Sub dgvScenes_CellMouseClick(sender As Object, e As DataGridViewCellMouseEventArgs) Handles dgvScenes.CellMouseClick, dgvScenes.ColumnHeaderMouseClick
         If e.Button = MouseButtons.Right Then
             ' Store the right-clicked cell coordinates
             clickedColIdx = e.ColumnIndex

@@ -386,6 +386,7 @@ Public Class frmCue
         ' The bar is inverted so a louder cue puts the thumb higher. Maximum minus the stored
         ' volume must fall within 0 to 109, or setting Value throws ArgumentOutOfRangeException.
         vsvolume.Value = vsvolume.Maximum - audioCue.Volume
+        lbvolume.Text = audioCue.Volume.ToString
         With gbfile
             .Enabled = True
             .Text = "Audio file"
@@ -661,11 +662,13 @@ Public Class frmCue
         ' Only the file-name part of the label is stored, so "media\intro.wav" becomes
         ' "intro.wav".
         audioCue.File = Path.GetFileName(lbfile.Text)
+        audioCue.Volume = Convert.ToInt32(lbvolume.Text)
         ResultCue = New ixdevio.AudioCue With {
             .DeviceName = audioCue.DeviceName,
             .Slot = audioCue.Slot,
             .Action = audioCue.Action,
-            .File = audioCue.File
+            .File = audioCue.File,
+            .Volume = audioCue.Volume
         }
     End Sub
 
