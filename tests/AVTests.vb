@@ -215,6 +215,8 @@ Public Class AVTests
     Public Sub PlayerSupportDialogReturnsTheChosenCommand()
         Using dialog As New valreBex.frmPlayerSupport
             dialog.Show()
+            ' At its designed 22 px: under Mono a button any lower draws no text.
+            Assert.Equal(22, dialog.Controls("btnreposition").Height)
             DirectCast(dialog.Controls("btnreposition"), Button).PerformClick()
             Assert.Equal(DialogResult.OK, dialog.DialogResult)
             Assert.Equal(valreBex.frmPlayerSupport.ePlayerCommand.Reposition, dialog.SelectedCommand)

@@ -77,7 +77,7 @@ Partial Class frmPlayerSupport
         ' frmPlayerSupport
         ' 
         AutoScaleDimensions = New SizeF(7F, 15F)
-        AutoScaleMode = AutoScaleMode.Font
+        AutoScaleMode = AutoScaleMode.None
         ClientSize = New Size(120, 167)
         ControlBox = False
         Controls.Add(btnnone)

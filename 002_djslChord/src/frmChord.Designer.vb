@@ -127,7 +127,7 @@ Partial Class frmChord
         ' frmChord
         ' 
         AutoScaleDimensions = New SizeF(7F, 15F)
-        AutoScaleMode = AutoScaleMode.Font
+        AutoScaleMode = AutoScaleMode.None
         BackColor = Color.Black
         ClientSize = New Size(448, 417)
         ControlBox = False

@@ -128,7 +128,7 @@ Partial Class frmSheet
         ' frmSheet
         ' 
         AutoScaleDimensions = New SizeF(7F, 15F)
-        AutoScaleMode = AutoScaleMode.Font
+        AutoScaleMode = AutoScaleMode.None
         ClientSize = New Size(915, 186)
         ControlBox = False
         Controls.Add(Buttonm)

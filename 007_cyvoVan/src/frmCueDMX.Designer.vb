@@ -883,7 +883,7 @@ Partial Class frmCueDMX
         'frmCueDMX
         '
         Me.AutoScaleDimensions = New System.Drawing.SizeF(7.0!, 15.0!)
-        Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Font
+        Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.None
         Me.ClientSize = New System.Drawing.Size(969, 576)
         Me.ControlBox = False
         Me.Controls.Add(Me.GroupBox1)

@@ -793,7 +793,7 @@ Partial Class frmDMXSD
         'frmDMXSD
         '
         Me.AutoScaleDimensions = New System.Drawing.SizeF(7.0!, 15.0!)
-        Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Font
+        Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.None
         Me.ClientSize = New System.Drawing.Size(704, 501)
         Me.ControlBox = False
         Me.Controls.Add(Me.gbvalidated)

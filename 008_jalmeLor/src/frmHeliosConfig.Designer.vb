@@ -531,7 +531,7 @@ Partial Class frmHeliosConfig
         ' frmHeliosConfig
         ' 
         AutoScaleDimensions = New SizeF(7F, 15F)
-        AutoScaleMode = AutoScaleMode.Font
+        AutoScaleMode = AutoScaleMode.None
         ClientSize = New Size(504, 740)
         ControlBox = False
         Controls.Add(btnnewsingle)

@@ -220,7 +220,7 @@ Partial Class frmScene
         'frmScene
         '
         Me.AutoScaleDimensions = New System.Drawing.SizeF(7.0!, 15.0!)
-        Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Font
+        Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.None
         Me.ClientSize = New System.Drawing.Size(994, 511)
         Me.ControlBox = False
         Me.Controls.Add(Me.gbc)

@@ -134,7 +134,7 @@ Partial Class frmSetList
         'frmSetList
         '
         Me.AutoScaleDimensions = New System.Drawing.SizeF(7.0!, 15.0!)
-        Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Font
+        Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.None
         Me.ClientSize = New System.Drawing.Size(654, 481)
         Me.ControlBox = False
         Me.Controls.Add(Me.GroupBox1)

@@ -949,7 +949,7 @@ Partial Class frmCue
         'frmCue
         '
         Me.AutoScaleDimensions = New System.Drawing.SizeF(7.0!, 15.0!)
-        Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Font
+        Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.None
         Me.ClientSize = New System.Drawing.Size(919, 281)
         Me.ControlBox = False
         Me.Controls.Add(Me.GroupBox2)
