@@ -136,10 +136,12 @@ Public Class HeliosTests
         Dim frames = HeliosTests.Frames().GroupBy(Function(f) String.Join(",", f.Skip(4))).Select(Function(g) g.First).ToList
         Assert.Equal(2, frames.Count)
         Assert.All(frames, Sub(f) Assert.Equal("12000", f(2)))
-        ' Scale 50 maps -32767..32767 onto 0..2048: the blanked start point is dark at X 524, and
-        ' the second frame ends with its one lit point at the centre, after blanked jump dwells.
+        ' Scale 50 maps -32767..32767 onto 0..2048: the blanked start point is dark at X 524, the
+        ' line reaches X -20000 at 399, and the second frame ends with its one lit point at the
+        ' centre, after blanked jump dwells.
         Assert.Equal({524, 1024, 0, 0, 0, 0}, Point(frames(0), 0))
         Assert.All(Enumerable.Range(0, CInt(frames(0)(4))).Select(Function(i) Point(frames(0), i)), Sub(p) Assert.InRange(p(0), 0, 2048))
+        Assert.Contains(399, Enumerable.Range(0, CInt(frames(0)(4))).Select(Function(i) Point(frames(0), i)(0)))
         Dim last = Point(frames(1), CInt(frames(1)(4)) - 1)
         Assert.Equal({1024, 1024, 255}, {last(0), last(1), last(5)})
         Assert.Equal({0, 0, 0, 0}, Point(frames(1), 0).Skip(2))
@@ -167,14 +169,15 @@ Public Class HeliosTests
 
     ''' <summary>
     ''' A Helios config in the show repository on a new two-frame ILDA file: a blanked start point
-    ''' and a red line, then one green point; scale 50, 12000 points a second, 20 fps, played once.
+    ''' and a red line that turns back across more than half the ILDA range (to X -20000), then
+    ''' one green point; scale 50, 12000 points a second, 20 fps, played once.
     ''' </summary>
     Private Function NewHeliosConfig() As String
         Dim name = "heliostest_" & Guid.NewGuid().ToString("N").Substring(0, 8)
         Dim folder = ShowRepository.MUSICSHOWILDASINGLE.Replace("\"c, Path.DirectorySeparatorChar)
         Directory.CreateDirectory(folder)
         Dim ild = Path.Combine(folder, name & ".ild")
-        File.WriteAllBytes(ild, IldaFile({({-16000, 0, &H40, 0, 0, 0}), ({16000, 0, 0, 0, 0, 255}), ({16000, 16000, &H80, 0, 0, 255})},
+        File.WriteAllBytes(ild, IldaFile({({-16000, 0, &H40, 0, 0, 0}), ({16000, 0, 0, 0, 0, 255}), ({16000, 16000, 0, 0, 0, 255}), ({-20000, 16000, &H80, 0, 0, 255})},
                                          {({0, 0, &H80, 0, 255, 0})}))
         cleanup.Add(ild)
         Dim repo As New ShowRepository

@@ -2601,10 +2601,10 @@ Public Class clsILDA
             ' p1 -- p2 -- p3
             ' p2 is the vertex
             ' Vector p2->p1  (A) and p2->p3 (B)
-            Dim vA_x As Long = CShort(p1.X - p2.X)
-            Dim vA_y As Long = CShort(p1.Y - p2.Y)
-            Dim vB_x As Long = CShort(p3.X - p2.X)
-            Dim vB_y As Long = CShort(p3.Y - p2.Y)
+            Dim vA_x As Long = CLng(p1.X) - p2.X
+            Dim vA_y As Long = CLng(p1.Y) - p2.Y
+            Dim vB_x As Long = CLng(p3.X) - p2.X
+            Dim vB_y As Long = CLng(p3.Y) - p2.Y
 
             ' This measures the angle between the two vectors leaving the vertex, not the turn
             ' angle the shared CalculateAngleDegrees returns. A straight run gives 180, a
@@ -2908,8 +2908,8 @@ Public Class clsILDA
                                 ' range, and CShort rounds to the nearest integer. The
                                 ' inserted points get Z 0 and Red, Green and Blue of 255 from
                                 ' the four-argument constructor.
-                                Dim intermediateX As Short = CShort(p_previous.X + lerpFactor * (p_current.X - p_previous.X))
-                                Dim intermediateY As Short = CShort(p_previous.Y + lerpFactor * (p_current.Y - p_previous.Y))
+                                Dim intermediateX As Short = CShort(p_previous.X + lerpFactor * (CInt(p_current.X) - p_previous.X))
+                                Dim intermediateY As Short = CShort(p_previous.Y + lerpFactor * (CInt(p_current.Y) - p_previous.Y))
 
                                 ' Add the new intermediate point (it's visible and inherits the color of the start of the segment)
                                 finalPointsThroughMaxDistance.Add(New IldaPoint(intermediateX, intermediateY, p_previous.ColorIndex, False))
