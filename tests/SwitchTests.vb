@@ -165,6 +165,8 @@ Public Class SwitchTests
         Dim form As New elneTor.frmelneTor()
         Try
             form.Show()
+            ' A relay click with no board is ignored; the panel stays.
+            Ctl(Of Button)(form, "R1").PerformClick()
             Assert.Equal("unknown/unknown", Ctl(Of Label)(form, "LblName").Text)
             Assert.Equal(Color.LightPink, Ctl(Of Label)(form, "lblstate").BackColor)
         Finally

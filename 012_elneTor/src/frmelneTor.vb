@@ -692,7 +692,10 @@ Public Class frmelneTor
     End Sub
 
     Private Sub update_relay(icntl As Control, idx As Integer)
-        If HIDRelay Is Nothing Then Exit Sub
+        If HIDRelay Is Nothing OrElse Not HIDRelay.IsConnected Then
+            logit("relay click ignored - no device connected", lorvitroMessages.lorvitroMessage.eSeverity.msError)
+            Exit Sub
+        End If
 
         If icntl.Tag = "1" Then
             HIDRelay.SetR(idx) = False
