@@ -131,20 +131,26 @@ Public Class AVTests
     End Sub
 
     <Fact>
-    Public Sub CameraAssignedByRqCamerasReadiesShowsAndRemoves()
+    Public Sub CameraFoundAtStartShowsThenRqCamerasReassignsIt()
         Open()
+        Dim output = DirectCast(Part("pbCameraOutput"), PictureBox)
+        ' The camera found at start is Camera1, with no request.
+        Send(New CameraCue With {.Action = ShowCue.eCueAction.Show, .CameraName = "Camera1"})
+        Pump(1000, Function() output.Visible)
+        Assert.True(output.Visible)
+        Send(New CameraCue With {.Action = ShowCue.eCueAction.Hide, .CameraName = "Camera1"})
+        ' A request's list replaces that one: the same camera as Camera2.
         Dim cameras As New clsCameras
         cameras.AddCameras(clsAFVideo.AvailableCameras)
-        cameras.Assign(cameras.First.cmbval, "Camera1")
+        cameras.Assign(cameras.First.cmbval, "Camera2")
         Handler("comm_cameras_request").Invoke(player, {New lorvitroComm_AVPlayer.rqCameras With {.Cameras = cameras}, "tests"})
-        Dim output = DirectCast(Part("pbCameraOutput"), PictureBox)
-        Send(New CameraCue With {.Action = ShowCue.eCueAction.Ready, .CameraName = "Camera1"})
+        Send(New CameraCue With {.Action = ShowCue.eCueAction.Ready, .CameraName = "Camera2"})
         Pump(1000, Function() output.Image IsNot Nothing)
         Assert.False(output.Visible)
         Assert.NotNull(output.Image)
-        Send(New CameraCue With {.Action = ShowCue.eCueAction.Show, .CameraName = "Camera1"})
+        Send(New CameraCue With {.Action = ShowCue.eCueAction.Show, .CameraName = "Camera2"})
         Assert.True(output.Visible)
-        Send(New CameraCue With {.Action = ShowCue.eCueAction.Hide, .CameraName = "Camera1"})
+        Send(New CameraCue With {.Action = ShowCue.eCueAction.Hide, .CameraName = "Camera2"})
         Assert.False(output.Visible)
         Assert.Null(output.Image)
     End Sub

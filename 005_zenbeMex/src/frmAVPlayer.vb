@@ -472,6 +472,10 @@ Public Class frmAVPlayer
         logit("finding cameras")
         Cameras = New clsCameras
         Cameras.AddCameras(clsAFVideo.AvailableCameras)
+        ' The cameras found take Camera1, Camera2, ... in order, the names camera cues carry.
+        For Each camera In Cameras
+            Cameras.Assign(camera.cmbval, "Camera" & (Cameras.AllUnavailable.Count + 1))
+        Next
         logit(Cameras.Status)
         slideEngine = New clsSlideShowEngine(pbSlides)
         slideManager = New clsOutputControl(pbSlides)
