@@ -231,7 +231,7 @@ Public Class frmDMXMap
     End Sub
 
     Private Sub ButtonHelp_Click(sender As Object, e As EventArgs) Handles ButtonHelp.Click
-        clsMusicShow.ShowHelp("EditDevice", "")
+        clsMusicShow.ShowHelp(clsMusicShow.eHelpSection.DMXSetup)
     End Sub
 
     Private Sub ButtonEnd_Click(sender As Object, e As EventArgs) Handles ButtonEnd.Click

@@ -9,10 +9,10 @@ Public Class frmSplash
 
         Me.TopMost = True
 
-        prodInfo = New ixdevio.clsMusicShow.Product(ixdevio.clsMusicShow.Product.eProduct.MusicShow, My.Application, My.Settings.LicenseCode, "")
+        prodInfo = New ixdevio.clsMusicShow.Product(My.Application, My.Settings.UserLicenseCode, My.Settings.TrialStartDate, My.Settings.FirstRun, "")
 
         lbllictype.Text = prodInfo.LicenseType.ToString
-        lbllicensenumber.Text = My.Settings.LicenseCode
+        lbllicensenumber.Text = My.Settings.UserLicenseCode
 
         lblproductname.Text = My.Application.Info.ProductName
         lblVersion.Text = "Version " & My.Application.Info.Version.Major & "." & _
