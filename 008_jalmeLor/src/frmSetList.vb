@@ -629,6 +629,22 @@ Public Class frmSetList
         Return False
     End Function
 
+    Protected Overrides Function ProcessCmdKey(ByRef msg As Message, keyData As Keys) As Boolean
+        ' Enter during a cell edit inserts a line break into the cell instead of ending the edit;
+        ' returning True stops the grid from also handling the key.
+        If keyData = Keys.Enter AndAlso dgvSongs.IsCurrentCellInEditMode Then
+            Dim tb = TryCast(dgvSongs.EditingControl, TextBox)
+            If tb IsNot Nothing Then
+                Dim curPos = tb.SelectionStart
+                tb.Text = tb.Text.Insert(curPos, vbCrLf)
+                tb.SelectionStart = curPos + vbCrLf.Length
+                Return True ' Handled
+            End If
+        End If
+        ' All other keys keep their normal form and grid handling.
+        Return MyBase.ProcessCmdKey(msg, keyData)
+    End Function
+
     ''' <summary>
     ''' The index comes from an earlier click, so it is checked against the current count before
     ''' removing.
