@@ -5,20 +5,14 @@
 ' loops at the end, and draws the media name, state and position.
 
 Namespace WMPLib
+    ' Numbered as WMPLib's: zenbeMex hands the number on as lorvitroComm.eMediaState.
     Public Enum WMPPlayState
         wmppsUndefined
         wmppsStopped
         wmppsPaused
         wmppsPlaying
-        wmppsScanForward
-        wmppsScanReverse
-        wmppsBuffering
-        wmppsWaiting
-        wmppsMediaEnded
-        wmppsTransitioning
-        wmppsReady
-        wmppsReconnecting
-        wmppsLast
+        wmppsMediaEnded = 8
+        wmppsReady = 10
     End Enum
 
     Public Interface IWMPMedia

@@ -40,11 +40,7 @@ End Class
 Public Class HidDeviceData
     Public Enum ReadStatus
         Success
-        WaitTimedOut
-        WaitFail
         NoDataRead
-        ReadError
-        NotConnected
     End Enum
     Public Property Data As Byte() = {}
     Public Property Status As ReadStatus
