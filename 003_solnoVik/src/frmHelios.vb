@@ -795,9 +795,9 @@ Public Class frmHelios
 
                 'set ILDA config parameters hard coded values for Test pattern
                 ildaconfig.FPS = 20
-                ' These assignments change the shared ildaconfig object. The display reads FPS,
-                ' Loop and TargetScannerPpsRate from it, and later Test or Off cues overwrite them
-                ' again.
+                ' These assignments change this form's own ildaconfig (after a Load, Show or Play cue
+                ' a copy of the repository's config, which stays as it is). The display reads FPS,
+                ' Loop and TargetScannerPpsRate from it, and later Test or Off cues overwrite them again.
                 ildaconfig.TargetScannerPpsRate = 20000
                 'Frame rate refers the the number of Frames per second, which govern the rate of image refresh on laser scanners or projectors.
                 'Point rate determines the speed of AOM/galvo scanning systems, affecting the visibility of image corners.
