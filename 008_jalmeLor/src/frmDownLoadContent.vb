@@ -212,10 +212,13 @@ Public Class frmDownLoadContent
                                    Me.m_MainForm.logit("[Extractor] Running decompression algorithm...", ixdevio.lorvitroMessages.lorvitroMessage.eSeverity.msInfo, False)
                                    ' Overwrite is on, so files already in the extract folder are
                                    ' replaced by those in the package (entry by entry: this
-                                   ' framework's ExtractToDirectory has no overwrite flag).
+                                   ' framework's ExtractToDirectory has no overwrite flag). As that
+                                   ' call does, an entry whose path leads outside the folder is refused.
                                    Using archive = ZipFile.OpenRead(localZipPath)
+                                       Dim root As String = Path.GetFullPath(extractFolder).TrimEnd(Path.DirectorySeparatorChar) & Path.DirectorySeparatorChar
                                        For Each entry In archive.Entries
-                                           Dim target As String = Path.Combine(extractFolder, entry.FullName)
+                                           Dim target As String = Path.GetFullPath(Path.Combine(root, entry.FullName))
+                                           If Not target.StartsWith(root, StringComparison.OrdinalIgnoreCase) Then Throw New IOException("Extracting Zip entry would have resulted in a file outside the specified destination directory.")
                                            Directory.CreateDirectory(Path.GetDirectoryName(target))
                                            If entry.Name <> "" Then entry.ExtractToFile(target, True)
                                        Next
