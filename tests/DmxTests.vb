@@ -220,10 +220,12 @@ Public Class DmxTests
     End Sub
 
     <Fact>
-    Public Sub SDFileNamesSortByTheirNumbers()
-        Dim names As New List(Of String) From {"F10.ild", "f2.ild", "F1.ild"}
-        names.Sort(New DMXRepository.clsDMXSD.LogicalStringComparer)
-        Assert.Equal({"F1.ild", "f2.ild", "F10.ild"}, names)
+    Public Sub PendingSDFilesAreListedByTheirNumbers()
+        For Each n In {"F10", "f2", "F1"}
+            files.Add(ShowRepository.MUSICSHOWDMXSDPENDING & name & n & ".ild")
+            IO.File.WriteAllText(files.Last(), "")
+        Next
+        Assert.Equal({name & "F1", name & "f2", name & "F10"}, DMXRepository.Current.dmxsd.GetPendingFileNames().Where(Function(f) f.StartsWith(name)))
     End Sub
 
 End Class
