@@ -70,7 +70,8 @@ Public Class ShowApp
     End Function
 
     Friend Sub Key(title As String, keys As String)
-        MainTests.Xdo($"mousemove --window {MainTests.Xdo($"search --name ""^{title}$""")(0)} 10 10 key {keys}")
+        Dim win = MainTests.Xdo($"search --name ""^{title}$""")(0)
+        MainTests.Xdo($"sleep 0.5 windowfocus {win} mousemove --window {win} 10 10 key {keys}")
     End Sub
 
     ''' <summary>
