@@ -1,4 +1,4 @@
-﻿Imports Xunit
+Imports Xunit
 
 ''' <summary>
 ''' The main program jalmeLor started from bin as a person starts it, on the test's X display; its
@@ -58,11 +58,18 @@ Public Class MainTests
     ''' </summary>
     Private Function Answer(title As String, actions As String, Optional x As Integer = 10, Optional y As Integer = 10) As Boolean
         If Not LogTests.WaitFor(Function() Shown(title) OrElse _app.HasExited, 30) OrElse _app.HasExited Then Return False
-        ' A dialog can be named before Mono has placed it: let it settle, and give it the keyboard.
-        Dim win = Xdo($"search --name ""^{title}$""")(0)
-        Xdo($"sleep 0.5 windowfocus {win} mousemove --window {win} {x} {y} {actions}")
+        Act(title, actions, x, y)
         Return True
     End Function
+
+    ''' <summary>
+    ''' Points at (x, y) in the window of that title and does the xdotool actions there. A dialog can be
+    ''' named before Mono has placed it: it is let settle, and given the keyboard.
+    ''' </summary>
+    Friend Shared Sub Act(title As String, actions As String, Optional x As Integer = 10, Optional y As Integer = 10)
+        Dim win = Xdo($"search --name ""^{title}$""")(0)
+        Xdo($"sleep 0.5 windowfocus {win} mousemove --window {win} {x} {y} {actions}")
+    End Sub
 
     <Fact>
     Public Sub FirstStartBeginsTheTrialAndOpensTheMainWindowWhichEndSavesAndCloses()

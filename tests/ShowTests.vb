@@ -70,8 +70,7 @@ Public Class ShowApp
     End Function
 
     Friend Sub Key(title As String, keys As String)
-        Dim win = MainTests.Xdo($"search --name ""^{title}$""")(0)
-        MainTests.Xdo($"sleep 0.5 windowfocus {win} mousemove --window {win} 10 10 key {keys}")
+        MainTests.Act(title, $"key {keys}")
     End Sub
 
     ''' <summary>
