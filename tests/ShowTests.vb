@@ -180,6 +180,9 @@ Public Class ShowTests
             .Click(428, 31)
             .Click(306, 31)
             Assert.True(.Frame("31,32,33,34"), "step 6")
+            ' Play after the end: from the top again.
+            .Click(372, 31)
+            Assert.True(.Frame("11,12,13,14"), "step 7")
         End With
     End Sub
 
