@@ -126,7 +126,9 @@ Public Class EditorTests
         Assert.True(IO.File.Exists(saved.FullPath), saved.FullPath)
         ' A new scene holds the entry its Load sends.
         If kind = ShowRepository.eEntryType.Scene Then Assert.NotNull(saved.GetTypedObject(Of Scene)().Scenes.Entry(0))
-        ' Loaded and saved over itself: the old file goes to the backups first.
+        ' Found by a scan, loaded and saved over itself: the old file goes to the backups first,
+        ' and the entry stays listed once.
+        ShowRepository.Current.RefreshGroup(kind)
         RunEditor(kind, New Script().On("Music Show", Pick("Load")).On("Select", Pick(title)).On("", Press(DialogResult.OK)).On("Confirm Exit", Press(DialogResult.Yes)),
                   Sub(editor)
                       Assert.Equal(title, editor.tbTitle.Text)
@@ -136,6 +138,7 @@ Public Class EditorTests
         Dim backups = IO.Directory.GetFiles(ShowRepository.MUSICSHOWSUPPORTBACKUPS.Replace("\", "/"), title & ".*")
         made.AddRange(backups)
         Assert.NotEmpty(backups)
+        Assert.Single(ShowRepository.Current(kind).Where(Function(e) e.EntityName = title))
     End Sub
     ''' <summary>
     ''' Right-clicks a grid cell of the editor (row -1 is the header, whose click Mono raises as a
@@ -182,12 +185,14 @@ Public Class EditorTests
         Using editor As New jalmeLor.frmCue(New AudioCue With {.DeviceName = "Audio", .Slot = 1, .Volume = 80, .Action = ShowCue.eCueAction.Play}, Nothing), script = New Script()
             AddHandler editor.Shown, Sub()
                                          Assert.Equal("80", editor.lbvolume.Text)
-                                         editor.vsvolume.Value = 24
-                                         Invoke(editor, "vsvolume_Scroll", editor.vsvolume, New ScrollEventArgs(ScrollEventType.EndScroll, 24))
+                                         ' One step up from where the stored volume put the thumb.
+                                         editor.vsvolume.Value -= 1
+                                         Invoke(editor, "vsvolume_Scroll", editor.vsvolume, New ScrollEventArgs(ScrollEventType.EndScroll, editor.vsvolume.Value))
+                                         Assert.Equal("81", editor.lbvolume.Text)
                                          editor.btnsave.PerformClick()
                                      End Sub
             editor.ShowDialog()
-            Assert.Equal(76, DirectCast(editor.ResultCue, AudioCue).Volume)
+            Assert.Equal(81, DirectCast(editor.ResultCue, AudioCue).Volume)
         End Using
     End Sub
 

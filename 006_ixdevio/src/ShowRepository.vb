@@ -1926,6 +1926,8 @@ Public Class ShowRepository
         End If
 
         Dim entryinfo As EntryInfo = GetEntryInfo(entry.EntryType)
+        ' The key the entry is indexed under before SaveInfo may move it; a new entry has none yet.
+        Dim indexedkey As String = entry.FullPath
 
         entry.SaveInfo(entryinfo)
 
@@ -1950,7 +1952,8 @@ Public Class ShowRepository
         End If
 
         ' Forced, so the saved entry replaces whatever is indexed under its current path. If
-        ' SaveInfo moved the path, the entry is added under the new key.
+        ' SaveInfo moved the path, the entry leaves its old key and is added under the new one.
+        If entryinfo.UpdateGroup AndAlso indexedkey IsNot Nothing Then _groups(entry.EntryType).Remove(indexedkey)
         _groups(entry.EntryType).AddEntry(entry, True)
 
         Me.lorvitroMessages.Store($"Repository index updated for {entry.EntityName}", lorvitroMessages.lorvitroMessage.eSeverity.msInfo, "Commit")

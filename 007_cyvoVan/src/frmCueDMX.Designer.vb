@@ -208,7 +208,7 @@ Partial Class frmCueDMX
         '
         Me.btnildasave.Location = New System.Drawing.Point(276, 362)
         Me.btnildasave.Name = "btnildasave"
-        Me.btnildasave.Size = New System.Drawing.Size(54, 21)
+        Me.btnildasave.Size = New System.Drawing.Size(54, 22)
         Me.btnildasave.TabIndex = 5
         Me.btnildasave.Text = "Save"
         Me.btnildasave.UseVisualStyleBackColor = True
@@ -274,7 +274,7 @@ Partial Class frmCueDMX
         '
         Me.btnboardsaveascue.Location = New System.Drawing.Point(3, 483)
         Me.btnboardsaveascue.Name = "btnboardsaveascue"
-        Me.btnboardsaveascue.Size = New System.Drawing.Size(104, 21)
+        Me.btnboardsaveascue.Size = New System.Drawing.Size(104, 22)
         Me.btnboardsaveascue.TabIndex = 19
         Me.btnboardsaveascue.Text = "Save as CueFile"
         Me.btnboardsaveascue.UseVisualStyleBackColor = True
@@ -283,7 +283,7 @@ Partial Class frmCueDMX
         '
         Me.Btnboardsave.Location = New System.Drawing.Point(552, 483)
         Me.Btnboardsave.Name = "Btnboardsave"
-        Me.Btnboardsave.Size = New System.Drawing.Size(54, 21)
+        Me.Btnboardsave.Size = New System.Drawing.Size(54, 22)
         Me.Btnboardsave.TabIndex = 20
         Me.Btnboardsave.Text = "Save"
         Me.Btnboardsave.UseVisualStyleBackColor = True
@@ -823,7 +823,7 @@ Partial Class frmCueDMX
         '
         Me.btncuesave.Location = New System.Drawing.Point(274, 60)
         Me.btncuesave.Name = "btncuesave"
-        Me.btncuesave.Size = New System.Drawing.Size(54, 21)
+        Me.btncuesave.Size = New System.Drawing.Size(54, 22)
         Me.btncuesave.TabIndex = 3
         Me.btncuesave.Text = "Save"
         Me.btncuesave.UseVisualStyleBackColor = True

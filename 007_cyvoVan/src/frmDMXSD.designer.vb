@@ -419,7 +419,7 @@ Partial Class frmDMXSD
         Me.btnSendtodmx.Location = New System.Drawing.Point(57, 231)
         Me.btnSendtodmx.Margin = New System.Windows.Forms.Padding(4, 3, 4, 3)
         Me.btnSendtodmx.Name = "btnSendtodmx"
-        Me.btnSendtodmx.Size = New System.Drawing.Size(116, 20)
+        Me.btnSendtodmx.Size = New System.Drawing.Size(116, 22)
         Me.btnSendtodmx.TabIndex = 34
         Me.btnSendtodmx.Text = "send to dmx"
         Me.btnSendtodmx.UseVisualStyleBackColor = True

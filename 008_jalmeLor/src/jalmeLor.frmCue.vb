@@ -383,9 +383,10 @@ Public Class frmCue
                 rbnone.Checked = True
         End Select
         Panelvolume.Enabled = True
-        ' The bar is inverted so a louder cue puts the thumb higher. Maximum minus the stored
-        ' volume must fall within 0 to 109, or setting Value throws ArgumentOutOfRangeException.
-        vsvolume.Value = vsvolume.Maximum - audioCue.Volume
+        ' The bar is inverted so a louder cue puts the thumb higher. Its top is the reachable
+        ' Maximum - LargeChange + 1 (100), as in vsvolume_Scroll, so the thumb sits where a
+        ' scroll to that volume puts it.
+        vsvolume.Value = vsvolume.Maximum - vsvolume.LargeChange + 1 - audioCue.Volume
         lbvolume.Text = audioCue.Volume.ToString
         With gbfile
             .Enabled = True
@@ -622,7 +623,7 @@ Public Class frmCue
         End With
         lbfile.Text = WMPCue.File
         Panelvolume.Enabled = True
-        vsvolume.Value = vsvolume.Maximum - WMPCue.Volume
+        vsvolume.Value = vsvolume.Maximum - vsvolume.LargeChange + 1 - WMPCue.Volume
         ' The label is set here so SaveWMP can read it back even if the bar is never scrolled.
         lbvolume.Text = WMPCue.Volume.ToString
         gbdisplay.Enabled = True
