@@ -56,7 +56,7 @@ Public Class ShowApp
         Dim entry = Function(elapsed As Integer, value As Integer, cue As String) $"<SceneEntry><EntityName /><Elapsed>{elapsed}</Elapsed><Notes /><Value>{value}</Value><ShowCues>" &
             If(cue Is Nothing, "", $"<DMXCue><Slot>1</Slot><DeviceName>{device}</DeviceName><EntityName /><Action>Play</Action><DMXString>{cue}</DMXString></DMXCue>") & "</ShowCues></SceneEntry>"
         Return $"<Song><Length>3</Length><EntityName>{name}</EntityName><Scenes><Origin>Song</Origin>" & entry(-2, 0, Nothing) & entry(0, 0, dmx(0)) & entry(1, 0, dmx(1)) &
-            entry(32766, 3, dmx(2)) & entry(32767, 0, Nothing) & entry(32768, 0, Nothing) & "</Scenes></Song>"
+            entry(32766, 3, dmx(2)) & entry(32767, 1, Nothing) & entry(32768, 0, Nothing) & "</Scenes></Song>"
     End Function
 
     Private Shared Function SetEntry(order As Integer, song As String) As String
@@ -180,9 +180,10 @@ Public Class ShowTests
             .Click(428, 31)
             .Click(306, 31)
             Assert.True(.Frame("31,32,33,34"), "step 6")
-            ' Play after the end: from the top again.
+            ' Play inside the 1 s post pause: from the top again, and on past the pause's end.
             .Click(372, 31)
             Assert.True(.Frame("11,12,13,14"), "step 7")
+            Assert.True(.Frame("21,22,23,24"), "step 8")
         End With
     End Sub
 
