@@ -1951,9 +1951,17 @@ Public Class ShowRepository
             Return False
         End If
 
-        ' Forced, so the saved entry replaces whatever is indexed under its current path. If
-        ' SaveInfo moved the path, the entry leaves its old key and is added under the new one.
-        If entryinfo.UpdateGroup AndAlso indexedkey IsNot Nothing Then _groups(entry.EntryType).Remove(indexedkey)
+        ' Forced, so the saved entry replaces whatever is indexed under its current path. An old
+        ' key that names the same file, spelled with other separators, is dropped. After a save
+        ' to another file the old file is still there, so its key gets that file's entry, as a
+        ' scan would list it, in place of the entry that has moved.
+        If entryinfo.UpdateGroup AndAlso indexedkey IsNot Nothing Then
+            If IO.Path.GetFullPath(indexedkey) = IO.Path.GetFullPath(entryinfo.SaveName) Then
+                _groups(entry.EntryType).Remove(indexedkey)
+            Else
+                _groups(entry.EntryType).AddEntry(New ShowEntry(indexedkey, entry.EntryType, CreateInstance(entry.EntryType), entryinfo.Suffixes(0)), True)
+            End If
+        End If
         _groups(entry.EntryType).AddEntry(entry, True)
 
         Me.lorvitroMessages.Store($"Repository index updated for {entry.EntityName}", lorvitroMessages.lorvitroMessage.eSeverity.msInfo, "Commit")
