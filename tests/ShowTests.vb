@@ -17,10 +17,11 @@ Public Class ShowApp
     Private _xvfb As Process
 
     Public Sub New()
-        ' Entries at 0, 1 and the end (3 s) with the par's four channels; the set list plays example then it.
-        Write("Songs/" & Id & ".Song.xml", SongXml(Id, "example_par", "11,12,13,14", "21,22,23,24", "31,32,33,34"))
-        Write("Songs/" & Id & "_bad.Song.xml", SongXml(Id & "_bad", Id & "_nodevice", "1", "2", "3"))
-        Write("SetLists/" & Id & ".SetList.xml", "<SetList><EntityName>" & Id & "</EntityName>" & SetEntry(1, "example") & SetEntry(2, Id) & "</SetList>")
+        ' Entries at 0, 1, the end (3 s) and after its post pause with the par's four channels; the set
+        ' list plays it, then after a 3 s Next delay example.
+        Write("Songs/" & Id & ".Song.xml", SongXml(Id, "example_par", "11,12,13,14", "21,22,23,24", "31,32,33,34", "41,42,43,44"))
+        Write("Songs/" & Id & "_bad.Song.xml", SongXml(Id & "_bad", Id & "_nodevice", "1", "2", "3", "4"))
+        Write("SetLists/" & Id & ".SetList.xml", "<SetList><EntityName>" & Id & "</EntityName>" & SetEntry(1, Id, 3) & SetEntry(2, "example") & "</SetList>")
         ' The help opens with the first opener WinEnviron.GetDefaultBrowserPath finds on PATH: this one notes its argument.
         Dim opener = IO.Path.Combine(IO.Directory.CreateDirectory(IO.Path.Combine(Home, "bin")).FullName, "xdg-open")
         IO.File.WriteAllText(opener, "#!/bin/sh" & vbLf & "echo ""$@"" > """ & Home & "/opened""" & vbLf)
@@ -56,11 +57,11 @@ Public Class ShowApp
         Dim entry = Function(elapsed As Integer, value As Integer, cue As String) $"<SceneEntry><EntityName /><Elapsed>{elapsed}</Elapsed><Notes /><Value>{value}</Value><ShowCues>" &
             If(cue Is Nothing, "", $"<DMXCue><Slot>1</Slot><DeviceName>{device}</DeviceName><EntityName /><Action>Play</Action><DMXString>{cue}</DMXString></DMXCue>") & "</ShowCues></SceneEntry>"
         Return $"<Song><Length>3</Length><EntityName>{name}</EntityName><Scenes><Origin>Song</Origin>" & entry(-2, 0, Nothing) & entry(0, 0, dmx(0)) & entry(1, 0, dmx(1)) &
-            entry(32766, 3, dmx(2)) & entry(32767, 1, Nothing) & entry(32768, 0, Nothing) & "</Scenes></Song>"
+            entry(32766, 3, dmx(2)) & entry(32767, 1, Nothing) & entry(32768, 0, dmx(3)) & "</Scenes></Song>"
     End Function
 
-    Private Shared Function SetEntry(order As Integer, song As String) As String
-        Return $"<SetListEntry><NextCommand>0</NextCommand><NextDelay>0</NextDelay><Order>{order}</Order><PlayCommand>0</PlayCommand><PlayDelay>0</PlayDelay><SongFile>{song}</SongFile></SetListEntry>"
+    Private Shared Function SetEntry(order As Integer, song As String, Optional nextDelay As Integer = 0) As String
+        Return $"<SetListEntry><NextCommand>{If(nextDelay > 0, 1, 0)}</NextCommand><NextDelay>{nextDelay}</NextDelay><Order>{order}</Order><PlayCommand>0</PlayCommand><PlayDelay>0</PlayDelay><SongFile>{song}</SongFile></SetListEntry>"
     End Function
 
     Friend Shared Function Geometry(window As String) As Rectangle
@@ -188,16 +189,24 @@ Public Class ShowTests
     End Sub
 
     <Fact>
-    Public Sub SetListLoadsItsFirstSongAndPagesWithItsButtonAndAClick()
+    Public Sub SetListLoadsItsFirstSongPagesWithItsButtonAndAClickAndMovesOnAfterItsNextDelay()
         With _show
             .Click(237, 141)
             .Pick("SetList", "SetLists", .Id)
-            Assert.True(LogTests.WaitFor(Function() MainTests.Shown("file: example"), 20), "step 7")
+            Assert.True(LogTests.WaitFor(Function() MainTests.Shown("file: " & .Id), 20), "step 7")
             .Click(459, 139)
-            Assert.True(LogTests.WaitFor(Function() MainTests.Shown("file: " & .Id), 20), "step 8")
+            Assert.True(LogTests.WaitFor(Function() MainTests.Shown("file: example"), 20), "step 8")
             ' A click on the first song in the set.
             .Click(260, 185)
-            Assert.True(LogTests.WaitFor(Function() MainTests.Shown("file: example"), 20), "step 9")
+            Assert.True(LogTests.WaitFor(Function() MainTests.Shown("file: " & .Id), 20), "step 9")
+            ' Play, and Play again inside the Next delay after the post cue: the replay reaches its end,
+            ' and the list moves on only after the replay's own Next delay.
+            .Click(372, 31)
+            Assert.True(.Frame("31,32,33,34") AndAlso .Frame("41,42,43,44"), "step 10")
+            .Click(372, 31)
+            Assert.True(.Frame("11,12,13,14"), "step 11")
+            Assert.True(.Frame("31,32,33,34"), "step 12")
+            Assert.True(LogTests.WaitFor(Function() MainTests.Shown("file: example"), 20), "step 13")
         End With
     End Sub
 

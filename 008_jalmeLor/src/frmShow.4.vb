@@ -454,8 +454,11 @@ Partial Public Class frmShow
                     ' Once the start-delay timer has fired, _sceneindex is already 0, so this
                     ' second pass skips the delay and plays at once. A song that has reached its
                     ' end starts again from its top, as after a Load; Play inside its post pause
-                    ' drops the ended run's post cue.
+                    ' drops the ended run's post cue, and Play inside a set list's
+                    ' pending move drops that move.
                     Timer_Song_PostDelay.Enabled = False
+                    Timer_SetList_Delay.Enabled = False
+                    _listdelaytype = eListDelayType.dtNone
                     If _sceneindex = -2 OrElse (_sceneindex > 0 AndAlso CDbl(_sceneindex) >= _Song.Length) Then
                         If _scenes.DelayStart > 0 Then
                             With Timer_Song_StartDelay
