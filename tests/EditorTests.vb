@@ -127,13 +127,15 @@ Public Class EditorTests
         ' A new scene holds the entry its Load sends.
         If kind = ShowRepository.eEntryType.Scene Then Assert.NotNull(saved.GetTypedObject(Of Scene)().Scenes.Entry(0))
         ' Found by a scan, loaded and saved over itself: the old file goes to the backups first,
-        ' and the entry stays listed once. Save As then lists the copy beside it.
+        ' and the entry stays listed once. Save As then lists the copy beside it,
+        ' and the editor names the copy's file.
         ShowRepository.Current.RefreshGroup(kind)
         RunEditor(kind, New Script().On("Music Show", Pick("Load")).On("Select", Pick(title)).On("", Press(DialogResult.OK)).On("Title", Type(title & "b")).On("", Press(DialogResult.OK)).On("Confirm Exit", Press(DialogResult.Yes)),
                   Sub(editor)
                       Assert.Equal(title, editor.tbTitle.Text)
                       editor.btnSave.PerformClick()
                       editor.btnSaveAs.PerformClick()
+                      Assert.Contains(title & "b.", editor.tbfile.Text)
                       editor.btnEnd.PerformClick()
                   End Sub)
         Dim backups = IO.Directory.GetFiles(ShowRepository.MUSICSHOWSUPPORTBACKUPS.Replace("\", "/"), title & ".*")

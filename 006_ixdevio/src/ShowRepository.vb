@@ -1950,6 +1950,8 @@ Public Class ShowRepository
             Me.lorvitroMessages.Store($"Commit failed for '{entryinfo.SaveName}'", lorvitroMessages.lorvitroMessage.eSeverity.msError, "Commit")
             Return False
         End If
+        ' The object now names the file just written, which the editors and the main window show.
+        entry.LoadedObject.XMLFile = entryinfo.SaveName
 
         ' Forced, so the saved entry replaces whatever is indexed under its current path. An old
         ' key that names the same file, spelled with other separators, is dropped. After a save
