@@ -194,6 +194,10 @@ Public Class ShowTests
             .Click(237, 141)
             .Pick("SetList", "SetLists", .Id)
             Assert.True(LogTests.WaitFor(Function() MainTests.Shown("file: " & .Id), 20), "step 7")
+            ' Load again, and OK with nothing picked: the loaded list stays, and Next pages it.
+            .Click(237, 141)
+            Assert.True(LogTests.WaitFor(Function() MainTests.Shown("Select SetList"), 20))
+            .Key("Select SetList", "Return")
             .Click(459, 139)
             Assert.True(LogTests.WaitFor(Function() MainTests.Shown("file: example"), 20), "step 8")
             ' A click on the first song in the set.
@@ -216,6 +220,10 @@ Public Class ShowTests
             .Click(25, 141)
             .Pick("SceneList", "SceneLists", "example")
             Assert.True(.Frame("255,128,0,255,128,64,200"))
+            ' Load again, and OK with nothing picked: the loaded list stays, and > steps it on.
+            .Click(25, 141)
+            Assert.True(LogTests.WaitFor(Function() MainTests.Shown("Select SceneList"), 20))
+            .Key("Select SceneList", "Return")
             .Click(198, 139)
             Assert.True(.Frame("0,64,255,255,64,128,200"))
             .Click(198, 139)

@@ -739,8 +739,9 @@ Partial Public Class frmShow
     End Sub
 
     Private Sub btnScenesLoad_Click(sender As Object, e As EventArgs) Handles btnscenesload.Click
-        _SceneList = ShowRepository.Current.PromptSceneList(Nothing)
-        If _SceneList IsNot Nothing Then
+        Dim picked As SceneList = ShowRepository.Current.PromptSceneList(Nothing)
+        If picked IsNot Nothing Then
+            _SceneList = picked
             _active = eActive.eScenes
             sceneslabel.Text = "file:" & _SceneList.XMLFile
             UcSceneList1.LoadSceneList(_SceneList.Scenes)
@@ -761,8 +762,9 @@ Partial Public Class frmShow
 
     Private Sub btnsetload_Click(sender As Object, e As EventArgs) Handles btnsetload.Click
         'MUST call FileDialog in the main GUI-thread
-        _SetList = ShowRepository.Current.PromptSetList(Nothing)
-        If _SetList IsNot Nothing Then
+        Dim picked As SetList = ShowRepository.Current.PromptSetList(Nothing)
+        If picked IsNot Nothing Then
+            _SetList = picked
             _active = eActive.eSet
             songslabel.Text = _SetList.XMLFile
             UcSet1.LoadSet(_SetList)
