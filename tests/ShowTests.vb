@@ -211,6 +211,12 @@ Public Class ShowTests
             Assert.True(.Frame("11,12,13,14"), "step 11")
             Assert.True(.Frame("31,32,33,34"), "step 12")
             Assert.True(LogTests.WaitFor(Function() MainTests.Shown("file: example"), 20), "step 13")
+            ' Another set list, one song long, loaded at song 2: it starts at its first song, and Play plays it.
+            .Click(237, 141)
+            .Pick("SetList", "SetLists", "example")
+            .Click(372, 31)
+            Assert.True(.Frame("255,128,0,255,128,64,200"), "step 14")
+            .Click(428, 31)
         End With
     End Sub
 

@@ -37,6 +37,7 @@ Public Class ucSet
             .View = View.Details
         End With
         _entries.Clear()
+        _index = 0
     End Sub
 
     Public Event SongChange(index As Integer)
