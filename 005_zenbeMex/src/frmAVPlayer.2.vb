@@ -311,7 +311,7 @@ Public Class frmAVPlayer
         Service_Command_rqScene(scene)
     End Sub
     Private Sub SendResponse(responseText As String, senderName As String)
-        If Not String.IsNullOrEmpty(responseText) Then
+        If Not String.IsNullOrEmpty(responseText) AndAlso djslcomm_avp IsNot Nothing Then
             logit("response requested from:" & senderName)
             djslcomm_avp.Respond_Message(New lorvitroComm.rsMessage(responseText), senderName)
         End If
@@ -700,7 +700,7 @@ Public Class frmAVPlayer
 
                 ' A repeated show of the loaded file skips the reload but still reapplies position
                 ' and size from the cue.
-                If imgstill.Tag?.ToString = stillfile Then
+                If stillfile = "" OrElse imgstill.Tag?.ToString = stillfile Then
                     'nothing to do
                 Else
                     ' The old image is disposed before it is replaced, since Image.FromFile keeps
@@ -870,7 +870,7 @@ Public Class frmAVPlayer
             If Convert.ToString(imgstill.Tag) <> "" Then
                 .WMPPlayState = lorvitroComm.eMediaState.mediaopen
             End If
-            .WMPVisible = IIf(imgstill.Visible, IIf(False, -1, 0), IIf(True, -1, 0))
+            .WMPVisible = IIf(imgstill.Visible, IIf(True, -1, 0), IIf(False, -1, 0))
         End With
         djslcomm_avp.Respond_Media(msg, "*")
     End Sub
