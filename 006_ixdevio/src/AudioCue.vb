@@ -94,7 +94,7 @@ Public Class AudioCue
 
     Public Shared ReadOnly Property Extensions As String()
         Get
-            Return New String() {".mp3", ".wav", ".wmv"}
+            Return New String() {".mp3", ".wav", ".wma"}
         End Get
     End Property
 
