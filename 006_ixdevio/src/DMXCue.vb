@@ -62,6 +62,7 @@ Public Class DMXCue : Inherits ShowCue
             DeviceName = cue.DeviceName
             EntityName = cue.EntityName
             XMLFile = cue.XMLFile
+            CueFile = cue.CueFile
           End If
         End If
       End If
@@ -119,7 +120,7 @@ Public Class DMXCue : Inherits ShowCue
           messages.Store(lorvitroMessages)
         End If
 
-        If CueFile IsNot Nothing AndAlso Not String.IsNullOrEmpty(CueFile) AndAlso Not ShowRepository.Current.ExistsDMXCueEntry(DeviceName, CueFile) Then
+        If CueFile IsNot Nothing AndAlso Not String.IsNullOrEmpty(CueFile) AndAlso (ShowRepository.Current Is Nothing OrElse Not ShowRepository.Current.ExistsDMXCueEntry(DeviceName, CueFile)) Then
           result = False
           messages.Store($"failed shallow validation, file {CueFile} not found", "Validate")
         End If
