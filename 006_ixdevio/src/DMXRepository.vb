@@ -41,7 +41,7 @@ Public Class DMXRepository
                     ' This is the 1-based channel within the device. For a device at address
                     ' 10, buffer index 11 (address 12) gives channel 3.
                     channel = 1 + (dmxaddress + 1 - device.DeviceAddress)
-                    command = "channel(" & channel.ToString("00") & ") value(" & DMXBuffer(dmxaddress).ToString("000") & ") function(" & device.Channels(channel).ChannelFunction & ")"
+                    command = "channel(" & channel.ToString("00") & ") value(" & DMXBuffer(dmxaddress).ToString("000") & ") function(" & device.Channels(channel)?.ChannelFunction & ")"
                 End If
                 If sdev = "" Then
                     sdev = sdevLast & "$" & command
@@ -119,6 +119,7 @@ Public Class DMXRepository
         For daddress As Integer = 0 To BusyChannels.Length - 1
             If BusyChannels(daddress) = 0 Then ' Not busy
                 Dim freeCount As Integer = 1
+                If freeCount >= neededchannels Then DMXAvailableAddress = daddress + 1
                 For nextAddress As Integer = daddress + 1 To BusyChannels.Length - 1
                     If BusyChannels(nextAddress) <> 0 Then Exit For
                     freeCount += 1
@@ -341,7 +342,7 @@ Public Class DMXRepository
                                     ' Parse integers
                                     If Integer.TryParse(fields(1), speed1) AndAlso Integer.TryParse(fields(2), speed2) Then
                                         target = New clsILDA.ILDATarget With {.ILDAFile = iname}
-                                        prg.Add(prgentry.File, New DMXSDEntry With {.ILDATarget = target, .ScanSpeed = speed1, .FrameSpeed = speed2})
+                                        prg(iname) = New DMXSDEntry With {.ILDATarget = target, .ScanSpeed = speed1, .FrameSpeed = speed2}
                                     End If
                                 End If
                             Loop
@@ -725,7 +726,7 @@ ByRef statusMessage As String
                 Dim msgs As lorvitroMessages = StatusMessages(NameOf(Status))
                 msgs.StoreSep(Me.GetType().Name, "Status")
                 If _sdletter <> "" Then msgs.Store("sd:" & _sdletter & " " & _sdlabel, NameOf(Status))
-                msgs.Chain(_dmxsdconfig.Status, NameOf(Status))
+                If _dmxsdconfig IsNot Nothing Then msgs.Chain(_dmxsdconfig.Status, NameOf(Status))
                 Dim prg As New clsdmxsdprg
                 msgs.Store(prg.Status)
                 msgs.StoreSep("Entries", NameOf(Status))
@@ -908,7 +909,7 @@ ByRef statusMessage As String
             For Each folder As String In IO.Directory.GetDirectories(path)
                 If Not folder.Contains("\FLDR") AndAlso Not folder.ToUpper.Contains("SYSTEM VOLUME INFORMATION") Then
                     MsgBox("Possible incorrect target (folder " & folder & ") notify support", vbOKOnly + vbApplicationModal, "lorvitroMusicShow")
-                    Exit Sub
+                    Throw New InvalidOperationException("Possible incorrect target (folder " & folder & ")")
                 End If
                 For Each file As String In IO.Directory.GetFiles(folder)
                     If Not file.ToUpper.EndsWith(".ILD") AndAlso
@@ -1354,6 +1355,11 @@ ByRef statusMessage As String
 
                     Console.WriteLine("Success! Laser can now play the new ILDA file.")
                 Catch ex As Exception
+                    Try
+                        RunMuxCommand("switch dut")
+                    Catch
+                    End Try
+                    Throw
                 End Try
             End Sub
 
@@ -1416,13 +1422,12 @@ ByRef statusMessage As String
     End Sub
     ''' <summary>
     ''' saddr is 0-based. A device at address 17 with 6 channels fills DMXBuffer(16) to
-    ''' DMXBuffer(21). Array.Copy throws ArgumentException if saddr plus the channel count
-    ''' passes 512.
+    ''' DMXBuffer(21). Channels past the 512th are not copied.
     ''' </summary>
     Private Sub UpdateDMXBuffer(ByVal channels() As Byte, ByVal saddr As Integer)
 
         ' copy channel assignments into master update
-        Array.Copy(channels, 0, DMXBuffer, saddr, channels.Length)
+        Array.Copy(channels, 0, DMXBuffer, saddr, Math.Min(channels.Length, DMXBuffer.Length - saddr))
 
     End Sub
     ''' <summary>
@@ -1473,7 +1478,7 @@ ByRef statusMessage As String
 
         ' validate each value in the string is numeric and in range 0-255
         If DMXCue_String <> String.Empty Then
-            Dim states() As String = Split(DMXCue_String, ",")
+            Dim states() As String = Split(DMXCue_String.TrimEnd(","c), ",")
             For s As Integer = 0 To states.Length - 1
                 ' An empty field, as in "1,,3", fails IsNumeric. One bad or out-of-range value
                 ' blanks the whole string, and the device then gets all zeros.
