@@ -74,6 +74,7 @@ Public Class DMXSDCue : Inherits ShowCue
             EntityName = cue.EntityName
             XMLFile = cue.XMLFile
             ILDA = cue.ILDA
+            CueFile = cue.CueFile
           End If
         End If
       End If
@@ -139,7 +140,7 @@ Public Class DMXSDCue : Inherits ShowCue
         End If
 
         ' CueFile is looked up among the DMX cue entries of this device.
-        If CueFile IsNot Nothing AndAlso Not String.IsNullOrEmpty(CueFile) AndAlso Not ShowRepository.Current.ExistsDMXCueEntry(DeviceName, CueFile) Then
+        If CueFile IsNot Nothing AndAlso Not String.IsNullOrEmpty(CueFile) AndAlso (ShowRepository.Current Is Nothing OrElse Not ShowRepository.Current.ExistsDMXCueEntry(DeviceName, CueFile)) Then
           result = False
           messages.Store($"failed shallow validation, file {CueFile} not found", "Validate")
         End If
