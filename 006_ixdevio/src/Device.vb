@@ -270,7 +270,7 @@ Public Class Device
                 keys.Sort()
                 For Each ctr As Integer In keys
                     result.Chain(Me._channelDict(ctr).Status, "Status")
-                    If ctr <= MAX_CHANNELS Then
+                    If ctr >= 1 AndAlso ctr <= MAX_CHANNELS AndAlso Me._channelDict(ctr).Value >= MIN_CHANNELVALUE AndAlso Me._channelDict(ctr).Value <= MAX_CHANNELVALUE Then
                         v_buffer(ctr - 1) = Me._channelDict(ctr).Value
                     End If
                 Next
