@@ -242,6 +242,8 @@ Partial Public Class ENTTEC
     ''' </summary>
     Dim _buffer(511) As Byte
 
+    Private _senderThread As Threading.Thread
+
     Public ReadOnly Property BufferHexDump As lorvitroStack
         Get
             Dim s As New lorvitroStack("< < Buffer > >")
@@ -375,8 +377,12 @@ Partial Public Class ENTTEC
             End If
             ' This must come before FT_Close so the sender thread stops using _handle.
             _IsOpen = False
-            _lastApiResult = FT_Close(_handle)
+            If _senderThread IsNot Nothing Then
+                _senderThread.Join()
+                _senderThread = Nothing
+            End If
             _lastApiResult = FT_ResetDevice(_handle)
+            _lastApiResult = FT_Close(_handle)
         End If
     End Sub
 
@@ -434,10 +440,18 @@ Partial Public Class ENTTEC
             Exit Sub
         End If
 
+        If _IsOpen Then
+            Close(False)
+        End If
+
         _device = deviceIndex
         _threading = wThread
         _lastApiResult = FT_OpenByIndex(deviceIndex, _handle)
         Push($"open: ft_openbyindex status({CType(_lastApiResult, FT_Status).ToString}) handle({_handle.ToString})")
+        If _lastApiResult <> FT_Status.Ok Then
+            RaiseEvent OpenError("device " & deviceIndex.ToString & " could not be opened")
+            Exit Sub
+        End If
         _lastApiResult = FT_ResetDevice(_handle)
         Push($"open: ft_resetdevice status({CType(_lastApiResult, FT_Status).ToString})")
         ' FT_SetDivisor divides a 3 MHz base clock, so 12 gives 3,000,000 / 12 = 250,000 baud, the
@@ -451,7 +465,7 @@ Partial Public Class ENTTEC
         Push($"open: ft_setflowcontrol status({CType(_lastApiResult, FT_Status).ToString})")
         _lastApiResult = FT_ClrRts(_handle)
         Push($"open: ft_clrrts status({CType(_lastApiResult, FT_Status).ToString})")
-        ' The status codes above are only logged. This flag is set whatever they returned.
+        ' The status codes after the open are only logged. This flag is set whatever they returned.
         _IsOpen = True
         Push($"open: isopen({_IsOpen.ToString})")
         _devices(deviceIndex).ftHandle = _handle
@@ -460,6 +474,7 @@ Partial Public Class ENTTEC
             ' IsBackground keeps its default of False, so this thread keeps the process alive
             ' until Close clears _IsOpen. Without wThread no frames are sent at all.
             Dim thr As New Threading.Thread(AddressOf WriteDMX)
+            _senderThread = thr
             thr.Start()
         End If
     End Sub
