@@ -99,7 +99,7 @@ Public Class HIDRelay
         Set(value As Integer)
             Select Case value
                 Case 0 : update_relay(False, 256)
-                Case 15 : update_relay(True, 256)
+                Case 255 : update_relay(True, 256)
                 ' Bits 0 to 7 map to relays 1 to 8, and each relay gets its own write. For
                 ' example, value 5 (binary 101) turns relays 1 and 3 on and the other six off.
                 ' Bits above 128 are ignored.
@@ -163,7 +163,7 @@ Public Class HIDRelay
                     rc.PushStatus("inputreportbytelength", .InputReportByteLength.ToString)
                     rc.PushStatus("outputreportbytelength", .OutputReportByteLength.ToString)
                     If (IsOpen) AndAlso (IsConnected) Then
-                        If (.OutputReportByteLength > 0) Then
+                        If (.InputReportByteLength > 0) Then
                             With _hiddevice.ReadReport()
                                 rc.PushStatus("report", $"id:{ .ReportId } data:{bstring(.Data)}")
                             End With 'report
@@ -214,6 +214,7 @@ Public Class HIDRelay
     ''' </summary>
     Private Sub Connect()
 
+        Dim wasconnected As Boolean = IsConnected
         _isavailable = False
         IsOpen = False
         IsConnected = False
@@ -222,6 +223,7 @@ Public Class HIDRelay
                 thing.ReadProduct(_bwork)
                 If bstring(_bwork).StartsWith(_Name, StringComparison.OrdinalIgnoreCase) Then
                     _isavailable = True
+                    If _hiddevice IsNot Nothing AndAlso _hiddevice.IsOpen Then _hiddevice.CloseDevice()
                     _hiddevice = thing
                     Open()
                     Exit For
@@ -231,9 +233,8 @@ Public Class HIDRelay
             iserror = True
             ErrorStr = ex.ToString
         End Try
-        ' Connected is raised on every tick that finds a connected device, not only the first
-        ' time.
-        If IsConnected Then RaiseEvent Connected()
+        ' Connected is raised on the tick that first finds a connected device.
+        If IsConnected AndAlso Not wasconnected Then RaiseEvent Connected()
 
     End Sub
     Public IsConnected As Boolean
@@ -277,11 +278,14 @@ Public Class HIDRelay
     End Function
     Public Sub Close()
 
+        ' The timer is stopped so no later tick reopens the device; Start makes a new one.
+        If _timer IsNot Nothing Then _timer.Enabled = False
         ' All relays are switched off before the handle is closed, so closing never leaves outputs
         ' energised.
         If (IsOpen) Then
             update_relay(False, 256)
             _hiddevice.CloseDevice()
+            IsOpen = False
         End If
 
     End Sub
@@ -332,7 +336,7 @@ Public Class HIDRelay
                 ' Errors during shutdown are swallowed, so Dispose does not throw when the device
                 ' has already gone.
                 Try
-                    If IsOpen Then Close()
+                    Close()
                 Catch ex As Exception
                 End Try
             End If
