@@ -107,11 +107,11 @@ Public Class HIDRelay
   Public WriteOnly Property SetAll As Integer
     Set(v As Integer)
       Select Case v
-        ' 0 and 15 each send one whole-board command. Any other value sends eight separate writes,
+        ' 0 and 255 each send one whole-board command. Any other value sends eight separate writes,
         ' one per relay, in order 1 to 8.
         Case 0
           update_relay(False, 256)
-        Case 15
+        Case 255
           update_relay(True, 256)
         Case Else
           If (v And 1) Then update_relay(True, 1) Else update_relay(False, 1)
@@ -173,7 +173,7 @@ Public Class HIDRelay
 
         ' Report and device reads run only while open and connected, because they use the live
         ' device handle.
-        If IsOpen AndAlso IsConnected AndAlso dc.OutputReportByteLength > 0 Then
+        If IsOpen AndAlso IsConnected AndAlso dc.InputReportByteLength > 0 Then
           Dim drpt As HidReport = _hiddevice.ReadReport()
           ds.StoreTitled("report", "id:" & drpt.ReportId.ToString + " data:" + bstring(drpt.Data), "Status")
           drpt = Nothing
@@ -223,6 +223,7 @@ Public Class HIDRelay
   Private Sub Connect()
     ' The flags are reset before searching, so a tick that finds no matching device leaves the
     ' object marked unavailable, closed and unconnected.
+    Dim wasconnected As Boolean = IsConnected
     _isavailable = False
     IsOpen = False
     IsConnected = False
@@ -233,6 +234,7 @@ Public Class HIDRelay
         ' found wins.
         If bstring(_bwork).StartsWith(_Name, StringComparison.OrdinalIgnoreCase) Then
           _isavailable = True
+          If _hiddevice IsNot Nothing AndAlso _hiddevice.IsOpen Then _hiddevice.CloseDevice()
           _hiddevice = dev
           Open()
           Exit For
@@ -244,9 +246,10 @@ Public Class HIDRelay
     End Try
     ' Connected is raised only when the device itself reports being connected, not merely when it
     ' was found.
-    If IsConnected Then RaiseEvent Connected()
+    If IsConnected AndAlso Not wasconnected Then RaiseEvent Connected()
   End Sub
   Private Sub Open()
+    If _hiddevice Is Nothing Then Exit Sub
     Push("init isconnected(" + _hiddevice.IsConnected.ToString + ") isopen(" + _hiddevice.IsOpen.ToString + ")", lorvitroMessages.lorvitroMessage.eSeverity.msInfo, lorvitroMessages.lorvitroMessage.eMessageType.General, "Open")
     If _isavailable Then
       IsConnected = _hiddevice.IsConnected
@@ -306,10 +309,13 @@ Public Class HIDRelay
     End If
   End Sub
   Public Sub Close()
+    ' The timer is stopped so no later tick reopens the device; Start makes a new one.
+    If _timer IsNot Nothing Then _timer.Enabled = False
     ' All relays are switched off before the handle is closed.
     If IsOpen Then
       update_relay(False, 256)
       _hiddevice.CloseDevice()
+      IsOpen = False
     End If
   End Sub
   ''' <summary>
@@ -331,7 +337,7 @@ Public Class HIDRelay
       If disposing Then
         ' Exceptions from Close are swallowed so that Dispose never throws.
         Try
-          If IsOpen Then Close()
+          Close()
         Catch ex As Exception
 
         End Try
