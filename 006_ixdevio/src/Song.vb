@@ -145,7 +145,7 @@ Public Class Song
         If newlength > Me.Length Then Me.AdjustLength_Extend(newlength)
     End Sub
     Private Sub AdjustLength_Extend(newlength As Double)
-        Scenes.Scene_Delete(Me.Length)
+        Scenes.Scene_Delete(32766)
         Scenes.Scene_Update(New Scenes.ScenesEntry With {.Elapsed = 32766, .value = newlength}) 'length
         Me.Length = newlength
     End Sub
