@@ -200,6 +200,9 @@ Public Class clsAFVideo
 
         ' Reset the previous image tracking variable
         If previousPictureBoxImage IsNot Nothing Then
+            If cameraoutput.Image Is previousPictureBoxImage Then
+                cameraoutput.Image = Nothing
+            End If
             previousPictureBoxImage.Dispose()
             previousPictureBoxImage = Nothing
         End If
@@ -282,7 +285,7 @@ Public Class clsAFVideo
             Raise_Event_VideoError($"An error occurred while stopping the video task: {ex.Message}")
         Finally
             Raise_Event_VideoMessage("Video stop process completed.")
-            If target IsNot Nothing AndAlso Not target.IsDisposed Then
+            If target IsNot Nothing AndAlso Not target.IsDisposed AndAlso target.IsHandleCreated Then
                 target.BeginInvoke(Sub()
                                        If Not target.IsDisposed Then
                                            ' Dispose of the image from the PictureBox directly
