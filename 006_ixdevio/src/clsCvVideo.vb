@@ -193,6 +193,9 @@ Public Class clsCvVideo
 
             ' First, ensure any existing video is stopped
             Await StopVideo()
+            While videotaskCTS IsNot Nothing
+                Await StopVideo()
+            End While
             ' Start video capture and display asynchronously, passing the PictureBox
 
             _videostate = evideostate.evsrunning
@@ -219,8 +222,10 @@ Public Class clsCvVideo
     ''' </summary>
     ''' <returns></returns>
     Public Async Function StopVideo() As Task
+        Dim stoppingCTS As Threading.CancellationTokenSource = Nothing
         Try
             PushMessage("Request to stop active video...")
+            stoppingCTS = videotaskCTS
             _videostate = evideostate.evsstopping
 
             ' Skips Cancel when Dispose or an earlier stop has already requested it.
@@ -240,8 +245,10 @@ Public Class clsCvVideo
         Finally
             ' Runs even if awaiting the task threw, so a used token source is never reused by the
             ' next start.
-            videotaskCTS?.Dispose()
-            videotaskCTS = Nothing
+            If videotaskCTS Is stoppingCTS Then
+                videotaskCTS?.Dispose()
+                videotaskCTS = Nothing
+            End If
             _videostate = evideostate.evsstopped
             PushMessage("Video stop process completed.")
         End Try
@@ -311,12 +318,14 @@ Public Class clsCvVideo
         Finally
             ' Posted to the UI thread so the last frame is released and the picture cleared
             ' however the loop ended.
-            cameraoutput.BeginInvoke(Sub()
-                                         If Not cameraoutput.IsDisposed Then
-                                             cameraoutput.Image?.Dispose()
-                                             cameraoutput.Image = Nothing
-                                         End If
-                                     End Sub)
+            If cameraoutput.IsHandleCreated Then
+                cameraoutput.BeginInvoke(Sub()
+                                             If Not cameraoutput.IsDisposed Then
+                                                 cameraoutput.Image?.Dispose()
+                                                 cameraoutput.Image = Nothing
+                                             End If
+                                         End Sub)
+            End If
             _videostate = evideostate.evsstopped
             PushMessage($"Video loop finished for camera {cameraIndex}.")
         End Try
