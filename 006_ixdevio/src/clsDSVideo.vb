@@ -157,6 +157,7 @@ Public Class clsDSVideo
                 .DevicePath = d.DevicePath,
                 .CameraType = clsCameras.eCameraType.DirectShow
             })
+            d.Dispose()
         Next
         Return l
     End Function
@@ -169,21 +170,28 @@ Public Class clsDSVideo
     ''' <param name="devicePath">The device path of the camera.</param>
     ''' <returns>The created video device source filter.</returns>
     Private Function CreateVideoDeviceSource(devicePath As String) As IBaseFilter
-        For Each device In DsDevice.GetDevicesOfCat(FilterCategory.VideoInputDevice)
-            If device.DevicePath = devicePath Then
-                ' Create the filter from the device.
-                Dim riid As Guid = GetType(IBaseFilter).GUID
-                Dim source As Object = Nothing
-                Try
-                    ' Binding the moniker creates the capture filter instance for this device.
-                    device.Mon.BindToObject(Nothing, Nothing, riid, source)
-                    Return CType(source, IBaseFilter)
-                Catch ex As Exception
-                    PushError($"Failed to bind to video device '{devicePath}': {ex.Message}")
-                    Throw
-                End Try
-            End If
-        Next
+        Dim devices = DsDevice.GetDevicesOfCat(FilterCategory.VideoInputDevice)
+        Try
+            For Each device In devices
+                If device.DevicePath = devicePath Then
+                    ' Create the filter from the device.
+                    Dim riid As Guid = GetType(IBaseFilter).GUID
+                    Dim source As Object = Nothing
+                    Try
+                        ' Binding the moniker creates the capture filter instance for this device.
+                        device.Mon.BindToObject(Nothing, Nothing, riid, source)
+                        Return CType(source, IBaseFilter)
+                    Catch ex As Exception
+                        PushError($"Failed to bind to video device '{devicePath}': {ex.Message}")
+                        Throw
+                    End Try
+                End If
+            Next
+        Finally
+            For Each device In devices
+                device.Dispose()
+            Next
+        End Try
         ' Reached only when no current device has this exact path, for example after the camera
         ' was unplugged.
         Throw New ApplicationException($"Camera with DevicePath '{devicePath}' not found.")
@@ -199,7 +207,7 @@ Public Class clsDSVideo
         ' System.Drawing.Imaging.PixelFormat.Format have Canonical (memory order) mapping to BitCount.
         ' BitCount 24 corresponds to PixelFormat.Format24bppRgb
         ' BitCount 32 corresponds to PixelFormat.Format32bppRgb
-        ' BitCount 16 corresponds to PixelFormat.Format16bppRgb565
+        ' BitCount 16 corresponds to PixelFormat.Format16bppRgb555 (Format16bppRgb565 when biCompression is BI_BITFIELDS)
         Dim GPixelFormat As PixelFormat
         Select Case bmiHeader.BitCount
             Case 24
@@ -207,7 +215,7 @@ Public Class clsDSVideo
             Case 32
                 GPixelFormat = PixelFormat.Format32bppRgb
             Case 16
-                GPixelFormat = PixelFormat.Format16bppRgb565
+                GPixelFormat = If(bmiHeader.Compression = 3, PixelFormat.Format16bppRgb565, PixelFormat.Format16bppRgb555)
             Case Else
                 PushError($"Unsupported pixel format BitCount: {bmiHeader.BitCount.ToString()}. Cannot create System.Drawing.Bitmap.")
                 ' 0 is PixelFormat.Undefined, the value ProcessFrame checks for to reject frames.
@@ -273,15 +281,20 @@ Public Class clsDSVideo
             Me.currentCameraName = cameraDevicePath ' Store current camera name
             Me.targetPictureBox = cameraoutput ' Store target PictureBox
 
+            PushMessage($"Request to start camera({cameraDevicePath}) for: {cameraoutput.Name}")
+
+            'wait for Stop to complete if needed
+            Await StopVideo()
+            While videoStopCts IsNot Nothing
+                Await StopVideo()
+            End While
+
+            If previousPictureBoxImage IsNot Nothing AndAlso cameraoutput.Image Is previousPictureBoxImage Then cameraoutput.Image = Nothing
             previousPictureBoxImage?.Dispose()
             previousPictureBoxImage = Nothing
 
             lastGoodBitmap?.Dispose()
             lastGoodBitmap = Nothing
-            PushMessage($"Request to start camera({cameraDevicePath}) for: {cameraoutput.Name}")
-
-            'wait for Stop to complete if needed
-            Await StopVideo()
 
             videoStopCts = New CancellationTokenSource
             ' Start a task to capture video frames without blocking the UI thread
@@ -300,8 +313,10 @@ Public Class clsDSVideo
     ''' Asynchronously requests the current video capture task to stop gracefully, waits for it to stop, and then releases resources.
     ''' </summary>
     Public Async Function StopVideo() As Task
+        Dim stoppingCts As CancellationTokenSource = Nothing
         Try
             PushMessage("Request to stop video...")
+            stoppingCts = videoStopCts
             _videostate = evideostate.evsstopping
             If videoStopCts IsNot Nothing AndAlso Not videoStopCts.IsCancellationRequested Then
                 PushMessage("Signaling cancellation for active video task.")
@@ -312,11 +327,13 @@ Public Class clsDSVideo
         Catch ex As Exception
             PushError($"An error occurred while stopping the video task: {ex.Message}")
         Finally
-            videoStopCts?.Dispose()
-            videoStopCts = Nothing
-            videoTask = Nothing ' Clear the task reference since we have waited for it to complete
+            If videoStopCts Is stoppingCts Then
+                videoStopCts?.Dispose()
+                videoStopCts = Nothing
+                videoTask = Nothing ' Clear the task reference since we have waited for it to complete
+            End If
             PushMessage("Video stop process completed.")
-            If targetPictureBox IsNot Nothing AndAlso Not targetPictureBox.IsDisposed Then
+            If targetPictureBox IsNot Nothing AndAlso Not targetPictureBox.IsDisposed AndAlso targetPictureBox.IsHandleCreated Then
                 ' StopVideo can run on any thread, and ClearPictureBox touches the control, so it
                 ' is queued to the UI thread.
                 targetPictureBox.BeginInvoke(New Action(AddressOf ClearPictureBox))
@@ -375,6 +392,10 @@ Public Class clsDSVideo
             sampleGrabberFilter.SetOneShot(False)
             '  SetCallback(ISampleGrabberCB, WhichMethodToCallback.BufferCB )
             sampleGrabberFilter.SetCallback(New SampleGrabberCallback(AddressOf ProcessFrame), 1)
+            ' Request RGB24 so that Connect inserts a decoder or color converter when the camera delivers another format.
+            Dim requestedMediaType As New AMMediaType With {.majorType = MediaType.Video, .subType = MediaSubType.RGB24, .formatType = FormatType.VideoInfo}
+            DsError.ThrowExceptionForHR(sampleGrabberFilter.SetMediaType(requestedMediaType))
+            DsUtils.FreeAMMediaType(requestedMediaType)
 
             ' Connect the pins to build the graph
             Dim videoSrcOutPin As IPin = DsFindPin.ByDirection(videoSourceFilter, PinDirection.Output, 0)
@@ -382,13 +403,15 @@ Public Class clsDSVideo
             ' Connect may insert intermediate filters. The format is therefore read back from the
             ' grabber afterwards instead of being taken from the camera.
             graphBuilder.Connect(videoSrcOutPin, sampleGrabberInPin)
+            If videoSrcOutPin IsNot Nothing Then Marshal.ReleaseComObject(videoSrcOutPin)
+            If sampleGrabberInPin IsNot Nothing Then Marshal.ReleaseComObject(sampleGrabberInPin)
 
             Dim connectedMediaType As New AMMediaType
             Dim hr = sampleGrabberFilter.GetConnectedMediaType(connectedMediaType)
             DsError.ThrowExceptionForHR(hr)
 
-            ' No media type is set on the grabber before Connect, so the format is whatever the
-            ' pins negotiate. A bit count not listed in GetPixelFormatFromBmiHeader leaves
+            ' The grabber is restricted to RGB24 before Connect, so the pins negotiate that
+            ' format. A bit count not listed in GetPixelFormatFromBmiHeader leaves
             ' framePixelFormat at 0, and every frame is then rejected in ProcessFrame.
             If connectedMediaType.formatPtr = IntPtr.Zero Then
                 PushError("Could not get media type from sample grabber input pin.")
@@ -421,6 +444,8 @@ Public Class clsDSVideo
             Dim sampleGrabberOutPin = DsFindPin.ByDirection(DirectCast(sampleGrabberFilter, IBaseFilter), PinDirection.Output, 0)
             Dim videoRendererInPin = DsFindPin.ByDirection(videoRendererFilter, PinDirection.Input, 0)
             graphBuilder.Connect(sampleGrabberOutPin, videoRendererInPin)
+            If sampleGrabberOutPin IsNot Nothing Then Marshal.ReleaseComObject(sampleGrabberOutPin)
+            If videoRendererInPin IsNot Nothing Then Marshal.ReleaseComObject(videoRendererInPin)
 
             ' Now we can run it.
             DsError.ThrowExceptionForHR(mediaControl.Run())
@@ -444,7 +469,7 @@ Public Class clsDSVideo
             ' second time.
             If _videostate <> evideostate.evsstopped Then
                 _videostate = evideostate.evsstopped
-                RaiseEvent VideoStopped(Me, New VideoStoppedEventArgs(wasCancelled:=True, wasDisposed:=False))
+                RaiseEvent VideoStopped(Me, New VideoStoppedEventArgs(wasCancelled:=token.IsCancellationRequested, wasDisposed:=False))
             End If
         End Try
     End Sub
@@ -546,6 +571,7 @@ Public Class clsDSVideo
             $"Debug: pBuffer={pBuffer}, bufferLen={bufferLen}, WxH={videoWidth}x{videoHeight}, " &
             $"pixelFormat={framePixelFormat}, finalStride={finalStride}")
             If lastGoodBitmap IsNot Nothing Then
+                frame?.Dispose()
                 ' Clone again so that lastGoodBitmap survives when the UI thread later disposes
                 ' whatever it displayed.
                 Dim lastGoodBitmapClone = CType(lastGoodBitmap.Clone(), Bitmap)
