@@ -434,7 +434,7 @@ Public Class clsDeviceControl
            XMLSUFFIX,
            clsMusicShow.MUSICSHOWDEVICES,
            XMLHEADER,
-           Function() New clsSupportFiles().DeviceFile(False).FullPath
+           Function() New clsSupportFiles().DeviceFile(False)?.FullPath
        )
 
                 ' A missing file leaves the defaults from New(), with no channels.
@@ -724,7 +724,7 @@ Optional includeTypes As List(Of clsDevice.eDeviceType) = Nothing
                 For Each pair In Me.devicedict
                     ' Each device file name must contain its DeviceName, matching the name
                     ' WriteXML gives it.
-                    If pair.Value.XMLFile.Contains(pair.Value.DeviceName) = False Then
+                    If pair.Value.XMLFile <> "" AndAlso pair.Value.XMLFile.Contains(pair.Value.DeviceName) = False Then
                         mystack.PushStatus("Device File Mismatch", "Device name " & pair.Value.DeviceName & " does not match file name " & filepart(pair.Value.XMLFile, False))
                     End If
                 Next
@@ -1207,7 +1207,7 @@ ParamArray types() As clsDevice.eDeviceType
            XMLSUFFIX,
            clsMusicShow.MUSICSHOWDMXSETTINGS,
            XMLHEADER,
-           Function() New clsSupportFiles().SetlistFile(False).FullPath
+           Function() New clsSupportFiles().DMXSettingsFile(Nothing, False)?.FullPath
        )
 
                 If Not String.IsNullOrEmpty(_file) AndAlso File.Exists(_file) Then
@@ -1525,7 +1525,7 @@ lorvitroMessage.eSeverity.msWarn
                 _device = _devcontrol.Devices.DeviceByChannel(index)
                 ' Addresses that no DMX device covers keep a bare channel with no function or
                 ' tooltip.
-                If _device.DMXEligible Then
+                If _device.DMXEligible AndAlso _device.InRange(index) Then
                     ' This is the device-relative number: at address 10, DMX channel 12 is
                     ' device channel 3.
                     devicechannel = 1 + (index - _device.DeviceAddress)
@@ -1551,7 +1551,7 @@ lorvitroMessage.eSeverity.msWarn
            XMLSUFFIX,
            clsMusicShow.MUSICSHOWDMX,
            XMLHEADER,
-           Function() New clsSupportFiles().BoardFile(False).FullPath
+           Function() New clsSupportFiles().BoardFile(False)?.FullPath
        )
             If Not String.IsNullOrEmpty(_file) AndAlso File.Exists(_file) Then
                 ReadXML(_file)
@@ -1894,7 +1894,7 @@ lorvitroMessage.eSeverity.msWarn
             Inherits lorvitroBase
 
             Public Const XMLHEADER As String = "DMXSDConfig"
-            Public Const XMLSUFFIX As String = "*DMXSDConfig.xml"
+            Public Const XMLSUFFIX As String = ".DMXSDConfig.xml"
 
             <XmlType("DMXSDConfigEntry")>
             Public Class clsDMXSDConfigEntry
@@ -2023,7 +2023,7 @@ lorvitroMessage.eSeverity.msWarn
            XMLSUFFIX,
            "",
            XMLHEADER,
-           Function() New clsSupportFiles().SDFile(False).FullPath
+           Function() New clsSupportFiles().SDFile(False)?.FullPath
        )
                 If Not String.IsNullOrEmpty(_file) AndAlso File.Exists(_file) Then
                     ReadXML(_file)
@@ -2038,7 +2038,7 @@ lorvitroMessage.eSeverity.msWarn
    ) As clsDMXSDConfigEntry
                 Get
                     If Not Me.EntryExists(ifile) Then
-                        Dim result = Me.DefaultEntry
+                        Dim result = New clsDMXSDConfigEntry(ifile, Me.DefaultEntry.ScanSpeed, Me.DefaultEntry.FrameSpeed)
                         result.Name = ifile
                         Return result
                     End If
@@ -2208,7 +2208,7 @@ lorvitroMessage.eSeverity.msWarn
             End If
 
             '   parse all ilda config files, optionally one for entire folder
-            Dim config As New clsDMXSDConfig
+            Dim config As New clsDMXSDConfig(String.Empty)
 
             '   create iterate through validatedfiles build string collections for prgfiles
             Me.Build_Progress(5, "getfiles", True)
@@ -2219,7 +2219,7 @@ lorvitroMessage.eSeverity.msWarn
             Me.Build_Progress(1, "cleanup " & clsMusicShow.MUSICSHOWDMXSDSDCARD)
             For Each _file In validatedfiles
                 If prgfolder = "" Then
-                    prgfolder = String.Concat(clsMusicShow.MUSICSHOWDMXSDSDCARD, clsDMXSD.FOLDERPREFIX, String.Format(folderindex.ToString, "000"))
+                    prgfolder = String.Concat(clsMusicShow.MUSICSHOWDMXSDSDCARD, clsDMXSD.FOLDERPREFIX, folderindex.ToString("000"))
                     System.IO.Directory.CreateDirectory(prgfolder)
                 End If
 
@@ -2238,7 +2238,7 @@ lorvitroMessage.eSeverity.msWarn
                     folderindex += 1
                     '   create a new foldername if more files to process
                     If _file.Key < validatedfiles.Count + 1 Then
-                        prgfolder = String.Concat(clsMusicShow.MUSICSHOWDMXSDSDCARD, clsDMXSD.FOLDERPREFIX, String.Format(folderindex.ToString, "000"))
+                        prgfolder = String.Concat(clsMusicShow.MUSICSHOWDMXSDSDCARD, clsDMXSD.FOLDERPREFIX, folderindex.ToString("000"))
                         System.IO.Directory.CreateDirectory(prgfolder)
                     End If
 
@@ -2565,6 +2565,7 @@ lorvitroMessage.eSeverity.msWarn
                 '   synchronize list to filesystem
                 If rebuild Then _boardfiles = Nothing
                 Dim result As String = Me.PromptForFile(Me.BoardFiles, "Select DMXBoard File", "Available DMXBoard Files:")
+                If result = String.Empty Then Return Nothing
                 Return Me.BoardFiles()(result)
             End Get
         End Property
@@ -2656,6 +2657,7 @@ lorvitroMessage.eSeverity.msWarn
                     options = DMXSettingsFiles
                 End If
                 selection = Me.PromptForFile(options, "Select DMX Settings File", "Available DMX Settings Files:")
+                If selection = String.Empty Then Return Nothing
                 Return Me.DMXSettingsFiles()(selection)
             End Get
         End Property
@@ -2681,7 +2683,7 @@ lorvitroMessage.eSeverity.msWarn
         Public ReadOnly Property ENTTECUniverse(Optional rebuild As Boolean = False) As clsSupportFile
             Get
                 '   synchronize list to filesystem
-                If rebuild Then _ildafiles = Nothing
+                If rebuild Then _enttecuniverses = Nothing
                 Dim result As String = Me.PromptForFile(Me.Enttecuniverses, "Select ENTTEC universe support", "Available ENTTEC Universes:")
                 Return Me.Enttecuniverses()(result)
             End Get
@@ -2802,7 +2804,7 @@ lorvitroMessage.eSeverity.msWarn
         Public ReadOnly Property OpenDMXEntry(Optional rebuild As Boolean = False) As clsSupportFile
             Get
                 '   synchronize list to filesystem
-                If rebuild Then _ildafiles = Nothing
+                If rebuild Then _opendmxs = Nothing
                 Dim result As String = Me.PromptForFile(Me.OpenDMX, "Select OpenDMX support", "Available OpenDMX:")
                 Return Me.OpenDMX()(result)
             End Get
@@ -2865,6 +2867,7 @@ lorvitroMessage.eSeverity.msWarn
                 '   synchronize list to filesystem
                 If rebuild Then _sdfiles = Nothing
                 Dim result As String = Me.PromptForFile(Me.SDFiles, "Select SD Card ILDA File", "Available SD Card ILDA Files:")
+                If result = String.Empty Then Return Nothing
                 Return Me.SDFiles()(result)
             End Get
         End Property
@@ -3305,7 +3308,7 @@ lorvitroMessage.eSeverity.msWarn
                     pushstring = "channel(" &
                 String.Format(devicechannel.ToString, "00") &
                 ") value(" & String.Format(Me.DMXBuffer(index).ToString, "000") &
-                ") function(" & _device.Channels(devicechannel).ChannelFunction &
+                ") function(" & _device.Channels(devicechannel)?.ChannelFunction &
                 ")"
                 End If
 
@@ -3433,9 +3436,9 @@ lorvitroMessage.eSeverity.msWarn
 
 
     Public Sub UpdateDMXBuffer(channels() As Byte, saddr As Integer)
-        ' saddr is 0-based, one less than the DMX address. Array.Copy throws ArgumentException
-        ' when saddr plus the length passes 512.
-        Array.Copy(channels, 0, Me.DMXBuffer, saddr, channels.Length)
+        ' saddr is 0-based, one less than the DMX address. Channels that would run past the
+        ' 512-byte buffer are not copied.
+        Array.Copy(channels, 0, Me.DMXBuffer, saddr, Math.Min(channels.Length, Me.DMXBuffer.Length - saddr))
     End Sub
 
     Public Sub UpdateDMXBuffer(devicecues As clsDeviceCues)
@@ -3452,6 +3455,7 @@ lorvitroMessage.eSeverity.msWarn
     Public Sub UpdateDMXBuffer(dmxsdinfo As clsDMXSD.clsDMXSDINFO.clsDMXSDEntry)
         '   update the dmxbufferwith contents of the play command
         Dim _device As clsDeviceControl.clsDevices.clsDevice = Me.Devices.DMXSDDevice
+        If _device Is Nothing Then Exit Sub
         ' Writes the entry's three channel bytes starting at the SD device's address.
         ' DMXSDDevice may prompt the user on first use.
         Me.UpdateDMXBuffer(dmxsdinfo.Channels.ByteArray,
