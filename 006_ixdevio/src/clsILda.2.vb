@@ -188,9 +188,9 @@ Partial Public Class clsILDA
         amApply = 1 << 5
     End Enum
     Private Shared Function CalculateAngleDegrees(p0 As IldaPoint, p1 As IldaPoint, p2 As IldaPoint) As Double
-        ' Vector 1 (p0 to p1)
-        Dim v1x As Double = CDbl(p1.X) - p0.X
-        Dim v1y As Double = CDbl(p1.Y) - p0.Y
+        ' Vector 1 (p1 to p0)
+        Dim v1x As Double = CDbl(p0.X) - p1.X
+        Dim v1y As Double = CDbl(p0.Y) - p1.Y
         ' Vector 2 (p1 to p2)
         Dim v2x As Double = CDbl(p2.X) - p1.X
         Dim v2y As Double = CDbl(p2.Y) - p1.Y
@@ -270,7 +270,7 @@ Partial Public Class clsILDA
     ''' still written so the path always names a file.
     ''' </summary>
     Public Sub SaveAnalysisReport(ByRef target As String)
-        target = clsMusicShow.MUSICSHOWLOGS & filepart(_file, True) & "_analysisreport_" & Now.ToString("yyMMddhhmmss") & ".txt"
+        target = clsMusicShow.MUSICSHOWLOGS & filepart(_file, True) & "_analysisreport_" & Now.ToString("yyMMddHHmmss") & ".txt"
         If _Analyzer Is Nothing OrElse _Analyzer.Report Is Nothing Then
             Dim msg As New lorvitroStack("<AnalysisReport>")
             msg.Push("No report data available. The Report object is null.", lorvitroMessage.eSeverity.msInfo)
@@ -473,7 +473,7 @@ Partial Public Class clsILDA
         _Optimizer.Optimize(_FileData.Frames, config)
     End Sub
     Public Sub SaveOptimizerReport(ByRef target As String)
-        target = clsMusicShow.MUSICSHOWLOGS & filepart(_file, True) & "_optimizerreport_" & Now.ToString("yyMMddhhmmss") & ".txt"
+        target = clsMusicShow.MUSICSHOWLOGS & filepart(_file, True) & "_optimizerreport_" & Now.ToString("yyMMddHHmmss") & ".txt"
         If _Optimizer Is Nothing OrElse _Optimizer.Report Is Nothing Then
             Dim msg As New lorvitroStack("<OptimizerReport>")
             msg.Push("No report data available. The Report object is null.", lorvitroMessage.eSeverity.msInfo)
@@ -870,7 +870,7 @@ Partial Public Class clsILDA
     Public Sub SaveAsCSV(Optional prefix As String = "")
         Dim ms As New clsMusicShow()
         If prefix.Length <> 0 AndAlso Right(prefix, 1) <> "_" Then prefix &= "_"
-        Dim fileName As String = prefix & filepart(_file, True) & "_" & Now.ToString("yyMMddhhmmss")
+        Dim fileName As String = prefix & filepart(_file, True) & "_" & Now.ToString("yyMMddHHmmss")
         Dim lines As New List(Of String)
         ' Header and rows give eight columns (frame, point, format code, then the point
         ' fields), which is the layout ReadCsvFile detects by column count.
@@ -1086,7 +1086,7 @@ Partial Public Class clsILDA
         Return finalSavePath
     End Function
     Public Sub SaveLoadReport(ByRef target As String)
-        target = clsMusicShow.MUSICSHOWLOGS & filepart(_file, True) & "_loadreport_" & Now.ToString("yyMMddhhmmss") & ".txt"
+        target = clsMusicShow.MUSICSHOWLOGS & filepart(_file, True) & "_loadreport_" & Now.ToString("yyMMddHHmmss") & ".txt"
         If _Report Is Nothing Then
             Dim msg As New lorvitroStack("<LoadReport>")
             msg.Push("No report data available. The Report object is null.", lorvitroMessage.eSeverity.msInfo)
@@ -2061,8 +2061,8 @@ Partial Public Class clsILDA
         End Sub
         ' --- Consolidated Constructor 1: For (X, Y, ColorIndex, IsBlanking) ---
         Public Sub New(xVal As Short, yVal As Short, colorVal As Byte, isBlanking As Boolean)
-            ' This constructor always yields Z 0 and white RGB. The optimizer's inserted dwell
-            ' and fill points are built with it, so they lose the source point's Z and true
+            ' This constructor always yields Z 0 and white RGB. The optimizer's blanked arrival
+            ' and colour dwells are built with it, so they lose the source point's Z and true
             ' colour.
             Me.X = xVal
             Me.Y = yVal
@@ -2158,9 +2158,9 @@ Partial Public Class clsILDA
         Private ReadOnly Property PenColor(index As Integer) As Color
             ' Bug in Render() where it sent colors out of range - Unsure if Fix prevents re-occurrance.
             Get
-                ' Only negative indexes are replaced, with a random 0 to 63. Other values
-                ' index FullPaletteValues directly.
-                If index < 0 Then index = New Random().Next(0, 64) 'Twinkle Effect?
+                ' Indexes outside FullPaletteValues are replaced, with a random 0 to 63. Other
+                ' values index FullPaletteValues directly.
+                If index < 0 OrElse index >= IldaFileData.FullPaletteValues.Count Then index = New Random().Next(0, 64) 'Twinkle Effect?
                 Dim p() As String = Split(IldaFileData.FullPaletteValues(index), " ")
                 Return Color.FromArgb(CInt(p(0)), CInt(p(1)), CInt(p(2)))
             End Get
@@ -2233,8 +2233,8 @@ Partial Public Class clsILDA
         ' Helper function to calculate angle
         Private Function CalculateAngleDegrees(p1 As IldaPoint, p2 As IldaPoint, p3 As IldaPoint) As Double
             ' Calculates angle P1-P2-P3.
-            Dim v1x As Long = CLng(p1.X - p2.X), v1y As Long = CLng(p1.Y - p2.Y)
-            Dim v2x As Long = CLng(p3.X - p2.X), v2y As Long = CLng(p3.Y - p2.Y)
+            Dim v1x As Long = CLng(p1.X) - p2.X, v1y As Long = CLng(p1.Y) - p2.Y
+            Dim v2x As Long = CLng(p3.X) - p2.X, v2y As Long = CLng(p3.Y) - p2.Y
 
             Dim dotProduct As Double = CDbl(v1x) * v2x + CDbl(v1y) * v2y
             Dim mag1 As Double = Math.Sqrt(CDbl(v1x) * v1x + CDbl(v1y) * v1y)
@@ -2302,7 +2302,7 @@ Partial Public Class clsILDA
 
             For i As Integer = 0 To frames.Count - 1
                 Dim frameToOptimize = frames(i)
-                If frameToOptimize Is Nothing Then Continue For
+                If frameToOptimize Is Nothing OrElse frameToOptimize.FormatCode = 2 Then Continue For
 
                 Dim currentFrameHelios = config
                 Dim frameReport As New lorvitroStack($"<OptimizerFrameReport Frame='{i.ToString}'>")
@@ -2446,10 +2446,9 @@ Partial Public Class clsILDA
                     ' Check for a long jump from a visible point to a blank point
                     If Not p_curr.IsBlanking AndAlso p_next.IsBlanking AndAlso config.LongJumpDepartureDwellPoints > 0 AndAlso Not hasDuplicates Then
                         ' A visible point followed by a blanked one gets the departure dwells
-                        ' before it, at its own XY and colour. They are built with the 2D
-                        ' constructor, so they carry Z 0 and white RGB.
+                        ' before it, as copies of the point with the last-point bit cleared.
                         For j As Integer = 1 To config.LongJumpDepartureDwellPoints
-                            finalPoints.Add(New IldaPoint(p_curr.X, p_curr.Y, p_curr.ColorIndex, False))
+                            finalPoints.Add(New IldaPoint(p_curr, False))
                             pointsAddedDueToLongJump += 1
                         Next
                     End If
@@ -2467,7 +2466,7 @@ Partial Public Class clsILDA
                         ' visible copies. With the default 150, a right-angle turn (90°)
                         ' qualifies and a nearly straight 170° does not.
                         For j As Integer = 1 To config.CornerDwellPointCount
-                            finalPoints.Add(New IldaPoint(p_curr.X, p_curr.Y, p_curr.ColorIndex, False))
+                            finalPoints.Add(New IldaPoint(p_curr, False))
                             pointsAddedDueToCorner += 1
                         Next
                     End If
@@ -2530,15 +2529,16 @@ Partial Public Class clsILDA
                     ' Only insert points into a visible line segment
                     If Not p_curr.IsBlanking AndAlso dist > effectiveMaxInterPointDistance Then
                         ' Gaps are filled only when they start at a visible point, so blanked
-                        ' moves keep their length. Inserted points take the starting point's
-                        ' colour, with Z 0 and white RGB.
+                        ' moves keep their length. Inserted points copy the starting point's
+                        ' colour and RGB, with X, Y and Z interpolated.
                         Dim numToInsert = CInt(Math.Ceiling(dist / effectiveMaxInterPointDistance))
                         If numToInsert > 1 Then
                             For j As Integer = 1 To numToInsert - 1
                                 Dim ratio = CDbl(j) / CDbl(numToInsert)
-                                Dim interX = CShort(p_curr.X + ratio * (p_next.X - p_curr.X))
-                                Dim interY = CShort(p_curr.Y + ratio * (p_next.Y - p_curr.Y))
-                                distanceAugmentedPoints.Add(New IldaPoint(interX, interY, p_curr.ColorIndex, False))
+                                Dim interX = CShort(p_curr.X + ratio * (CInt(p_next.X) - p_curr.X))
+                                Dim interY = CShort(p_curr.Y + ratio * (CInt(p_next.Y) - p_curr.Y))
+                                Dim interZ = CShort(p_curr.Z + ratio * (CInt(p_next.Z) - p_curr.Z))
+                                distanceAugmentedPoints.Add(New IldaPoint(p_curr, False) With {.X = interX, .Y = interY, .Z = interZ})
                                 pointsAddedDueToMaxDist += 1
                             Next
                         End If
