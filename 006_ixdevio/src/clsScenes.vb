@@ -515,10 +515,10 @@ Public Class clsScenes
                         If Not String.IsNullOrEmpty(slotCue.DeviceName) Then
                             If Not slotScene.DeviceCues.Item(slotCue.DeviceName) Then
                                 ' The counter advances for every new device name even when no cue
-                                ' is added, so only slots 1 to 11 are handed out here. Any later
+                                ' is added, so only slots 1 to 12 are handed out here. Any later
                                 ' device gets no slot in the slots scene.
                                 slotIndex += 1
-                                If slotIndex < 12 Then
+                                If slotIndex <= 12 Then
                                     Dim _slotCue As New clsSlotCue With {.DeviceName = slotCue.DeviceName, .Slot = slotIndex}
                                     slotScene.DeviceCues.Devicecue_Update(_slotCue)
                                 End If
@@ -567,8 +567,10 @@ Public Class clsScenes
                 decimalpart = 0.25
             Case <= 0.5
                 decimalpart = 0.5
-            Case Else
+            Case <= 0.75
                 decimalpart = 0.75
+            Case Else
+                decimalpart = 1
         End Select
         elapsedtime = integerpart + decimalpart
         If ScenesEntries.ContainsKey(elapsedtime) Then Scene_Exists = True
