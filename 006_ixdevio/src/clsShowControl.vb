@@ -75,7 +75,7 @@ Public Class clsShowControl
                         ' Converts to the device's own 1-based channel. For a device at address
                         ' 10, buffer index 9 is channel 1 and index 12 is channel 4.
                         devaddr = 1 + (idx + 1 - dev.DeviceAddress)
-                        strout = "channel(" & devaddr.ToString("00") & ") value(" & DMXBuffer(idx).ToString("000") & ") function(" & dev.Channels.Channel(devaddr).ChannelFunction & ")"
+                        strout = "channel(" & devaddr.ToString("00") & ") value(" & DMXBuffer(idx).ToString("000") & ") function(" & dev.Channels.Channel(devaddr)?.ChannelFunction & ")"
                     End If
                     If lastdevicename = "" Then
                         lastdevicename = devicename & "$" & strout
@@ -208,7 +208,7 @@ Public Class clsShowControl
                 results = commandkeystring
         End Select
         If results <> String.Empty Then
-            values = Split(results, ",")
+            values = Split(results.TrimEnd(","c), ",")
             For value As Integer = 0 To values.Length - 1
                 ' One bad value discards the whole string, and the device gets all zeros.
                 ' IsNumeric is tested first so CInt never sees non-numeric text.
@@ -257,9 +257,9 @@ Public Class clsShowControl
         End If
     End Sub
     Private Sub UpdateDMXBuffer(ByVal channels() As Byte, ByVal saddr As Integer)
-        ' saddr is zero-based. Array.Copy throws if saddr plus the channel count runs past the
-        ' 512-byte buffer, as for a 10-channel device at address 505.
-        Array.Copy(channels, 0, DMXBuffer, saddr, channels.Length)
+        ' saddr is zero-based. Channels that would run past the 512-byte buffer, as for a
+        ' 10-channel device at address 505, are not copied.
+        Array.Copy(channels, 0, DMXBuffer, saddr, Math.Min(channels.Length, DMXBuffer.Length - saddr))
     End Sub
     Public Sub UpdateDMXBuffer(devicecues As clsShowCues)
         Dim dev As clsShowControl.clsDevice
@@ -375,7 +375,7 @@ Public Class clsShowControl
                 keys.Sort()
                 For Each key As Integer In keys
                     stack.Push(_channelDict(key).Status, lorvitroMessage.eSeverity.msInfo)
-                    If key <= MAX_CHANNELS Then
+                    If key >= 1 AndAlso key <= MAX_CHANNELS AndAlso _channelDict(key).Value >= MIN_CHANNELVALUE AndAlso _channelDict(key).Value <= MAX_CHANNELVALUE Then
                         buffer(key - 1) = CByte(_channelDict(key).Value)
                     End If
                 Next
@@ -843,6 +843,7 @@ Public Class clsShowControl
                 WritePRGFile(folderindex, prgfolder, prglines)
             End If
             CopySD()
+            If _sdletter = "" Then Exit Sub
             Build_Progress(10, "copy to sd")
             ' Title is set to the device name because DMXCue_String reads ILDA cues only from a
             ' config whose Title matches the device.
@@ -1307,6 +1308,11 @@ Public Class clsShowControl
                     Console.WriteLine("Success! Laser can now play the new ILDA file.")
 
                 Catch ex As Exception
+                    Try
+                        RunMuxCommand("switch dut")
+                    Catch
+                    End Try
+                    Throw
                 End Try
             End Sub
 
