@@ -826,7 +826,7 @@ Public Class clsUSBRelay4Cue
             Dim rVal As String = String.Empty
             ' Actions other than Show produce an empty string.
             If Action = eCueAction.Show Then
-                rVal = Action.ToString & "|" & Convert.ToInt32(SW4).ToString & "," & Convert.ToInt32(SW3).ToString & "," & Convert.ToInt32(SW2).ToString & "," & Convert.ToInt32(SW1).ToString
+                rVal = Action.ToString & "|" & Convert.ToInt32(SW1).ToString & "," & Convert.ToInt32(SW2).ToString & "," & Convert.ToInt32(SW3).ToString & "," & Convert.ToInt32(SW4).ToString
             End If
             Return rVal
         End Get
