@@ -244,9 +244,9 @@ Public Class clsUSBRelay8Cue
         Get
             Dim retval As String = String.Empty
             If Action = eCueAction.Show Then
-                ' The switches are written SW8 first down to SW1, unlike DisplayString. Any
+                ' The switches are written SW1 first up to SW8, matching the constructor. Any
                 ' other action gives an empty string, not the action name as in the WMP cue.
-                retval = $"{Action.ToString}|{Convert.ToInt32(SW8).ToString},{Convert.ToInt32(SW7).ToString},{Convert.ToInt32(SW6).ToString},{Convert.ToInt32(SW5).ToString},{Convert.ToInt32(SW4).ToString},{Convert.ToInt32(SW3).ToString},{Convert.ToInt32(SW2).ToString},{Convert.ToInt32(SW1).ToString}"
+                retval = $"{Action.ToString}|{Convert.ToInt32(SW1).ToString},{Convert.ToInt32(SW2).ToString},{Convert.ToInt32(SW3).ToString},{Convert.ToInt32(SW4).ToString},{Convert.ToInt32(SW5).ToString},{Convert.ToInt32(SW6).ToString},{Convert.ToInt32(SW7).ToString},{Convert.ToInt32(SW8).ToString}"
             End If
             Return retval
         End Get
