@@ -275,13 +275,9 @@ Public Class clsShowCues
 
 		Dim newcue As clsDeviceCue = Nothing
 
-		' Retrieve the slot number for the device.
-		Dim slotnumber As Integer = SlotRandom(scenes, device.DeviceName)
-
-		' 0 means no slot was free, so no cue is created.
-		If slotnumber = 0 Then
-			Return Nothing
-		Else
+		' The slot is retrieved only once a cue is built, so a device type with no case below
+		' takes no slot.
+		Dim slotnumber As Integer = 0
 
 			Select Case device.DeviceType
 				Case clsShowControl.clsDevice.eDeviceType.audio
@@ -429,11 +425,13 @@ Public Class clsShowCues
 			' Device types with no case above leave newcue as Nothing, so the method returns
 			' Nothing.
 			If newcue IsNot Nothing Then
+				' Retrieve the slot number for the device. 0 means no slot was free, so no cue is
+				' created.
+				slotnumber = SlotRandom(scenes, device.DeviceName)
+				If slotnumber = 0 Then Return Nothing
 				newcue.DeviceName = device.DeviceName
 				newcue.Slot = slotnumber
 			End If
-
-		End If
 
 		Return newcue
 
@@ -493,6 +491,9 @@ Public Class clsShowCues
 
 			' If the devicecue doesn't have a slot assigned then assign the next available.
 			If devicecue.Slot = 0 Then devicecue.Slot = SlotNextAvail()
+
+			' 0 means every slot is taken, so the cue is not stored.
+			If devicecue.Slot = 0 Then Exit Sub
 
 			' Any cue already in the slot is replaced, whatever its device name.
 			If _deviceCues.ContainsKey(devicecue.Slot) Then
