@@ -675,9 +675,10 @@ Public Class clsShowSupport
             Dim existingEntity = Me(key)
 
             ' cover case where perhaps the existing came back Nothing
-            If existingEntity Is Nothing OrElse (existingEntity.LoadedObject IsNot Nothing AndAlso String.IsNullOrEmpty(existingEntity.FullPath)) Then
-                ' An entry holding an object but no path is swapped for a new entry backed by the
-                ' saved file. Add keys it by Display, the file name up to its first dot.
+            If existingEntity Is Nothing OrElse String.IsNullOrEmpty(existingEntity.FullPath) Then
+                ' An entry with no path, including the indexer's placeholder for a miss, is swapped
+                ' for a new entry backed by the saved file. Add keys it by Display, the file name up
+                ' to its first dot.
                 existingEntity = New clsShowEntity(targetPath, Me.FileType)
                 Me.Add(existingEntity) 'MUST add the new entry to the dictionary
             End If
