@@ -52,8 +52,8 @@ Public Class clsSlideShowEngine
     End Sub
 
     Private Sub ShowSlide()
-        ' The timer stays stopped unless the slide's still is found, so a slide naming an unknown
-        ' still halts playback on it.
+        ' If the slide's still is not found, the previous still stays on screen for this slide's
+        ' duration.
         _timer.Stop()
 
         If _currentSlideshow Is Nothing OrElse _currentSlideshow.Slides.Count = 0 Then
@@ -69,15 +69,16 @@ Public Class clsSlideShowEngine
             imgpath = stillfiles(slide.Still).FullPath
 
             ' Dispose the previous still before replacing it so its file handle is released.
+            Dim newimage = Drawing.Image.FromFile(imgpath)
             If _pictureBox.Image IsNot Nothing Then _pictureBox.Image.Dispose()
-            _pictureBox.Image = Drawing.Image.FromFile(imgpath)
+            _pictureBox.Image = newimage
             _pictureBox.Visible = True
-
-            ' Duration is in seconds and the interval in milliseconds: 5 gives 5000 ms, and zero
-            ' or a negative value falls back to 3000 ms.
-            _timer.Interval = If(slide.Duration > 0, slide.Duration * 1000, 3000)
-            _timer.Start()
         End If
+
+        ' Duration is in seconds and the interval in milliseconds: 5 gives 5000 ms, and zero
+        ' or a negative value falls back to 3000 ms.
+        _timer.Interval = If(slide.Duration > 0, slide.Duration * 1000, 3000)
+        _timer.Start()
 
         _currentIndex += 1
         ' The index always wraps to the first slide after the last one.
@@ -85,7 +86,11 @@ Public Class clsSlideShowEngine
     End Sub
 
     Private Sub _timer_Tick(sender As Object, e As EventArgs) Handles _timer.Tick
-        ShowSlide()
+        Try
+            ShowSlide()
+        Catch ex As Exception
+            Push($"Error showing slide: {ex.Message}", djslMessage.eSeverity.msError)
+        End Try
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
@@ -99,16 +104,16 @@ Public Class clsSlideShowEngine
             result.PushSep("current slideshow", djslStack.eSepType.maj)
             If _currentSlideshow IsNot Nothing Then result.Push(_currentSlideshow.Status, djslMessage.eSeverity.msInfo)
 
-            Status.PushStatus("index", _currentIndex.ToString, 21)
-            Status.PushStatus("looping", _islooping.ToString, 21)
-            Status.PushStatus("timer interval", _timer.Interval.ToString, 21)
-            Status.PushStatus("picturebox visible", _pictureBox.Visible.ToString, 21)
+            result.PushStatus("index", _currentIndex.ToString, 21)
+            result.PushStatus("looping", _islooping.ToString, 21)
+            result.PushStatus("timer interval", _timer.Interval.ToString, 21)
+            result.PushStatus("picturebox visible", _pictureBox.Visible.ToString, 21)
 
             If Not stillfiles Is Nothing Then
-                Status.PushSep("still files", djslStack.eSepType.maj)
+                result.PushSep("still files", djslStack.eSepType.maj)
 
                 For Each entity In stillfiles
-                    If entity.IsValid Then Status.PushStatus($"still file: {entity.Display}", entity.FullPath, 21)
+                    If entity.IsValid Then result.PushStatus($"still file: {entity.Display}", entity.FullPath, 21)
                 Next
             End If
 
