@@ -50,8 +50,8 @@ Public Class clsSlideShowEngine
         End If
         Dim stillpath As String = String.Empty
         Dim currentslide = _currentSlideshow.Slides(_currentIndex)
-        ' If the still is not registered, nothing is shown and the timer stays stopped, so
-        ' playback halts here, although the index still advances.
+        ' If the still is not registered, nothing new is shown and the previous slide stays on
+        ' screen for this slide's duration, while the index still advances.
         If ShowRepository.Current.ExistsStillImageEntry(currentslide.Still) Then
             stillpath = ShowRepository.Current.GetStillImageEntry(currentslide.Still).FullPath
 
@@ -73,10 +73,10 @@ Public Class clsSlideShowEngine
             If oldImage IsNot Nothing Then
                 oldImage.Dispose()
             End If
-            ' Duration is in seconds: 5 gives 5000 ms. Zero or negative falls back to 3000 ms.
-            _timer.Interval = If(currentslide.Duration > 0, currentslide.Duration * 1000, 3000)
-            _timer.Start()
         End If
+        ' Duration is in seconds: 5 gives 5000 ms. Zero or negative falls back to 3000 ms.
+        _timer.Interval = If(currentslide.Duration > 0, currentslide.Duration * 1000, 3000)
+        _timer.Start()
         ' The index now points at the next slide. With 3 slides, showing index 2 leaves it at 3,
         ' which wraps to 0 when looping.
         _currentIndex += 1
@@ -105,7 +105,11 @@ Public Class clsSlideShowEngine
     Private _islooping As Boolean = False
 
     Private Sub _timer_Tick(sender As Object, e As EventArgs) Handles _timer.Tick
-        ShowSlide()
+        Try
+            ShowSlide()
+        Catch ex As Exception
+            Push(String.Format("Error showing slide: {0}", ex.Message), ixdevio.lorvitroMessages.lorvitroMessage.eSeverity.msError, ixdevio.lorvitroMessages.lorvitroMessage.eMessageType.General, "ShowSlide")
+        End Try
     End Sub
 
     Public Overloads ReadOnly Property Status As lorvitroMessages
