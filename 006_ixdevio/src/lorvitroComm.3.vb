@@ -55,11 +55,18 @@ Public MustInherit Class lorvitroComm
     ''' the message, filters it or dispatches it.
     ''' </summary>
     Public Sub Raise_Message(ByVal message As lorvitroMessage)
-        ' Re-entry guard. A message raised while another is being handled, for example from a
-        ' Message event handler, is dropped rather than queued, so a handler that logs cannot
-        ' recurse without end.
-        If _isRaisingMessage Then Return
-        _isRaisingMessage = True
+        ' Re-entry guard. A message raised on the thread that is still handling another, for
+        ' example from a Message event handler, is dropped rather than queued, so a handler that
+        ' logs cannot recurse without end. One raised meanwhile on another thread is queued and
+        ' raised after.
+        SyncLock _raiseLock
+            If _isRaisingMessage Then
+                If _raisingThread IsNot Threading.Thread.CurrentThread Then _raiseQueue.Enqueue(message)
+                Return
+            End If
+            _isRaisingMessage = True
+            _raisingThread = Threading.Thread.CurrentThread
+        End SyncLock
         Try
             ' This is set before any filtering, so an error makes Close save the log even in
             ' dmNormal.
@@ -110,7 +117,13 @@ Public MustInherit Class lorvitroComm
                 RaiseEvent Message(message)
             End If
         Finally
-            _isRaisingMessage = False
+            Dim queued As lorvitroMessage = Nothing
+            SyncLock _raiseLock
+                _isRaisingMessage = False
+                _raisingThread = Nothing
+                If _raiseQueue.Count > 0 Then queued = _raiseQueue.Dequeue()
+            End SyncLock
+            If queued IsNot Nothing Then Raise_Message(queued)
         End Try
     End Sub
     ''' <summary>
@@ -121,7 +134,7 @@ Public MustInherit Class lorvitroComm
             ' The path is concatenated directly, so MUSICSHOWLOGS has to end with its own
             ' separator. The name takes msgapp as it is now, after Initialize the client_server or
             ' server name.
-            Stack.SaveAsCSV(clsMusicShow.MUSICSHOWLOGS & "messages_" & msgapp & "_" & Now.ToString("yyMMddhhmmss") & ".csv")
+            Stack.SaveAsCSV(clsMusicShow.MUSICSHOWLOGS & "messages_" & msgapp & "_" & Now.ToString("yyMMddHHmmss") & ".csv")
             ' The confirmation is pushed after the save, so it is not in the file just written.
             Raise_Message(New lorvitroMessage("messages saved to " & clsMusicShow.MUSICSHOWLOGS))
         End If
@@ -438,6 +451,9 @@ Public MustInherit Class lorvitroComm
     Private _raiseTypedEvents As Boolean = False
     Private _diagModeInitialized As Boolean = False
     Private _isRaisingMessage As Boolean = False
+    Private ReadOnly _raiseLock As New Object
+    Private ReadOnly _raiseQueue As New Queue(Of lorvitroMessage)
+    Private _raisingThread As Threading.Thread
 
     ''' <summary>
     ''' These hold defaults until Initialize copies the pipe's command-line values.
@@ -515,7 +531,7 @@ Public MustInherit Class lorvitroComm
         ' Created once. The file name uses msgapp at the first call; on the client path that is
         ' before Initialize renames msgapp, and all later calls keep this file.
         If _realtimefile Is Nothing Then _realtimefile = New lorvitroStack With {
-                .OutputFile = clsMusicShow.MUSICSHOWLOGS & msgapp & "_" & Now.ToString("yyMMddhhmmss") & ".csv"
+                .OutputFile = clsMusicShow.MUSICSHOWLOGS & msgapp & "_" & Now.ToString("yyMMddHHmmss") & ".csv"
             }
     End Sub
     ''' <summary>
