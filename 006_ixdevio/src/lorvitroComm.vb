@@ -52,6 +52,9 @@ Public MustInherit Class lorvitroComm  'this class contains the client side comm
     Private _hasError As Boolean = False
     Private _outputfilewriting As Boolean = False
     Private _isRaisingMessage As Boolean = False
+    Private ReadOnly _raiseLock As New Object
+    Private _raiseQueue As New Queue(Of lorvitroMessages)
+    Private _raisingThread As Threading.Thread
 #End Region
     Public Enum eDiagType
         dtLogClient = 0
@@ -125,11 +128,19 @@ Public MustInherit Class lorvitroComm  'this class contains the client side comm
             End If
         End SyncLock
 
-        ' A call made while another call is still routing returns at once, and its stack is
+        ' A call made on the thread that is still routing returns at once, and its stack is
         ' neither routed nor queued. For example, a Messages handler that raises a message lands
-        ' here. This keeps such a handler from recursing back into routing.
-        If _isRaisingMessage Then Return
-        _isRaisingMessage = True
+        ' here. This keeps such a handler from recursing back into routing. A call from another
+        ' thread meanwhile is queued and routed once the current routing ends.
+        SyncLock _raiseLock
+            If _isRaisingMessage Then
+                If _raisingThread Is Threading.Thread.CurrentThread Then Return
+                _raiseQueue.Enqueue(stack)
+                Return
+            End If
+            _isRaisingMessage = True
+            _raisingThread = Threading.Thread.CurrentThread
+        End SyncLock
         Try
             Dim outmessages As lorvitroMessages = VerboseMessages("Raise_Messages")
             For Each message In stack
@@ -155,12 +166,20 @@ Public MustInherit Class lorvitroComm  'this class contains the client side comm
                 RaiseEvent Messages(outmessages)
             End If
         Finally
-            _isRaisingMessage = False
+            SyncLock _raiseLock
+                _isRaisingMessage = False
+                _raisingThread = Nothing
+            End SyncLock
         End Try
+        Dim queued As lorvitroMessages = Nothing
+        SyncLock _raiseLock
+            If _raiseQueue.Count > 0 Then queued = _raiseQueue.Dequeue()
+        End SyncLock
+        If queued IsNot Nothing Then Raise_Messages(queued)
     End Sub
     Public Sub Save_Messages()
         If Me.lorvitroMessages.Count > 0 Then
-            WriteCSV(ShowRepository.MUSICSHOWSUPPORTREPORTS & "messages_" & msgapp & "_" & Now.ToString("yyMMddhhmmss") & ".csv")
+            WriteCSV(ShowRepository.MUSICSHOWSUPPORTREPORTS & "messages_" & msgapp & "_" & Now.ToString("yyMMddHHmmss") & ".csv")
             Raise_Message(Create("messages saved to " & ShowRepository.MUSICSHOWSUPPORTREPORTS, lorvitroMessages.lorvitroMessage.eSeverity.msInfo, lorvitroMessages.lorvitroMessage.eMessageType.General, "Save_Messages"))
         End If
     End Sub
@@ -575,7 +594,7 @@ Public MustInherit Class lorvitroComm  'this class contains the client side comm
         ' The file is created once. Later calls keep the first name even after msgapp changes.
         If _realtimefile Is Nothing Then
             _realtimefile = LogMessages("SetOutputFile")
-            _realtimefile.OutputFile = ShowRepository.MUSICSHOWSUPPORTREPORTS & msgapp & "_" & Now.ToString("yyMMddhhmmss") & ".csv"
+            _realtimefile.OutputFile = ShowRepository.MUSICSHOWSUPPORTREPORTS & msgapp & "_" & Now.ToString("yyMMddHHmmss") & ".csv"
         End If
 
     End Sub
