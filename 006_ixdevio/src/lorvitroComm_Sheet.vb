@@ -209,14 +209,14 @@ Public Class lorvitroComm_Sheet
       Me.Length = song.Length
     End Sub
     ''' <summary>
-    ''' Returns 0 only when action and Sheet match, and Length and respreq are ignored. Anything
-    ''' else, including Nothing, gives -1, so two different requests each compare below the other.
+    ''' Returns 0 only when action and Sheet match, and Length and respreq are ignored. Otherwise
+    ''' requests are ordered by action, then by Sheet, and anything that is not an rqSheet sorts first.
     ''' </summary>
     Public Function CompareTo(x As Object) As Integer Implements IComparable.CompareTo
       Dim b As rqSheet = TryCast(x, rqSheet)
-      If b IsNot Nothing AndAlso
-      action = b.action AndAlso
-      Sheet = b.Sheet Then Return 0 Else Return -1
+      If b Is Nothing Then Return 1
+      If action <> b.action Then Return CInt(action).CompareTo(CInt(b.action))
+      Return String.CompareOrdinal(Sheet, b.Sheet)
     End Function
 
   End Class
