@@ -175,7 +175,7 @@ Public Class lorvitroMessage
             ' "Start", but only while no source is set; otherwise the whole text is kept as the
             ' procedure.
             If value.Contains(".") AndAlso _source = "" Then
-                Dim parts = value.Split("."c)
+                Dim parts = value.Split(New Char() {"."c}, 2)
                 _source = parts(0)
                 _procedure = parts(1)
             Else
