@@ -286,7 +286,7 @@ Public Class lorvitroMessages
         End If
 
         Dim LL As New List(Of String)
-        For Each msg In _messages
+        For Each msg In All
             If printheader Then
                 ' The header comes from the first message, so an empty collection produces an
                 ' empty file with no header row. Each row has eight columns: Time, Message,
@@ -316,7 +316,7 @@ Public Class lorvitroMessages
         End If
 
         Dim LL As New List(Of String)
-        For Each msg In _messages
+        For Each msg In All
             ' Each line still holds three comma-joined parts, for example "Disk
             ' full,[msWarn],(Loader.Run)". Box and separator entries have empty Text, so their
             ' first part is empty.
@@ -379,7 +379,9 @@ Public Class lorvitroMessages
         End SyncLock
     End Sub
     Private Sub UpdateStatus(message As lorvitroMessage)
-        _addcount += 1
+        SyncLock _syncLock
+            _addcount += 1
+        End SyncLock
         ' Only msError sets the flag, independent of ProtectedSeverities. It stays set after that
         ' message is trimmed, until Clear.
         If message.Route.Severity = lorvitroMessage.eSeverity.msError Then _containsErrors = True
@@ -387,7 +389,7 @@ Public Class lorvitroMessages
 
     Public Function GetMessagesBySeverity(severity As lorvitroMessage.eSeverity) As lorvitroMessages
         Dim m As New lorvitroMessages(_source)
-        For Each msg In _messages
+        For Each msg In All
             If msg.Route.Severity = severity Then
                 ' Results are clones, so changing them leaves this collection untouched. The new
                 ' collection has the default MaxSize, so more than 999 matches are cut down to the
@@ -400,7 +402,7 @@ Public Class lorvitroMessages
 
     Public Function GetMessagesByType(type As lorvitroMessage.eMessageType) As lorvitroMessages
         Dim m As New lorvitroMessages(_source)
-        For Each msg In _messages
+        For Each msg In All
             If msg.Route.MessageType = type Then
                 ' Same rules as GetMessagesBySeverity: clones, with at most 999 kept.
                 m.Add(msg.Clone())
@@ -464,24 +466,26 @@ Public Class lorvitroMessages
         UpdateStatus(message)
 
         If _outputfilewriting Then
-            Try
-                If _firstAdd Then
-                    ' WriteAllText replaces any existing file, so the first message after
-                    ' construction or after Clear starts the file over with a fresh header row.
-                    System.IO.File.WriteAllText(_outputfile, message.GetCSVHeader() & Environment.NewLine)
-                    _firstAdd = False
-                End If
-                System.IO.File.AppendAllText(_outputfile, message.ToFormat(lorvitroMessage.ePresentationFormat.pfCSV) & Environment.NewLine)
-            Catch
-                ' Any I/O failure stops streaming until OutputFile is assigned again. A header is
-                ' written only while _firstAdd is still True.
-                _outputfilewriting = False
-            End Try
+            SyncLock _syncLock
+                Try
+                    If _firstAdd Then
+                        ' WriteAllText replaces any existing file, so the first message after
+                        ' construction or after Clear starts the file over with a fresh header row.
+                        System.IO.File.WriteAllText(_outputfile, message.GetCSVHeader() & Environment.NewLine)
+                        _firstAdd = False
+                    End If
+                    System.IO.File.AppendAllText(_outputfile, message.ToFormat(lorvitroMessage.ePresentationFormat.pfCSV) & Environment.NewLine)
+                Catch
+                    ' Any I/O failure stops streaming until OutputFile is assigned again. A header is
+                    ' written only while _firstAdd is still True.
+                    _outputfilewriting = False
+                End Try
+            End SyncLock
 
             ' With file writing on and OutputFileOnly left at its default of True, the message
             ' goes only to the file and never enters the list. All, Count and the Save methods do
             ' not see it, but UpdateStatus has already counted it.
-            If _outputfileonly Then Return
+            If _outputfileonly AndAlso _outputfilewriting Then Return
         End If
 
         SyncLock _syncLock
@@ -519,7 +523,7 @@ Public Class lorvitroMessages
     End Sub
 
     Public Sub Dump()
-        For Each message In _messages
+        For Each message In All
             message.Dump()
         Next
     End Sub
