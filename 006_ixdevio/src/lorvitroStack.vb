@@ -205,7 +205,7 @@ Public Class lorvitroStack
             End Try
 
             ' Return early if logging only to file (not to stack)
-            If _outputfileonly Then
+            If _outputfileonly AndAlso _outputfilewriting Then
                 Return
             End If
         End If
@@ -316,7 +316,7 @@ Public Class lorvitroStack
         ' Save the stack as a CSV file using lorvitroMessage CSV formatting
         If filepath = "" OrElse String.IsNullOrEmpty(filepath) Then
             ' The default name is relative to the current directory.
-            filepath = $"lorvitroStack_{Now.ToString("yyMMddhhmmss")}.csv" ' default filename
+            filepath = $"lorvitroStack_{Now.ToString("yyMMddHHmmss")}.csv" ' default filename
         End If
 
         Dim csvLogs As New List(Of String)
@@ -336,7 +336,7 @@ Public Class lorvitroStack
     Public Function SaveAsTXT(Optional filepath As String = "") As String
         ' Save the stack as a plain text file
         If filepath = "" OrElse String.IsNullOrEmpty(filepath) Then
-            filepath = $"lorvitroStack_{Now.ToString("yyMMddhhmmss")}.txt" ' default filename
+            filepath = $"lorvitroStack_{Now.ToString("yyMMddHHmmss")}.txt" ' default filename
         End If
 
         ' output as raw text with one message per line
