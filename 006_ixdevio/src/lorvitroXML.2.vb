@@ -436,9 +436,13 @@ Public Class lorvitroXML
     Dim sb As New StringBuilder(cleanData.Length)
     ' Characters that XmlConvert rejects, such as control characters other than tab, CR and LF,
     ' are dropped.
-    For Each ch As Char In cleanData
+    For i As Integer = 0 To cleanData.Length - 1
+      Dim ch As Char = cleanData(i)
       If XmlConvert.IsXmlChar(ch) Then
         sb.Append(ch)
+      ElseIf i + 1 < cleanData.Length AndAlso XmlConvert.IsXmlSurrogatePair(cleanData(i + 1), ch) Then
+        sb.Append(ch).Append(cleanData(i + 1))
+        i += 1
       End If
     Next
     Return sb.ToString()
@@ -514,12 +518,12 @@ Public Class lorvitroXML
     Dim orderedTags = type.GetProperties().
       Select(Function(p) New With {.Prop = p, .Attrib = CType(Attribute.GetCustomAttribute(p, GetType(XmlElementAttribute)), XmlElementAttribute)}).
       Where(Function(x) x.Attrib IsNot Nothing).
-      ToDictionary(Function(x) x.Attrib.ElementName, Function(x) x)
+      ToDictionary(Function(x) If(String.IsNullOrEmpty(x.Attrib.ElementName), x.Prop.Name, x.Attrib.ElementName), Function(x) x)
 
     ' With no such property, this element and everything below it are left in file order,
     ' because the recursion stops here.
     If orderedTags.Count > 0 Then
-      ' The children are copied into lists before RemoveAll, so the loops below still hold them
+      ' The children are copied into lists before they are removed, so the loops below still hold them
       ' after they are detached.
       Dim children = element.Elements().ToList()
       ' Elements whose XmlElement attribute has no Order (-1) are sorted to 9999, after all
@@ -530,7 +534,7 @@ Public Class lorvitroXML
                                 orderedTags(c.Name.LocalName).Attrib.Order, 9999)).ToList()
       Dim unknown = children.Where(Function(c) Not orderedTags.ContainsKey(c.Name.LocalName)).ToList()
 
-      element.RemoveAll()
+      element.Elements().Remove()
 
       For Each child In known
         element.Add(child)
