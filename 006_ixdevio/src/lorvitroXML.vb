@@ -165,6 +165,7 @@ Public Class lorvitroXML
                  lorvitroMessages.lorvitroMessage.eMessageType.XMLDiag,
                  "LoadInto")
             loadstate = lorvitroXMLBase.eXmlState.DeserializedFailed
+            Exit Sub
         End If
 
         Try
@@ -215,10 +216,14 @@ Public Class lorvitroXML
         Dim _validChars As New System.Text.StringBuilder(_sanitized.Length)
         ' IsXmlChar tests one UTF-16 unit at a time, and surrogate halves fail that test.
         ' Characters outside the Basic Multilingual Plane, such as emoji, are therefore
-        ' removed.
-        For Each _c As Char In _sanitized
+        ' kept as whole surrogate pairs; only unpaired halves are removed.
+        For _i As Integer = 0 To _sanitized.Length - 1
+            Dim _c As Char = _sanitized(_i)
             If XmlConvert.IsXmlChar(_c) Then
                 _validChars.Append(_c)
+            ElseIf _i + 1 < _sanitized.Length AndAlso Char.IsSurrogatePair(_c, _sanitized(_i + 1)) Then
+                _validChars.Append(_c).Append(_sanitized(_i + 1))
+                _i += 1
             End If
         Next
 
