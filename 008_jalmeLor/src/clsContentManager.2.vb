@@ -303,7 +303,9 @@ Public Class clsContentManager
             Dim destinationZipPath As String = IO.Path.Combine(musicContentPath, filename)
             Logit(ownerForm, $"[Offline Setup] Copying archive to backup folder: '{destinationZipPath}'")
             ' Overwrite is on, so installing the same archive again replaces the copy.
-            IO.File.Copy(selectedZipPath, destinationZipPath, True)
+            If Not String.Equals(IO.Path.GetFullPath(selectedZipPath), IO.Path.GetFullPath(destinationZipPath), StringComparison.OrdinalIgnoreCase) Then
+                IO.File.Copy(selectedZipPath, destinationZipPath, True)
+            End If
 
             Logit(ownerForm, "[Offline Setup] Extracting show directories...")
             ' Runs off the UI thread so the form stays responsive during deletion and extraction.
