@@ -76,10 +76,10 @@ Public Class frmBoard
         Dim _mousepos As Point = Cursor.Position
         Dim _relativeMousePos As Point = _groupbox.PointToClient(_mousepos)
 
-        ' Only reset if we haven't just handled it and we're still not inside
-        If Not _groupbox.ClientRectangle.Contains(_relativeMousePos) Then
-            If _groupboxHoverStates(_groupbox.Name) Then
-                _groupboxHoverStates(_groupbox.Name) = False
+        ' Only highlight if we haven't just handled it and we're inside
+        If _groupbox.ClientRectangle.Contains(_relativeMousePos) Then
+            If Not _groupboxHoverStates(_groupbox.Name) Then
+                _groupboxHoverStates(_groupbox.Name) = True
                 _groupbox.BackColor = _activegroupColor
                 _active_group = _groupbox
             End If
@@ -128,6 +128,8 @@ Public Class frmBoard
     End Sub
     Private Sub logger_Term()
         logit("terminating logger")
+        RemoveHandler Application.ThreadException, AddressOf Global_ThreadException_Handler
+        RemoveHandler AppDomain.CurrentDomain.UnhandledException, AddressOf Global_UnhandledException_Handler
         ' Errors from Term are swallowed so that closing the form always completes.
         Try
             If logger IsNot Nothing Then
@@ -271,7 +273,7 @@ Public Class frmBoard
             End If
         Next
         _devicesetting.WriteXML()
-        Dim _file As String
+        Dim _file As String = _devicesetting.XMLFile
 
         If _file <> "" Then
             Labelsetting.Text = _file
@@ -290,7 +292,7 @@ Public Class frmBoard
                 PictureBox1.Image = _ilda.Bitmap(0)
             End If
             _devicesetting = _entry.DeviceSetting
-            Update_Device(DeviceControl.Devices.DMXSDDevice.DeviceName)
+            If DeviceControl.Devices.DMXSDDevice IsNot Nothing Then Update_Device(DeviceControl.Devices.DMXSDDevice.DeviceName)
         End If
     End Sub
 
