@@ -30,6 +30,8 @@ Public Class frmCue
     Private Sub logger_Term()
         ' This message is written before Term so that it can still go out through the logger.
         logit("terminating logger")
+        RemoveHandler Application.ThreadException, AddressOf Global_ThreadException_Handler
+        RemoveHandler AppDomain.CurrentDomain.UnhandledException, AddressOf Global_UnhandledException_Handler
         ' Failures while shutting the logger down are swallowed, so closing the form never fails
         ' because of logging.
         Try
@@ -283,10 +285,11 @@ Public Class frmCue
         End Select
 
         Panelvolume.Enabled = True
-        ' The bar is inverted so that the top means loud: Value = Maximum - Volume, so a volume of
-        ' 50 puts the thumb at 59. The scroll bar throws if Value falls outside 0..Maximum, so
-        ' Volume must lie between 0 and 109 here.
-        vsvolume.Value = vsvolume.Maximum - audioCue.Volume
+        ' The bar is inverted so that the top means loud: Value = 100 - Volume, the reachable top
+        ' Maximum - LargeChange + 1 that vsvolume_Scroll uses, so a volume of 50 puts the thumb at
+        ' 50. The scroll bar throws if Value falls outside 0..Maximum, so Volume must lie between
+        ' 0 and 100 here.
+        vsvolume.Value = vsvolume.Maximum - vsvolume.LargeChange + 1 - audioCue.Volume
 
         With gbfile
             .Enabled = True
@@ -378,6 +381,7 @@ Public Class frmCue
             .Enabled = True
             .Text = "Helios file"
         End With
+        lbfile.Text = HeliosCue.ConfigFile
         btnheliosconfig.Enabled = True
 
     End Sub
@@ -513,9 +517,9 @@ Public Class frmCue
         lbfile.Text = WMPCue.File
 
         Panelvolume.Enabled = True
-        ' Same inverted mapping as for audio: Value = 109 - Volume, and Volume must stay within
-        ' 0..109 or the assignment throws.
-        vsvolume.Value = vsvolume.Maximum - WMPCue.Volume
+        ' Same inverted mapping as for audio: Value = 100 - Volume, and Volume must stay within
+        ' 0..100 or the assignment throws.
+        vsvolume.Value = vsvolume.Maximum - vsvolume.LargeChange + 1 - WMPCue.Volume
         lbvolume.Text = WMPCue.Volume.ToString
         gbdisplay.Enabled = True
         tbxpos.Text = WMPCue.Layout.Point.X.ToString
@@ -544,6 +548,7 @@ Public Class frmCue
         ' Only the name part of the path is stored: "C:\show\intro.mp3" becomes "intro.mp3", and
         ' the folder is dropped.
         audioCue.File = System.IO.Path.GetFileName(lbfile.Text)
+        audioCue.Volume = vsvolume.Maximum - vsvolume.LargeChange + 1 - vsvolume.Value
 
         ' The edited values are written into the cue passed to the constructor first, then copied
         ' into a new object. The caller's original cue therefore changes as well as ResultCue.
@@ -552,6 +557,7 @@ Public Class frmCue
         c.Slot = audioCue.Slot
         c.Action = audioCue.Action
         c.File = audioCue.File
+        c.Volume = audioCue.Volume
         ResultCue = c
 
     End Sub
@@ -612,7 +618,9 @@ Public Class frmCue
         Dim c As New clsChordCue()
         c.DeviceName = ChordCue.DeviceName
         c.Slot = ChordCue.Slot
+        c.Action = ChordCue.Action
         c.Chord = ChordCue.Chord
+        c.Notes = ChordCue.Notes
         ResultCue = c
 
     End Sub
