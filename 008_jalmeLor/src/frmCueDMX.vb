@@ -49,9 +49,9 @@ Public Class frmCueDMX
     Dim GroupBox As GroupBox = CType(sender, GroupBox)
     Dim mousePos As Point = Control.MousePosition
     Dim ControlRelativeMousePos As Point = CType(sender, Control).PointToClient(mousePos)
-    If Not GroupBox.ClientRectangle.Contains(ControlRelativeMousePos) Then
-      If _groupboxHoverStates(GroupBox.Name) Then
-        _groupboxHoverStates(GroupBox.Name) = False
+    If GroupBox.ClientRectangle.Contains(ControlRelativeMousePos) Then
+      If Not _groupboxHoverStates(GroupBox.Name) Then
+        _groupboxHoverStates(GroupBox.Name) = True
         GroupBox.BackColor = _activegroupColor
         _active_group = GroupBox
       End If
@@ -213,6 +213,8 @@ Public Class frmCueDMX
 
   Private Sub logger_Term()
     logit("terminating logger")
+    RemoveHandler Application.ThreadException, AddressOf Global_ThreadException_Handler
+    RemoveHandler AppDomain.CurrentDomain.UnhandledException, AddressOf Global_UnhandledException_Handler
     Try
       If logger IsNot Nothing Then
         logger.Term()
@@ -277,6 +279,9 @@ Public Class frmCueDMX
   ''' </summary>
   Private Sub btnboardsaveascue_Click(Sender As Object, e As EventArgs) Handles btnboardsaveascue.Click
     Dim name As String = PromptForString("Enter cue name", "Cue Name", "new", Nothing)
+    If String.IsNullOrEmpty(name) Then
+      Return
+    End If
     If TypeOf devicecue Is clsDMXCue Then
       Dim dcue As New clsDMXCue With {
         .Action = clsDeviceCue.eCueAction.Create,
@@ -341,6 +346,10 @@ Public Class frmCueDMX
   ''' </summary>
   Private Sub btnildasave_Click(sender As Object, e As EventArgs) Handles btnildasave.Click
     If rbDisplay.Checked Then
+      If dmxsdconfigentity Is Nothing Then
+        logit("No ILDA entry selected, cue not saved", lorvitroMessage.eSeverity.warning)
+        Return
+      End If
       Dim s As New clsDMXSDCue
       With s
         .Action = clsDeviceCue.eCueAction.Create
@@ -368,14 +377,14 @@ Public Class frmCueDMX
 
   Private Sub btnsettingsave_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnsettingsave.Click
     Select Case True
-      Case TypeOf ResultCue Is clsDMXSDCue
+      Case TypeOf devicecue Is clsDMXSDCue
         Dim s As New clsDMXSDCue
         With s
           .Action = clsDeviceCue.eCueAction.Create
           .CueFile = lbsetting.Text
           ResultCue = s
         End With
-      Case TypeOf ResultCue Is clsDMXCue
+      Case TypeOf devicecue Is clsDMXCue
         Dim s As New clsDMXCue
         With s
           .Action = clsDeviceCue.eCueAction.Create
@@ -664,7 +673,11 @@ Public Class frmCueDMX
       }
     Dim ds As New clsScenes.clsScenesEntry
     ds.DeviceCues.DeviceCue_Update(dcue)
-    Call dmx.Request_Scene(ds, False)
+    If dmx IsNot Nothing Then
+      Call dmx.Request_Scene(ds, False)
+    Else
+      logit("DMX client not initialized, preview not sent", lorvitroMessage.eSeverity.warning)
+    End If
   End Sub
 
   Private Sub btncancel_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btncancel.Click
