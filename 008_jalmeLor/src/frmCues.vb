@@ -105,9 +105,9 @@ Public Class frmCues
         Me.Controls.Add(dgvCues)
         Me.Controls.Add(pnlButtons)
 
-        ' Sent to the back so docking lays out the bottom panel first and the Fill grid takes only
+        ' Brought to the front so docking lays out the bottom panel first and the Fill grid takes only
         ' the remaining space.
-        dgvCues.SendToBack()
+        dgvCues.BringToFront()
 
         cmsCuesGrid = New ContextMenuStrip
 
