@@ -37,6 +37,7 @@ Public Class frmDMXMap
     Public Sub New()
         InitializeComponent()
         InitializeFormProperties()
+        AddHandler Me.Disposed, Sub(s, e) _toolTip.Dispose()
 
         BuildChannelGrid()
     End Sub
@@ -150,7 +151,14 @@ Public Class frmDMXMap
         Next
 
         _pnlLegend.SuspendLayout()
+        Dim oldLegend As Control() = _pnlLegend.Controls.Cast(Of Control)().ToArray()
         _pnlLegend.Controls.Clear()
+        For Each oldControl As Control In oldLegend
+            Dim oldFont As Font = oldControl.Font
+            _toolTip.SetToolTip(oldControl, Nothing)
+            oldControl.Dispose()
+            oldFont.Dispose()
+        Next
 
         Dim colorIndex As Integer = 0
         For Each dev As DmxDevicePatch In deviceList
