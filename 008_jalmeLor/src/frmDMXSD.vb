@@ -127,6 +127,8 @@ Public Class frmDMXSD
 
     Private Sub logger_Term()
         logit("terminating logger")
+        RemoveHandler System.Windows.Forms.Application.ThreadException, AddressOf Global_ThreadException_Handler
+        RemoveHandler AppDomain.CurrentDomain.UnhandledException, AddressOf Global_UnhandledException_Handler
         Try
             If logger IsNot Nothing Then logger.Term()
 
@@ -316,6 +318,11 @@ Public Class frmDMXSD
 
         Dim musicShow As New clsMusicShow()
 
+        If ilda Is Nothing Then
+            logit("no ILDA file loaded", lorvitroMessage.eSeverity.eWarning)
+            Exit Sub
+        End If
+
         Dim targetfile As String = clsMusicShow.MUSICSHOWDMXSDPENDING & musicShow.filepart(ilda.FilePath, False)
 
         If Not File.Exists(targetfile) Then
@@ -348,7 +355,7 @@ Public Class frmDMXSD
 
     Private Sub Buttonilda_Click(sender As Object, e As EventArgs) Handles ButtonILDA.Click
 
-        Dim Entity = showsupport.IldaFile
+        Dim Entity = showcontrol.showsupport.IldaFile
 
         ' Check IsValid (which implicitly checks for FullPath existence)
         If Entity?.IsValid Then
@@ -499,6 +506,10 @@ Public Class frmDMXSD
         logit(scene.Status, lorvitroMessage.eSeverity.eImportant)
 
         ' Send the scene request to the DMX server
+        If dmx Is Nothing Then
+            logit("DMX client not initialized", lorvitroMessage.eSeverity.eWarning)
+            Exit Sub
+        End If
         dmx.Request_Scene(scene, False)
 
         ' Log completion
@@ -552,6 +563,7 @@ Public Class frmDMXSD
                 Dim ilda As New clsILDA(sourcefile)
                 If Not ilda.IsValid Then
                     logit("Skipping invalid ILDA file: " & sourcefile, lorvitroMessage.eSeverity.eWarning)
+                    ilda.Dispose()
                     Continue For
                 End If
 
@@ -560,6 +572,7 @@ Public Class frmDMXSD
                 Else
                     target = clsMusicShow.MUSICSHOWILDAMULTI
                 End If
+                ilda.Dispose()
 
                 Dim filename As String = IO.Path.GetFileName(sourcefile)
                 Dim targetFile As String = Path.Combine(target, filename)
@@ -616,10 +629,11 @@ Public Class frmDMXSD
                 If Not (file.ToUpper.EndsWith(".ILD") Or file.ToUpper.EndsWith(".ILDA")) Then Continue For    'no ILD/ILDA file
 
                 logit("processing: " & file)
-                ilda = New clsILDA(file)
+                Dim ilda As New clsILDA(file)
 
                 'Work the ilda object to validate the file's content
                 If Not ilda.IsValid Then logit(ilda.Status, lorvitroMessage.eSeverity.eWarning)
+                ilda.Dispose()
 
             Next
 
