@@ -30,6 +30,8 @@ Public Class frmdevice
     End Sub
 
     Private Sub logger_Term() ' Handles the termination of the logger
+        RemoveHandler Application.ThreadException, AddressOf Global_ThreadException_Handler
+        RemoveHandler System.AppDomain.CurrentDomain.UnhandledException, AddressOf Global_UnhandledException_Handler
         ' This is logged before Term so the message still goes through the logger.
         logit("terminating logger")
         Try
