@@ -13,6 +13,7 @@ Public Class frmDownLoadContent
     Private m_MainForm As frmShow
 
     Private cts As Threading.CancellationTokenSource
+    Private m_Running As Boolean
 
     Public Sub New(ByVal zipName As String, ByVal dateStamp As String, ByVal mainForm As frmShow)
         Try
@@ -75,8 +76,14 @@ Public Class frmDownLoadContent
 
     Protected Overrides Sub OnFormClosing(ByVal e As FormClosingEventArgs)
         MyBase.OnFormClosing(e)
-        ' OnShown closes the form itself once the task ends, so the token source is disposed only
-        ' after the download has finished or stopped.
+        ' A close while the task runs cancels it and keeps the form open. OnShown closes the form
+        ' itself once the task ends, so the token source is disposed only after the download has
+        ' finished or stopped.
+        If m_Running Then
+            e.Cancel = True
+            cts.Cancel()
+            Return
+        End If
         cts.Dispose()
     End Sub
 
@@ -100,7 +107,9 @@ Public Class frmDownLoadContent
 
             Dim downloadUrl As String = "https://downloads.example/musicshow/content/" & m_ZipName
             ' MUSICSHOW is the extraction target. MUSICSHOWCONTENT holds the kept archive.
+            m_Running = True
             Dim success As Boolean = Await DownloadAndExtractAsync(downloadUrl, clsMusicShow.MUSICSHOW, clsMusicShow.MUSICSHOWCONTENT, localZipPath, cts.Token)
+            m_Running = False
 
             If success Then
                 m_MainForm.logit("[Downloader] Download completed successfully. Closing form.", ixdevio.lorvitroMessage.eSeverity.INFO, False)
@@ -120,6 +129,7 @@ Public Class frmDownLoadContent
                 File.WriteAllText(Path.Combine(crashDir, "downloader_shown_crash.txt"), "OnShown Exception: " & ex.ToString())
             Catch
             End Try
+            m_Running = False
             Me.DialogResult = DialogResult.Cancel
             Me.Close()
         End Try
@@ -130,6 +140,7 @@ Public Class frmDownLoadContent
     ''' Returns False after cancel or error, once the user has seen a message box.
     ''' </summary>
     Private Async Function DownloadAndExtractAsync(url As String, extractFolder As String, backupFolder As String, localZipPath As String, token As Threading.CancellationToken) As Task(Of Boolean)
+        Dim zipOpened As Boolean = False
         Try
             ' Stays True when extractFolder is missing, empty, or holds only the support folder.
             ' Any other subfolder sets it False and skips extraction.
@@ -166,6 +177,7 @@ Public Class frmDownLoadContent
                     ' FileMode.Create truncates any earlier archive of the same name before the
                     ' download begins.
                     Using zipStream As FileStream = New FileStream(downloadedZipPath, FileMode.Create, FileAccess.Write, FileShare.None)
+                        zipOpened = True
                         Using responseStream As Stream = Await response.Content.ReadAsStreamAsync(token)
                             ' A VB array bound is the upper index, so this buffer holds 8193
                             ' bytes. The reads use buffer.Length, so they stay consistent.
@@ -248,7 +260,7 @@ Public Class frmDownLoadContent
             MessageBox.Show("Download was canceled.", "Canceled", MessageBoxButtons.OK, MessageBoxIcon.Warning)
 
             ' Removes the partial archive so it cannot be kept as a backup.
-            If File.Exists(localZipPath) Then File.Delete(localZipPath)
+            If zipOpened AndAlso File.Exists(localZipPath) Then File.Delete(localZipPath)
             Return False
         Catch ex As Exception
             m_MainForm.logit("[Downloader] [ERROR] Task failed: " & ex.Message, ixdevio.lorvitroMessage.eSeverity.FATAL, False)
@@ -256,7 +268,7 @@ Public Class frmDownLoadContent
 
             ' Also runs when the download finished but extraction failed, so the whole archive is
             ' removed too.
-            If File.Exists(localZipPath) Then File.Delete(localZipPath)
+            If zipOpened AndAlso File.Exists(localZipPath) Then File.Delete(localZipPath)
             Return False
         End Try
     End Function
