@@ -13,6 +13,7 @@ Public Class frmDownLoadContent
     Private m_DateStamp As String
     Private m_MainForm As frmShow
     Private cts As CancellationTokenSource
+    Private m_Running As Boolean
 
     Public Sub New(zipName As String, dateStamp As String, mainForm As frmShow)
         Try
@@ -39,12 +40,17 @@ Public Class frmDownLoadContent
     End Sub
 
     ''' <summary>
-    ''' Closing the form while a download runs cancels it before the token source is disposed.
+    ''' Closing the form while a download runs cancels it and keeps the form open; OnShown closes
+    ''' it once the task ends, and only then is the token source disposed.
     ''' </summary>
     Protected Overrides Sub OnFormClosing(e As FormClosingEventArgs)
         MyBase.OnFormClosing(e)
         If Me.cts IsNot Nothing Then
             If Not Me.cts.IsCancellationRequested Then Me.cts.Cancel()
+            If m_Running Then
+                e.Cancel = True
+                Return
+            End If
             Me.cts.Dispose()
         End If
     End Sub
@@ -86,7 +92,9 @@ Public Class frmDownLoadContent
             Dim url As String = ShowRepository.WebUrl("https://downloads.example/musicshow/content/" & Me.m_ZipName)
             ' A false result means the user has already seen a message box about the cancel or the
             ' error.
+            m_Running = True
             Dim success As Boolean = Await DownloadAndExtractAsync(url, finalExtractFolder, MUSICSHOWSUPPORTCONTENT, localDestPath, Me.cts.Token)
+            m_Running = False
 
             If success Then
                 Me.m_MainForm.logit("[Downloader] Download completed successfully. Closing form.", ixdevio.lorvitroMessages.lorvitroMessage.eSeverity.msInfo, False)
@@ -102,12 +110,14 @@ Public Class frmDownLoadContent
         Catch ex As Exception
             Me.m_MainForm.logit("[Downloader] Fatal exception in OnShown: " & ex.Message, ixdevio.lorvitroMessages.lorvitroMessage.eSeverity.msError, False)
             WriteCrashFallback("downloader_init_crash.txt", "Constructor Exception: " & ex.ToString())
+            m_Running = False
             Me.DialogResult = DialogResult.Cancel
             Me.Close()
         End Try
     End Sub
 
     Private Async Function DownloadAndExtractAsync(url As String, extractFolder As String, backupFolder As String, localZipPath As String, token As CancellationToken) As Task(Of Boolean)
+        Dim zipOpened As Boolean = False
         Try
             Dim isFreshInstall As Boolean = True
             ' The workspace counts as a fresh install when the extract folder is missing, empty,
@@ -139,6 +149,7 @@ Public Class frmDownLoadContent
 
                     ' FileMode.Create truncates any earlier backup with the same name.
                     Using targetStream As FileStream = New FileStream(localZipPath, FileMode.Create, FileAccess.Write, FileShare.None)
+                        zipOpened = True
                         Using contentStream As Stream = Await response.Content.ReadAsStreamAsync()
 
                             ' A VB array bound is the upper index, so this buffer holds 8193
@@ -235,14 +246,14 @@ Public Class frmDownLoadContent
             Me.m_MainForm.logit("[Downloader] Task canceled by user.", ixdevio.lorvitroMessages.lorvitroMessage.eSeverity.msWarn, False)
             MessageBox.Show("Download was canceled.", "Canceled", MessageBoxButtons.OK, MessageBoxIcon.Warning)
             ' The partial or unused zip is removed so no truncated backup is left behind.
-            If File.Exists(localZipPath) Then File.Delete(localZipPath)
+            If zipOpened AndAlso File.Exists(localZipPath) Then File.Delete(localZipPath)
             Return False
 
         Catch ex As Exception
             Me.m_MainForm.logit("[Downloader] [ERROR] Task failed: " & ex.Message, ixdevio.lorvitroMessages.lorvitroMessage.eSeverity.msError, False)
             MessageBox.Show("Failed to download sample content:" & vbCrLf & ex.Message, "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
             ' The same cleanup runs on any other failure.
-            If File.Exists(localZipPath) Then File.Delete(localZipPath)
+            If zipOpened AndAlso File.Exists(localZipPath) Then File.Delete(localZipPath)
             Return False
         End Try
     End Function
