@@ -44,6 +44,8 @@ Public Class frmHeliosConfig
     End Sub
 
     Private Sub logger_Term()
+        RemoveHandler Application.ThreadException, AddressOf Global_ThreadException_Handler
+        RemoveHandler AppDomain.CurrentDomain.UnhandledException, AddressOf Global_UnhandledException_Handler
 
         'trace
         logit("terminating logger")
@@ -390,6 +392,7 @@ Public Class frmHeliosConfig
         ' Retrieve the loaded entity from the supported file collection using the display name.
         Dim HeliosItem = showcontrol.showsupport.HeliosFiles(ILDAItem.Display)
         logit(HeliosItem.Status)
+        ildaconfig = If(TryCast(HeliosItem.LoadedObject, clsILDA.Helios), New clsILDA.Helios With {.ILDA = ILDAItem.FullPath})
 
         lblconfigfile.Text = HeliosItem.File
 
@@ -532,6 +535,8 @@ Public Class frmHeliosConfig
         With ildaconfig
 
             LabelILDA.Text = "ILDA: " & .ILDA
+            tbscale.Text = .Scale.ToString
+            tbloop.Text = .Loop.ToString
             tbscanrate.Text = .TargetScannerPpsRate.ToString
             tbcolorchangedwellpointcount.Text = .ColorChangeDwellPointCount.ToString
             tbcornerdwellpointcount.Text = .CornerDwellPointCount.ToString
@@ -604,6 +609,7 @@ Public Class frmHeliosConfig
         ' The config is committed before the message is built, so a commit exception stops the
         ' save without showing a message.
         clsShowSupport.Current.HeliosFiles.Commit(ildaconfig)
+        newfile = ildaconfig.XMLFile
 
         'update the form with save text
         Dim msg As String = "Configuration file for " & filepart(ildaconfig.ILDA, True) & " saved to" & vbNewLine & vbTab & newfile
