@@ -81,6 +81,7 @@ Public Class frmRange
       Case 0 ' Start
         If e.Button = MouseButtons.Right Then
           Dim menu As New ContextMenuStrip
+          AddHandler menu.Closed, Sub() Me.BeginInvoke(New Action(AddressOf menu.Dispose))
           menu.Items.Add("Insert Range", Nothing, Sub() Menu_Insert(e.RowIndex))
           ' At least one range must remain, so delete is offered only when there are two or more.
           menu.Items.Add("Delete Range", Nothing, Sub() Menu_Delete(e.RowIndex)).Enabled = (EditableRanges.Count > 1)
