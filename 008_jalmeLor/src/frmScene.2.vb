@@ -116,6 +116,8 @@ Public Class frmScene
     Private Sub logger_Term()
         ' Logged before Term so the message is still sent.
         logit("terminating logger")
+        RemoveHandler Application.ThreadException, AddressOf Global_ThreadException_Handler
+        RemoveHandler AppDomain.CurrentDomain.UnhandledException, AddressOf Global_UnhandledException_Handler
 
         ' Failures while stopping the logger are ignored so that closing the form is never
         ' blocked.
@@ -433,7 +435,7 @@ Public Class frmScene
         Select Case True
             ' Select Case True takes the first matching case. Rows outside START through END, such
             ' as PRE and POST, return without showing a menu.
-            Case clickedRowIdx = startdelayrow Or clickedRowIdx = enddelayrow
+            Case (clickedRowIdx = startdelayrow AndAlso startdelayrow > 0) Or (clickedRowIdx = enddelayrow AndAlso enddelayrow > 0)
                 cmsElapsedCell.Items.Add("Edit Delay Time", Nothing, Sub(a, ea) DelayCell_Edit()).Enabled = True
                 ' Delay rows list Delete but keep it disabled, so the START/END delay structure
                 ' cannot be removed from here.
@@ -490,6 +492,7 @@ Public Class frmScene
         Else
             editorsource.HeliosSupport = False
         End If
+        isDirty = True
 
     End Sub
 
