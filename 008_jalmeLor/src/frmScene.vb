@@ -81,6 +81,8 @@ Public Class frmScene
     ''' </summary>
     Private Sub logger_Term()
         logit("terminating logger")
+        RemoveHandler Application.ThreadException, AddressOf Global_ThreadException_Handler
+        RemoveHandler AppDomain.CurrentDomain.UnhandledException, AddressOf Global_UnhandledException_Handler
         Try
             If logger IsNot Nothing Then logger.Term()
         Catch ex As Exception
@@ -477,7 +479,7 @@ Public Class frmScene
 
     ''' <summary>
     ''' The order of the tests matters. The delay-row test runs first, so a right-click on a start
-    ''' or end delay row opens the delay notice whatever the column. Header clicks (row -1) on
+    ''' or end delay row opens the delay notice in any column but elapsed. Header clicks (row -1) on
     ''' device columns open the column menu: Mono raises only ColumnHeaderMouseClick for them, Windows
     ''' both events, which show the one menu. Device cells under an empty header get no menu.
     ''' </summary>
@@ -486,7 +488,7 @@ Public Class frmScene
             ' Store the right-clicked cell coordinates
             clickedColIdx = e.ColumnIndex
             clickedRowIdx = e.RowIndex
-            If clickedRowIdx = startdelayrow Or clickedRowIdx = enddelayrow Then
+            If (clickedRowIdx = startdelayrow Or clickedRowIdx = enddelayrow) AndAlso clickedColIdx <> ELAPSEDCOL Then
                 'contextual menu for delay cells
                 Build_cmsdelaycell()
             ElseIf clickedRowIdx = ROWCOL AndAlso clickedColIdx >= DEV1COL AndAlso clickedColIdx <= DEV12COL Then
@@ -564,7 +566,7 @@ Public Class frmScene
         Dim colidx As Integer = clickedColIdx - DEV1COL + 1
         Dim aDevice As Device = ShowRepository.Current.GetDevice(editorsource.GetColumnDeviceName(colidx), False)
         ' Nothing to delete when the scene has no cues or none for this column's device.
-        If aScene.ShowCues Is Nothing OrElse Not aScene.ShowCues.ContainsDevice(aDevice.EntityName) Then Exit Sub
+        If aDevice Is Nothing OrElse aScene.ShowCues Is Nothing OrElse Not aScene.ShowCues.ContainsDevice(aDevice.EntityName) Then Exit Sub
 
         'delete value in devicecue from the datasource, which will update the object.devicecuelist etc
         aScene.ShowCues.Devicecue_RemoveByDevicename(aDevice.EntityName)
@@ -587,6 +589,7 @@ Public Class frmScene
 
         Dim aScene As Scenes.ScenesEntry = sceneBindingList.Item(clickedRowIdx)
         Dim aDevice As Device = ShowRepository.Current.GetDevice(editorsource.GetColumnDeviceName(colidx), True)
+        If aDevice Is Nothing Then Exit Sub
         If aScene.ShowCues.ContainsDevice(aDevice.EntityName) Then
             devicecue = aScene.ShowCues.DevicecueByDeviceName(aDevice.EntityName)
         Else
