@@ -485,14 +485,18 @@ Partial Public Class frmShow
             End If
 
             If keyData = Keys.PageDown Then
-                _sceneindex += 1
-                Scene_Manage()
+                If _sceneindex < _SceneList.Scenes.Count Then
+                    _sceneindex += 1
+                    SceneList_Manage()
+                End If
                 Return True
             End If
 
             If keyData = Keys.PageUp Then
-                _sceneindex -= 1
-                Scene_Manage()
+                If _sceneindex > 1 Then
+                    _sceneindex -= 1
+                    SceneList_Manage()
+                End If
                 Return True
             End If
         End If
@@ -581,7 +585,9 @@ Partial Public Class frmShow
                 Using g As Graphics = Graphics.FromImage(bm)
                     g.CopyFromScreen(.Snap.point, New Point(0, 0), .Snap.size)
                 End Using
+                Dim oldImage As Image = PictureBox.Image
                 PictureBox.Image = bm
+                If oldImage IsNot Nothing Then oldImage.Dispose()
             End If
 
             Dim sPos As String = Nothing
