@@ -116,6 +116,8 @@ Partial Public Class frmShow
                 btnsongRestart.Visible = False
                 btnsongResume.Visible = False
                 _sceneindex = -2
+                _elapsedcurrent = Nothing
+                Timer_Elapsed.Enabled = True
                 Timer_Song.Enabled = True
 
             ' Resume keeps the _sceneindex left by Stop, so playback continues from where it
@@ -124,14 +126,16 @@ Partial Public Class frmShow
                 btnsongStop.Visible = True
                 btnsongRestart.Visible = False
                 btnsongResume.Visible = False
+                Timer_Elapsed.Enabled = True
                 Timer_Song.Enabled = True
 
             Case eSongCommand.scStop
                 btnsongRestart.Visible = True
                 btnsongResume.Visible = True
                 btnsongStop.Visible = False
-                ' Stopping halts only the song timer. Timer_Elapsed keeps running, so the elapsed
-                ' label keeps counting.
+                ' Stopping halts the song timer and Timer_Elapsed, so the elapsed label holds its
+                ' position.
+                Timer_Elapsed.Enabled = False
                 Timer_Song.Enabled = False
                 countdown.Request_Command_AppStop(False)
                 sheet.Request_Sheet(lorvitroComm_Sheet.eSheetAction.saStop)
