@@ -121,7 +121,7 @@ Partial Public Class frmShow
         For Each server In servers
             ' Any state other than running gets the prompt, including a client that never left
             ' initializing. OK skips that client and goes on; Cancel closes the form.
-            If server.Value.State <> lorvitroIPC.eState.eRunning Then
+            If server.Value Is Nothing OrElse server.Value.State <> lorvitroIPC.eState.eRunning Then
                 Dim answer As DialogResult = MessageBox.Show(Me, server.Key & " failed to initialize, continue or cancel?", "Initialization Error", MessageBoxButtons.OKCancel)
 
                 If answer = DialogResult.Cancel Then
