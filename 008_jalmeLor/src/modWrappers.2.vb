@@ -86,6 +86,7 @@ Public Module modWrappers
         ''' </summary>
         Public Sub CreateNew(ByVal name As String, ByVal length As Integer) Implements IEditorSource.CreateNew
             _sceneList = New clsSceneList() With {.Name = name}
+            _trackedList = Nothing
             _sceneList.Create(length)
         End Sub
 
@@ -266,6 +267,7 @@ Public Module modWrappers
         ''' </summary>
         Public Sub CreateNew(ByVal title As String, ByVal length As Integer) Implements IEditorSource.CreateNew
             _scene = New clsScene() With {.Name = title}
+            _trackedList = Nothing
             _scene.Create()
         End Sub
 
@@ -434,6 +436,7 @@ Public Module modWrappers
 
         Public Sub CreateNew(ByVal title As String, ByVal length As Integer) Implements IEditorSource.CreateNew
             _song = New clsSong() With {.Name = title}
+            _trackedList = Nothing
             ' Replaces the wrapped song with a new one of the given length. The previous song is
             ' not committed.
             _song.Create(length)
@@ -629,6 +632,7 @@ Public Module modWrappers
         ''' </summary>
         Public Sub CreateNew(ByVal title As String, ByVal length As Integer) Implements IEditorSource.CreateNew
             _master = New T() With {.Name = title}
+            _trackedList = Nothing
         End Sub
 
         ''' <summary>
