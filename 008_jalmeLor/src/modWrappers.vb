@@ -214,6 +214,7 @@ Public Module modWrappers
         Public Sub SetColumnDeviceName(slot As Integer, deviceName As String) Implements IEditorSource.SetColumnDeviceName
             If _config.SceneList Is Nothing Then
                 _config.SceneList = New ixdevio.SceneList
+                _config.SceneList.Create(CStr(8), 6)
             End If
 
             Dim newcue As New ixdevio.SlotCue With {
