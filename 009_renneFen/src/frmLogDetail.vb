@@ -129,6 +129,6 @@ Public Class frmLogDetail
         Controls.Add(pnlButtons)
 
         ' Ensure close button stays right-aligned if form resizes (even if resize disabled, good safety)
-        AddHandler Me.Resize, Sub(s, e) btnClose.Location = New Point(Me.ClientSize.Width - 110, 7)
+        AddHandler Me.Resize, Sub(s, e) btnClose.Location = New Point(pnlButtons.ClientSize.Width - 110, 7)
     End Sub
 End Class
