@@ -267,7 +267,7 @@ Public Class frmdmx
     End Sub
 
     Private Sub SendResponse(responseText As String, senderName As String)
-        If Not String.IsNullOrEmpty(responseText) Then
+        If Not String.IsNullOrEmpty(responseText) AndAlso djslcomm_dmx IsNot Nothing Then
             logit("response requested from:" & senderName)
 
             'respond message
@@ -397,14 +397,14 @@ Public Class frmdmx
     End Sub
 
     Private Sub Buttonconfigload_Click(sender As Object, e As EventArgs) Handles Buttonconfigload.Click
-        ' dmxconfig is replaced before the IsLoaded check, so after a failed load the new object
-        ' is still the one used by the ILDA button and saved on close; only the button setup is
-        ' skipped.
-        dmxconfig = New clsDMXConfig(String.Empty)
-        If Not dmxconfig.IsLoaded Then
+        ' dmxconfig is replaced only after the IsLoaded check succeeds, so after a failed load the
+        ' previous config stays in use by the scene and ILDA buttons and is saved on close.
+        Dim newconfig As New clsDMXConfig(String.Empty)
+        If Not newconfig.IsLoaded Then
             logit("device control/presets not loaded", lorvitroMessage.eSeverity.warning)
             Exit Sub
         Else
+            dmxconfig = newconfig
             logit("loaded " + Me.dmxconfig.XMLFile, lorvitroMessage.eSeverity.information)
         End If
         Me.dmxconfig.Initialize_Buttons(Me.gbscenes)
