@@ -397,7 +397,7 @@ Public Class frmdmx
 
     Private Sub SendResponse(responseText As String, senderName As String)
 
-        If Not String.IsNullOrEmpty(responseText) Then
+        If Not String.IsNullOrEmpty(responseText) AndAlso djslcomm_dmx IsNot Nothing Then
 
             logit("response requested from:" & senderName)
             djslcomm_dmx.Respond_Message(New lorvitroComm.rsMessage(responseText), senderName)
@@ -647,7 +647,7 @@ Public Class frmdmx
 
         'save settings
         My.Settings.FormPoint = Me.Location
-        My.Settings.DMXConfig = DMXRepository.Current.DMXConfig.EntityName
+        If dmxrepo IsNot Nothing Then My.Settings.DMXConfig = DMXRepository.Current.DMXConfig.EntityName
 
         My.Settings.Save()
 
@@ -683,9 +683,13 @@ Public Class frmdmx
 
         Me.djslcomm_dmx.SetVerboseButtonState(Me.Buttonv, False)
 
-        enttec_Init()
+        If dmxrepo IsNot Nothing Then
 
-        logit(dmxrepo.Status)
+            enttec_Init()
+
+            logit(dmxrepo.Status)
+
+        End If
 
     End Sub
 
