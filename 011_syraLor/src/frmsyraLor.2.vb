@@ -224,7 +224,7 @@ Public Class frmsyraLor
     End Sub
 
     Private Sub SendResponse(responseText As String, senderName As String) 'centralize how we do responses (in case we ever want to change it
-        If Not String.IsNullOrEmpty(responseText) Then logit("response requested from:" & senderName) : djslcomm_countdown.Respond_Message(New djslComm.rsMessage(responseText), senderName)
+        If Not String.IsNullOrEmpty(responseText) AndAlso djslcomm_countdown IsNot Nothing Then logit("response requested from:" & senderName) : djslcomm_countdown.Respond_Message(New djslComm.rsMessage(responseText), senderName)
     End Sub
 
     'application specific command Routines 
@@ -417,7 +417,12 @@ Public Class frmsyraLor
     Private Sub Service_UserCommand_CountDown(command As String)
         ' Everything after the "COUNTDOWN:" prefix must be a number. "COUNTDOWN:90" gives 90. CInt
         ' rounds halves to even ("12.5" gives 12) and throws on non-numeric text.
-        _value = CInt(command.Remove(0, ("COUNTDOWN:").Length))
+        Try
+            _value = CInt(command.Remove(0, ("COUNTDOWN:").Length))
+        Catch ex As Exception When TypeOf ex Is InvalidCastException OrElse TypeOf ex Is OverflowException
+            logit("invalid countdown value:" & command, djslMessage.eSeverity.Warning)
+            Exit Sub
+        End Try
         ' A negative step marks a countdown. Display relies on that sign to choose the warning
         ' colours.
         _incr = -0.25
