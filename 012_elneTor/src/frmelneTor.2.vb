@@ -162,6 +162,8 @@ Public Class frmelneTor
 		End If
 		Select Case cmd.Command
 			Case lorvitroComm.eStdCommand.exit
+				SendResponse(responsetext, senderName)
+				responsetext = ""
 				Service_Command_Exit()
 			Case lorvitroComm.eStdCommand.status
 				Service_Command_Status()
@@ -501,6 +503,7 @@ Public Class frmelneTor
 				' All eight relays are switched off before the connected instance is replaced. A
 				' new HIDRelay is then created, and WithEvents rewires its handlers.
 				Me.Service_Switch(New clsUSBRelay8Cue("0,0,0,0,0,0,0,0"))
+				HIDRelay.Close()
 				HIDRelay = New HIDRelay()
 			End If
 			' When no device was connected, the existing instance is started on the selected name
@@ -536,6 +539,10 @@ Public Class frmelneTor
 		' connected device.
 		If HIDRelay Is Nothing OrElse Not HIDRelay.IsConnected Then
 			logit("switch command ignored - no device connected", lorvitroMessage.eSeverity.CriticalError)
+			Exit Sub
+		End If
+		If switchcue Is Nothing Then
+			logit("switch command ignored - no relay cue", lorvitroMessage.eSeverity.Warning)
 			Exit Sub
 		End If
 		' IntVal is the eight-bit relay pattern that led() decodes bit by bit.
