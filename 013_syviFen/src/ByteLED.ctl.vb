@@ -60,8 +60,8 @@ Public Class ByteLED
     '***************************************************
     '| Dimensions
     '***************************************************
-    Const m_def_Height = 2235
-    Const m_def_Width = 270
+    Const m_def_Height = 143
+    Const m_def_Width = 43
 
     Public Shared Function CreateInstance() As ByteLED
         Return New ByteLED()
@@ -249,6 +249,7 @@ Public Class ByteLED
         iPower = 7
         For i = iPower To 0 Step -1
             nTemp = CInt(2 ^ i)
+            If (cintValue And nTemp) Then shpLED(i).SetOn() Else shpLED(i).SetOff()
         Next i
 
         'Update the numeric value
@@ -314,6 +315,11 @@ Public Class ByteLED
                           eventArgs.X <= uc.Left + uc.Width And _
                           eventArgs.Y >= uc.Top And _
                           eventArgs.Y <= uc.Top + uc.Height Then
+                            If uc.Value = 0 Then
+                                uc.SetOn()
+                            Else
+                                uc.SetOff()
+                            End If
                             ' Leaving the loop here keeps uc pointing at the LED under the cursor.
                             ' Otherwise uc is cleared before the next control is checked.
                             Exit For
