@@ -212,7 +212,9 @@ Public Class ucButton
 
         ' Set the region of the control to this ellipse (anything outside
         ' the ellipse will be clipped and thus invisible)
+        Dim oldRegion As Region = Me.Region
         Me.Region = New Region(p)
+        If oldRegion IsNot Nothing Then oldRegion.Dispose()
 
         ' Determine fill color of the control
         Dim c As Color
@@ -311,6 +313,8 @@ Public Class ucButton
                 pe.Graphics.DrawString(_caption, _font, brush, x0, y0)
             End Using
         End If
+
+        p.Dispose()
 
     End Sub
 
