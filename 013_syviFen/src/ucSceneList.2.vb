@@ -206,13 +206,14 @@ Public Class ucSceneList
 
     Public Sub SelectScene(elapsed As Double)
 
-        ' An unknown elapsed value changes nothing. When the value is found, _raise is left False
+        ' An unknown elapsed value changes nothing. When the value is found, _raise is restored
         ' afterwards.
         If _elapsedtoindex.ContainsKey(elapsed) Then
+            Dim prevraise As Boolean = _raise
             _raise = False
             ListView.Items(_elapsedtoindex(elapsed)).Selected = True
             ListView.Items(_elapsedtoindex(elapsed)).EnsureVisible()
-            _raise = False
+            _raise = prevraise
         End If
 
     End Sub
