@@ -114,9 +114,9 @@ Public Class ucSet
 
         Next
 
-        ' Unless some entry has Order -1, 0 is not a key, so this selects whatever row _index
-        ' already points at.
-        SelectSong(0)
+        ' Start from the first row of the new set. With no rows there is nothing to select.
+        _index = 0
+        If ListView.Items.Count > 0 Then SelectSong()
 
         _raise = True
 
@@ -131,6 +131,7 @@ Public Class ucSet
         If _raise Then
 
             For Each lvl As ListViewItem In ListView.SelectedItems
+                _index = lvl.Index
                 If lvl.Index + 1 <> prev Then
                     prev = lvl.Index + 1
                     RaiseEvent SongChange(lvl.Index)
