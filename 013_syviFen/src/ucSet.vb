@@ -107,7 +107,7 @@ Public Class ucSet
             _lvi.SubItems.Add(_nextaccordto)
             ListView.Items.Add(_lvi)
         Next
-        SelectSong(0)
+        If ListView.Items.Count > 0 Then SelectSong(0)
         _raise = True
     End Sub
 
@@ -117,6 +117,7 @@ Public Class ucSet
         Static _curindex As Integer
         If _raise Then
             For Each _ListViewItem As ListViewItem In ListView.SelectedItems
+                _index = _ListViewItem.Index
                 ' Reselecting the row that raised last time does not raise again.
                 If _ListViewItem.Index + 1 = _curindex Then
                     ' skip
