@@ -191,7 +191,7 @@ Public Class frmChord
     End Sub
     Private Sub SendResponse(ByVal responseText As String, ByVal senderName As String)
         ' An empty text means no response was requested, so nothing is sent.
-        If Not String.IsNullOrEmpty(responseText) Then
+        If Not String.IsNullOrEmpty(responseText) AndAlso Me.djslComm_Chord IsNot Nothing Then
             Me.logit("response requested from:" & senderName)
             Me.djslComm_Chord.Respond_Message(New lorvitroComm.rsMessage(responseText), senderName)
         End If

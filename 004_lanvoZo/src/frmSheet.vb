@@ -223,7 +223,7 @@ Public Class frmSheet
 
     Private Sub SendResponse(responseText As String, senderName As String)
         ' An empty text means no response was requested, so nothing is sent.
-        If Not String.IsNullOrEmpty(responseText) Then
+        If Not String.IsNullOrEmpty(responseText) AndAlso djslcomm_sheet IsNot Nothing Then
 
             logit("response requested from:" & senderName)
             djslcomm_sheet.Respond_Message(New lorvitroComm.rsMessage(responseText), senderName)
