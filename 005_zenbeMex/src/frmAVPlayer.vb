@@ -118,7 +118,7 @@ Public Class frmAVPlayer
     ''' An empty text sends nothing, so only requests with RespReq set get a reply.
     ''' </summary>
     Private Sub SendResponse(ByVal responseText As String, ByVal senderName As String)
-        If Not String.IsNullOrEmpty(responseText) Then
+        If Not String.IsNullOrEmpty(responseText) AndAlso djslcomm_avp IsNot Nothing Then
             logit("response requested from:" & senderName)
             djslcomm_avp.Respond_Message(New lorvitroComm.rsMessage(responseText), senderName)
         End If
@@ -761,8 +761,8 @@ Public Class frmAVPlayer
                 .WMPPlayState = lorvitroComm.eMediaState.paused
             End If
             ' Iif(False, -1, 0) is 0 and Iif(True, -1, 0) is -1. A visible still therefore gives
-            ' CBool(0) = False, and a hidden still gives CBool(-1) = True.
-            .WMPVisible = CBool([Iif](imgstill.Visible, [Iif](False, -1, 0), [Iif](True, -1, 0)))
+            ' CBool(-1) = True, and a hidden still gives CBool(0) = False.
+            .WMPVisible = CBool([Iif](imgstill.Visible, [Iif](True, -1, 0), [Iif](False, -1, 0)))
         End With
         djslcomm_avp.Respond_Media(mediarsp, "*")
     End Sub
