@@ -247,7 +247,7 @@ Public Class frmHelios
     End Sub
 
     Private Sub SendResponse(responseText As String, senderName As String)
-        If Not String.IsNullOrEmpty(responseText) Then
+        If Not String.IsNullOrEmpty(responseText) AndAlso djslcomm_helios IsNot Nothing Then
             logit("response requested from:" & senderName)
             djslcomm_helios.Respond_Message(New lorvitroComm.rsMessage(responseText), senderName)
         End If
@@ -513,7 +513,7 @@ Public Class frmHelios
     End Sub
 
     Private Sub SaveDACFramesAsCSV(dacframeslist As List(Of HeliosDac.HeliosPoint()), Optional ifile As String = "")
-        If ifile = "" Then ifile = "dacframes_" & Now.ToString("yyMMddhhmmss")
+        If ifile = "" Then ifile = "dacframes_" & Now.ToString("yyMMddHHmmss")
         Dim _MusicShow As New clsMusicShow
         Dim csvlines As New List(Of String)
         Dim frameindex As Integer = 0

@@ -279,7 +279,7 @@ Friend Class frmrenneFen
         End If
     End Sub
     Private Sub SendResponse(responseText As String, senderName As String)
-        If Not String.IsNullOrEmpty(responseText) Then
+        If Not String.IsNullOrEmpty(responseText) AndAlso djslcomm_log IsNot Nothing Then
             Logit("response requested from:" & senderName)
             djslcomm_log.Respond_Message(New lorvitroComm.rsMessage(responseText), senderName)
         End If
@@ -941,7 +941,7 @@ Friend Class frmrenneFen
 
     End Sub
     Private Sub Save_Log()
-        Dim filespec As String = _messages.SaveAsCSV(clsMusicShow.MUSICSHOWLOGS & "log_" & Now().ToString("yyyyMMdd_hhmmss") & ".csv")
+        Dim filespec As String = _messages.SaveAsCSV(clsMusicShow.MUSICSHOWLOGS & "log_" & Now().ToString("yyyyMMdd_HHmmss") & ".csv")
         MessageBox.Show("log saved to " & filespec, "Log Saved")
     End Sub
     ''' <summary>
