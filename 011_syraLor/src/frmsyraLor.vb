@@ -230,7 +230,7 @@ Public Class frmsyraLor
     End Sub
 
     Private Sub SendResponse(responseText As String, senderName As String)
-        If Not String.IsNullOrEmpty(responseText) Then
+        If Not String.IsNullOrEmpty(responseText) AndAlso djslcomm_countdown IsNot Nothing Then
             logit("response requested from:" & senderName)
             djslcomm_countdown.Respond_Message(New rsMessage(responseText), senderName)
         End If
@@ -577,11 +577,16 @@ Public Class frmsyraLor
     End Sub
 
     Private Sub Service_UserCommand_CountDown(ByVal command As String)
-        _currentMode = "COUNTDOWN:"
         ' The text after the prefix must be numeric or CDbl throws. CDbl reads it with the current
         ' culture, unlike the invariant parsing in synchronize. Example: "COUNTDOWN:90" starts at
         ' 90 seconds.
-        _initialCountDownSeconds = CDbl(command.Remove(0, "COUNTDOWN:".Length))
+        Try
+            _initialCountDownSeconds = CDbl(command.Remove(0, "COUNTDOWN:".Length))
+        Catch ex As Exception When TypeOf ex Is InvalidCastException OrElse TypeOf ex Is OverflowException
+            logit("invalid countdown value:" & command, severity:=ixdevio.lorvitroMessages.lorvitroMessage.eSeverity.msWarn)
+            Exit Sub
+        End Try
+        _currentMode = "COUNTDOWN:"
         _value = _initialCountDownSeconds
 
         ' A negative _incr makes Display use the countdown colours and makes the tick subtract
