@@ -197,6 +197,8 @@ Public Class frmelneTor
         If cmd.RespReq Then response = "request command " & cmd.Command.ToString & " received"
         Select Case cmd.Command
             Case lorvitroComm.eStdCommand.cExit
+                SendResponse(response, sendername)
+                response = ""
                 Service_Command_Exit()
 
             Case lorvitroComm.eStdCommand.cStatus
@@ -634,6 +636,7 @@ Public Class frmelneTor
             ' An eight-zero 8-channel cue goes to the board before a new HIDRelay replaces the
             ' connected one.
             Service_Switch(New USBRelay8Cue("0,0,0,0,0,0,0,0")) 'reset relay
+            HIDRelay.Close()
             HIDRelay = New HIDRelay()
         End If
 
