@@ -237,6 +237,7 @@ Partial Public Class ENTTEC : Inherits lorvitroBase : Implements IDisposable
   Private _IsReady As Boolean
   Private _lastApiResult As Integer
   Private _threading As Boolean
+  Private _senderThread As Thread
   Private _includeBufferInStatus As Boolean = True
 
   Public Sub New()
@@ -369,9 +370,13 @@ Partial Public Class ENTTEC : Inherits lorvitroBase : Implements IDisposable
 
       ' Cleared before FT_Close so the send loop leaves at its next check.
       _IsOpen = False
+      If _senderThread IsNot Nothing Then
+        _senderThread.Join()
+        _senderThread = Nothing
+      End If
 
-      _lastApiResult = FT_Close(_handle)
       _lastApiResult = FT_ResetDevice(_handle)
+      _lastApiResult = FT_Close(_handle)
 
     End If
   End Sub
@@ -470,15 +475,21 @@ Partial Public Class ENTTEC : Inherits lorvitroBase : Implements IDisposable
       Return
     End If
 
+    If _IsOpen Then Close(False)
+
     _device = deviceIndex
     _threading = wThread
 
     'step 2
     _lastApiResult = FT_OpenByIndex(deviceIndex, _handle)
 
-    ' Each driver result is logged and kept in _lastApiResult, and the steps go on whatever it
-    ' returns.
+    ' Each driver result is logged and kept in _lastApiResult. After the open, the steps go on
+    ' whatever it returns.
     Push("open: ft_openbyindex status(" & DirectCast(_lastApiResult, FT_Status).ToString & ") handle(" & _handle.ToString & ")", lorvitroMessages.lorvitroMessage.eSeverity.msInfo)
+    If _lastApiResult <> FT_Status.Ok Then
+      RaiseEvent OpenError("device " & deviceIndex.ToString & " could not be opened")
+      Return
+    End If
     ' Reset the USB device (from original example, seemingly unnecessary)
     _lastApiResult = FT_ResetDevice(_handle)
     Push("open: ft_resetdevice status(" & DirectCast(_lastApiResult, FT_Status).ToString & ")", lorvitroMessages.lorvitroMessage.eSeverity.msInfo)
@@ -516,6 +527,7 @@ Partial Public Class ENTTEC : Inherits lorvitroBase : Implements IDisposable
       ' A new Thread is a foreground thread by default, so the process keeps running until _IsOpen
       ' turns False. Without wThread, nothing in this class sends frames.
       Dim write As New Thread(New ThreadStart(AddressOf WriteDMX))
+      _senderThread = write
       write.Start()
     End If
 
