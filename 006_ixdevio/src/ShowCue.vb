@@ -317,7 +317,7 @@ Public MustInherit Class ShowCue
         Dim valid As Boolean = False
         Select Case validatetype
             Case eValidateType.Shallow
-                If Not ShowRepository.Current.ExistsDeviceEntry(DeviceName) Then
+                If ShowRepository.Current Is Nothing OrElse Not ShowRepository.Current.ExistsDeviceEntry(DeviceName) Then
                     msgs.Store($"Device '{DeviceName}' failed shallow validation, does not exist.", lorvitroMessages.lorvitroMessage.eSeverity.msError)
                 Else
                     Dim dvc As Device = ShowRepository.Current.GetDevice(DeviceName, False)
