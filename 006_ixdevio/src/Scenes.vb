@@ -428,16 +428,18 @@ Imports System.Xml.Serialization
           _whole = Math.Floor(elapsedtime)
           _fraction = elapsedtime - _whole
           ' A fraction of exactly zero is kept, so whole keys such as the markers -2 or 32768 pass
-          ' through unchanged. Any fraction above 0.5 becomes 0.75, so 3.1 gives 3.25 and 3.8
-          ' gives 3.75.
+          ' through unchanged. A fraction above 0.75 goes on to the next whole number, so 3.1 gives
+          ' 3.25 and 3.8 gives 4.
           Select Case _fraction
                Case 0
                Case Is <= 0.25
                     _fraction = 0.25
                Case Is <= 0.5
                     _fraction = 0.5
-               Case Else
+               Case Is <= 0.75
                     _fraction = 0.75
+               Case Else
+                    _fraction = 1
           End Select
           elapsedtime = _whole + _fraction
 

@@ -162,10 +162,11 @@ Public Class ShowCues
     Public Sub Devicecue_Update(devicecue As ShowCue)
         If devicecue IsNot Nothing Then
             ' Slot 0 means unassigned. SlotNextAvail returns 0 when all twelve slots are
-            ' taken, and then the cue is stored under slot 0.
+            ' taken, and then the cue is not stored.
             If devicecue.Slot = 0 Then
                 devicecue.Slot = SlotNextAvail()
             End If
+            If devicecue.Slot = 0 Then Exit Sub
             ' A cue already in the slot is replaced, whatever device it belongs to.
             If _deviceCues.ContainsKey(devicecue.Slot) Then
                 _deviceCues(devicecue.Slot) = devicecue

@@ -123,9 +123,9 @@ Public Class USBRelay4Cue : Inherits ShowCue
   Public Overrides ReadOnly Property CommandString As String
     Get
       Dim result As String = String.Empty
-      ' Switches are sent highest first, so only SW1 on gives "Show|0,0,0,1". Any action other
-      ' than Show sends an empty string.
-      If Action = eCueAction.Show Then result = $"{Action.ToString}|{Convert.ToInt32(SW4).ToString},{Convert.ToInt32(SW3).ToString},{Convert.ToInt32(SW2).ToString},{Convert.ToInt32(SW1).ToString}"
+      ' Switches are written SW1 first, as the constructor reads them, so only SW1 on gives
+      ' "Show|1,0,0,0". Any action other than Show sends an empty string.
+      If Action = eCueAction.Show Then result = $"{Action.ToString}|{Convert.ToInt32(SW1).ToString},{Convert.ToInt32(SW2).ToString},{Convert.ToInt32(SW3).ToString},{Convert.ToInt32(SW4).ToString}"
       Return result
     End Get
   End Property

@@ -127,9 +127,10 @@ Public Class USBRelay8Cue
         Get
             Dim cmdstr As String = String.Empty
             If Me.Action = ShowCue.eCueAction.Show Then
-                ' Switches are written SW8 first and SW1 last, so with only SW1 on this gives
-                ' "Show|0,0,0,0,0,0,0,1". Any action other than Show gives an empty string.
-                cmdstr = Me.Action.ToString() & "|" & Convert.ToInt32(Me.SW8).ToString() & "," & Convert.ToInt32(Me.SW7).ToString() & "," & Convert.ToInt32(Me.SW6).ToString() & "," & Convert.ToInt32(Me.SW5).ToString() & "," & Convert.ToInt32(Me.SW4).ToString() & "," & Convert.ToInt32(Me.SW3).ToString() & "," & Convert.ToInt32(Me.SW2).ToString() & "," & Convert.ToInt32(Me.SW1).ToString()
+                ' Switches are written SW1 first, as the constructor reads them, so with only SW1
+                ' on this gives "Show|1,0,0,0,0,0,0,0". Any action other than Show gives an empty
+                ' string.
+                cmdstr = Me.Action.ToString() & "|" & Convert.ToInt32(Me.SW1).ToString() & "," & Convert.ToInt32(Me.SW2).ToString() & "," & Convert.ToInt32(Me.SW3).ToString() & "," & Convert.ToInt32(Me.SW4).ToString() & "," & Convert.ToInt32(Me.SW5).ToString() & "," & Convert.ToInt32(Me.SW6).ToString() & "," & Convert.ToInt32(Me.SW7).ToString() & "," & Convert.ToInt32(Me.SW8).ToString()
             Else
                 cmdstr = String.Empty
             End If
