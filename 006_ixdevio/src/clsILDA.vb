@@ -133,12 +133,12 @@ Public Class clsILDA
 
     ' Angle at p1 between the incoming and outgoing vectors, in degrees
     Private Shared Function CalculateAngleDegrees(p0 As IldaPoint, p1 As IldaPoint, p2 As IldaPoint) As Double
-        ' This is the turn angle between the incoming and outgoing directions: a straight run
-        ' gives 0, a right-angle turn 90 and a full reversal 180. Example: (0,0), (10,0),
-        ' (10,10) gives 90. Zero-length vectors return 180.
+        ' This is the interior angle between the vectors from p1 back to p0 and on to p2: a
+        ' straight run gives 180, a right-angle turn 90 and a full reversal 0. Example: (0,0),
+        ' (10,0), (10,10) gives 90. Zero-length vectors return 180.
         Dim result As Double
-        Dim inX As Double = CDbl(p1.X) - CDbl(p0.X)
-        Dim inY As Double = CDbl(p1.Y) - CDbl(p0.Y)
+        Dim inX As Double = CDbl(p0.X) - CDbl(p1.X)
+        Dim inY As Double = CDbl(p0.Y) - CDbl(p1.Y)
         Dim outX As Double = CDbl(p2.X) - CDbl(p1.X)
         Dim outY As Double = CDbl(p2.Y) - CDbl(p1.Y)
         Dim inLength As Double = Math.Sqrt(inX * inX + inY * inY)
@@ -820,7 +820,7 @@ Public Class clsILDA
     End Function
 
     Public Sub SaveAnalysisReport(ByRef target As String)
-        target = ShowRepository.MUSICSHOWSUPPORTREPORTS & modHelpers.filepart(_file, True) & "_analysisreport_" & Now.ToString("yyMMddhhmmss") & ".txt"
+        target = ShowRepository.MUSICSHOWSUPPORTREPORTS & modHelpers.filepart(_file, True) & "_analysisreport_" & Now.ToString("yyMMddHHmmss") & ".txt"
         If _Analyzer Is Nothing OrElse _Analyzer.Report Is Nothing Then
             Dim msgs As lorvitroMessages = StatusMessages("<AnalysisReport>")
             msgs.Store("No report data available. The Report object is null.")
@@ -836,7 +836,7 @@ Public Class clsILDA
         If prefix.Length <> 0 AndAlso Right(prefix, 1) <> "_" Then
             prefix &= "_"
         End If
-        Dim baseName As String = prefix & modHelpers.filepart(_file, True) & "_" & Now.ToString("yyMMddhhmmss")
+        Dim baseName As String = prefix & modHelpers.filepart(_file, True) & "_" & Now.ToString("yyMMddHHmmss")
         Dim lines As New List(Of String)
         lines.Add("Frame,Point,FormatCode," & IldaPoint.CSVHeader)
         Try
@@ -1038,7 +1038,7 @@ Public Class clsILDA
     End Function
 
     Public Sub SaveLoadReport(ByRef target As String)
-        target = ShowRepository.MUSICSHOWSUPPORTREPORTS & modHelpers.filepart(_file, True) & "_loadreport_" & Now.ToString("yyMMddhhmmss") & ".txt"
+        target = ShowRepository.MUSICSHOWSUPPORTREPORTS & modHelpers.filepart(_file, True) & "_loadreport_" & Now.ToString("yyMMddHHmmss") & ".txt"
         If _Report Is Nothing Then
             Dim msgs As lorvitroMessages = StatusMessages("<LoadReport>")
             msgs.Store("No report data available. The Report object is null.")
@@ -1049,7 +1049,7 @@ Public Class clsILDA
     End Sub
 
     Public Sub SaveOptimizerReport(ByRef target As String)
-        target = ShowRepository.MUSICSHOWSUPPORTREPORTS & modHelpers.filepart(_file, True) & "_optimizerreport_" & Now.ToString("yyMMddhhmmss") & ".txt"
+        target = ShowRepository.MUSICSHOWSUPPORTREPORTS & modHelpers.filepart(_file, True) & "_optimizerreport_" & Now.ToString("yyMMddHHmmss") & ".txt"
         If _Optimizer Is Nothing OrElse _Optimizer.Report Is Nothing Then
             Dim msgs As lorvitroMessages = StatusMessages("<OptimizerReport>")
             msgs.Store("No report data available. The Report object is null.")
@@ -1257,11 +1257,10 @@ Public Class clsILDA
         End Property
         Private ReadOnly Property PenColor(index As Integer) As Color
             Get
-                If index < 0 Then
+                If index < 0 OrElse index >= IldaFileData.FullPaletteValues.Count Then
                     index = New Random().Next(0, 64)
                 End If
-                ' index must lie within FullPaletteValues. A negative index picks a random
-                ' entry from 0 to 63.
+                ' An index outside FullPaletteValues picks a random entry from 0 to 63.
                 Dim vals() As String = Split(IldaFileData.FullPaletteValues(index), " ")
                 Return Color.FromArgb(vals(0), vals(1), vals(2))
             End Get
@@ -2159,7 +2158,7 @@ Public Class clsILDA
 
                     If Not pa.IsBlanking AndAlso Not pb.IsBlanking AndAlso Not pc.IsBlanking Then
                         ' Corners are tested only across three visible points with no repeated
-                        ' position on either side, using the shared turn-angle
+                        ' position on either side, using the shared interior-angle
                         ' CalculateAngleDegrees.
                         If Not pa.IsGeometricallyIdentical(pb) AndAlso Not pb.IsGeometricallyIdentical(pc) Then
                             If CalculateAngleDegrees(pa, pb, pc) < sharpCornerAngleThresholdDegrees Then ' Use global threshold
@@ -2606,8 +2605,8 @@ Public Class clsILDA
             Dim vB_x As Long = CLng(p3.X) - p2.X
             Dim vB_y As Long = CLng(p3.Y) - p2.Y
 
-            ' This measures the angle between the two vectors leaving the vertex, not the turn
-            ' angle the shared CalculateAngleDegrees returns. A straight run gives 180, a
+            ' This measures the angle between the two vectors leaving the vertex, as the shared
+            ' CalculateAngleDegrees does. A straight run gives 180, a
             ' right-angle turn 90 and a hairpin 0. A MinAngleForCornerDwellDegrees of 150
             ' therefore selects turns sharper than 30 degrees from straight. Only X and Y are
             ' used.
@@ -2664,7 +2663,7 @@ Public Class clsILDA
 
             For fIdx As Integer = 0 To frameList.Count - 1
                 Dim currentFrame As ILDAFrame = frameList(fIdx)
-                If currentFrame IsNot Nothing Then
+                If currentFrame IsNot Nothing AndAlso currentFrame.FormatCode <> 2 Then
                     ' Without targeting, the caller's config object is passed as is;
                     ' OptimizeFrame only reads it.
                     Dim currentHelios As Helios = config
@@ -2823,7 +2822,7 @@ Public Class clsILDA
                             ' point itself. They do not depend on jump length. They are
                             ' skipped when the point already repeats a neighbour's position,
                             ' so existing dwells are not multiplied.
-                            dwellPointsList.Add(New IldaPoint(currentPoint.X, currentPoint.Y, currentPoint.ColorIndex, False))
+                            dwellPointsList.Add(New IldaPoint(currentPoint, False))
                             longJumpDwellsAdded += 1
                         Next
                     End If
@@ -2837,7 +2836,7 @@ Public Class clsILDA
                         ' Only three visible points with no repeated position are tested.
                         If CalculateAngleDegrees(p_prev, currentPoint, nextPoint) < config.MinAngleForCornerDwellDegrees Then
                             For dc As Integer = 1 To config.CornerDwellPointCount
-                                dwellPointsList.Add(New IldaPoint(currentPoint.X, currentPoint.Y, currentPoint.ColorIndex, False))
+                                dwellPointsList.Add(New IldaPoint(currentPoint, False))
                                 cornerDwellsAdded += 1
                             Next
                         End If
@@ -2906,13 +2905,14 @@ Public Class clsILDA
                                 Dim lerpFactor As Double = CDbl(k) / numSubSegments
                                 ' Interpolating between two Short values stays within Short
                                 ' range, and CShort rounds to the nearest integer. The
-                                ' inserted points get Z 0 and Red, Green and Blue of 255 from
-                                ' the four-argument constructor.
+                                ' inserted points copy the start point's colour and RGB, with
+                                ' X, Y and Z interpolated.
                                 Dim intermediateX As Short = CShort(p_previous.X + lerpFactor * (CInt(p_current.X) - p_previous.X))
                                 Dim intermediateY As Short = CShort(p_previous.Y + lerpFactor * (CInt(p_current.Y) - p_previous.Y))
+                                Dim intermediateZ As Short = CShort(p_previous.Z + lerpFactor * (CInt(p_current.Z) - p_previous.Z))
 
                                 ' Add the new intermediate point (it's visible and inherits the color of the start of the segment)
-                                finalPointsThroughMaxDistance.Add(New IldaPoint(intermediateX, intermediateY, p_previous.ColorIndex, False))
+                                finalPointsThroughMaxDistance.Add(New IldaPoint(p_previous, False) With {.X = intermediateX, .Y = intermediateY, .Z = intermediateZ})
                                 interPointPointsAdded += 1
                             Next
                         End If
