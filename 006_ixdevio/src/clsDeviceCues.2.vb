@@ -262,11 +262,6 @@ Public Class clsDeviceCues
     Public Shared Function Devicecue_Random(dc As clsDeviceControl, device As clsDeviceControl.clsDevices.clsDevice, scenes As clsScenes) As clsDeviceCue
         Dim res As clsDeviceCue = Nothing
 
-        Dim slot As Integer = SlotRandom(scenes, device.DeviceName)
-
-        ' With no slot left, no cue is built for this device.
-        If slot = 0 Then Return Nothing
-
         Select Case device.DeviceType
             Case clsDeviceControl.clsDevices.clsDevice.eDeviceType.audio
                 Dim ac As New clsAudioCue
@@ -435,6 +430,10 @@ Public Class clsDeviceCues
         End Select
 
         If res IsNot Nothing Then
+            ' The slot is taken only for a built cue. With no slot left, no cue is built for
+            ' this device.
+            Dim slot As Integer = SlotRandom(scenes, device.DeviceName)
+            If slot = 0 Then Return Nothing
             res.DeviceName = device.DeviceName
             res.Slot = slot
         End If
@@ -486,11 +485,12 @@ Public Class clsDeviceCues
     ''' <summary>
     ''' A Slot of 0 means unassigned, and the cue is given the lowest free slot by changing the
     ''' passed object. An occupied slot is overwritten whatever device held it. When all twelve
-    ''' slots are taken, SlotNextAvail returns 0 and the cue is stored under key 0.
+    ''' slots are taken, SlotNextAvail returns 0 and the cue is not stored.
     ''' </summary>
     Public Sub Devicecue_Update(devicecue As clsDeviceCue)
         If devicecue IsNot Nothing Then
             If devicecue.Slot = 0 Then devicecue.Slot = SlotNextAvail()
+            If devicecue.Slot = 0 Then Exit Sub
             If _deviceCues.ContainsKey(devicecue.Slot) Then
                 _deviceCues(devicecue.Slot) = devicecue
             Else

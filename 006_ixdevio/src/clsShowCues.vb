@@ -185,7 +185,7 @@ Public Class clsAudioCue
 
     Shared ReadOnly Property Extensions As String()
         Get
-            Return {".mp3", ".wav", ".wmv"}
+            Return {".mp3", ".wav", ".wma"}
         End Get
     End Property
 

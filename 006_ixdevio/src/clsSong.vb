@@ -110,7 +110,7 @@ Public Class clsSong
 
     Private Sub AdjustLength_Extend(newlength As Double)
         ' Only the end entry moves, and no scenes are added in the new time.
-        Scenes.Scene_Delete(Length)
+        Scenes.Scene_Delete(32766)
         Scenes.Scene_Update(New clsScenes.clsScenesEntry With
                             {.Elapsed = 32766, .Value = newlength})
         Length = newlength

@@ -125,8 +125,9 @@ Public Class djslComm_Sheet
         ''' </summary>
         Public Function CompareTo(ByVal x As Object) As Integer Implements IComparable.CompareTo
             Dim rs As rqSheet = TryCast(x, rqSheet)
-            If rs IsNot Nothing AndAlso action = rs.action AndAlso Sheet = rs.Sheet Then Return 0
-            Return -1
+            If rs Is Nothing Then Return 1
+            If action <> rs.action Then Return CInt(action).CompareTo(CInt(rs.action))
+            Return String.CompareOrdinal(Sheet, rs.Sheet)
         End Function
     End Class
 

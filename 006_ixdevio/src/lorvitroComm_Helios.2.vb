@@ -13,11 +13,11 @@ Public Class lorvitroComm_Helios
         MyBase.New(diagmode, realtimelogging, raiseTypedEvents)
     End Sub
 
-    Public Sub Initialize()
+    Public Overloads Sub Initialize()
         Initialize(SERVER_NAME)
     End Sub
 
-    Public Sub Initialize(ihandle As IntPtr, ByVal client_name As String)
+    Public Overloads Sub Initialize(ihandle As IntPtr, ByVal client_name As String)
         Initialize(ihandle, client_name, SERVER_NAME, False, lorvitroIPC.eIPCType.ptPipe, Nothing)
     End Sub
 
