@@ -59,6 +59,8 @@ Public Class frmDMXSD
 
     Private Sub logger_Term()
         logit("terminating logger")
+        RemoveHandler Application.ThreadException, AddressOf Global_ThreadException_Handler
+        RemoveHandler AppDomain.CurrentDomain.UnhandledException, AddressOf Global_UnhandledException_Handler
         Try
             If logger IsNot Nothing Then logger.Term()
         Catch ex As Exception

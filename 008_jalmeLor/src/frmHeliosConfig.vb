@@ -107,6 +107,8 @@ Public Class frmHeliosConfig
         logger.FlushStartupEvents()
     End Sub
     Private Sub logger_Term()
+        RemoveHandler Application.ThreadException, AddressOf Global_ThreadException_Handler
+        RemoveHandler AppDomain.CurrentDomain.UnhandledException, AddressOf Global_UnhandledException_Handler
         Me.logit("terminating logger", eSeverity.msInfo)
         ' Errors while stopping the logger are dropped, so closing continues.
         Try

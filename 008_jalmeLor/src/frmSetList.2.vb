@@ -63,6 +63,8 @@ Public Class frmSetList
 
     Private Sub logger_Term()
         logit("terminating logger")
+        RemoveHandler Application.ThreadException, AddressOf Global_ThreadException_Handler
+        RemoveHandler AppDomain.CurrentDomain.UnhandledException, AddressOf Global_UnhandledException_Handler
         ' Errors during logger shutdown are swallowed so that they cannot block the form from
         ' closing.
         Try

@@ -81,6 +81,8 @@ Public Class frmSetList
     ''' </summary>
     Private Sub logger_Term()
         logit("terminating logger", lorvitroMessages.lorvitroMessage.eSeverity.msInfo)
+        RemoveHandler Application.ThreadException, AddressOf Global_ThreadException_Handler
+        RemoveHandler AppDomain.CurrentDomain.UnhandledException, AddressOf Global_UnhandledException_Handler
 
         ' Catch and handle any further errors
         Try

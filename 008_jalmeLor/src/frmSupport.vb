@@ -66,6 +66,8 @@ Public Class frmSupport
     ''' </summary>
     Private Sub logger_Term()
         logit("terminating logger", lorvitroMessages.lorvitroMessage.eSeverity.msInfo)
+        RemoveHandler Application.ThreadException, AddressOf Global_ThreadException_Handler
+        RemoveHandler AppDomain.CurrentDomain.UnhandledException, AddressOf Global_UnhandledException_Handler
         Try
             If Not logger Is Nothing Then logger.Term()
         Catch ex As Exception

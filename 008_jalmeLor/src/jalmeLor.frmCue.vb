@@ -58,6 +58,8 @@ Public Class frmCue
         ' The message is logged before Term so it still reaches the logger. Errors from Term are
         ' ignored so closing is never blocked.
         logit("terminating logger", ixdevio.lorvitroMessages.lorvitroMessage.eSeverity.msInfo)
+        RemoveHandler Application.ThreadException, AddressOf Global_ThreadException_Handler
+        RemoveHandler AppDomain.CurrentDomain.UnhandledException, AddressOf Global_UnhandledException_Handler
         Try
             If logger IsNot Nothing Then Call logger.Term()
         Catch ex As Exception
