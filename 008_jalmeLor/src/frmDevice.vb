@@ -49,6 +49,8 @@ Public Class frmdevice
         logger.FlushStartupEvents()
     End Sub
     Private Sub logger_Term()
+        RemoveHandler Application.ThreadException, AddressOf Global_ThreadException_Handler
+        RemoveHandler AppDomain.CurrentDomain.UnhandledException, AddressOf Global_UnhandledException_Handler
         ' This is logged before Term so the message still goes through a live logger. Errors from
         ' Term are ignored so the form can still close.
         logit("terminating logger", lorvitroMessage.eSeverity.msInfo)
@@ -119,6 +121,7 @@ Public Class frmdevice
                 Select Case e.ColumnIndex
                     Case 0
                         Dim contextMenu = New ContextMenuStrip()
+                        AddHandler contextMenu.Closed, Sub() Me.BeginInvoke(New Action(AddressOf contextMenu.Dispose))
 
                         ' Add menu items for insertion and deletion
                         contextMenu.Items.Add("Insert Channel", Nothing, AddressOf Menu_InsertChannel)
