@@ -233,6 +233,8 @@ Public Class frmCueDMX
     ''' </summary>
     Private Sub logger_Term()
         logit("terminating logger", ixdevio.lorvitroMessages.lorvitroMessage.eSeverity.msInfo)
+        RemoveHandler Application.ThreadException, AddressOf Global_ThreadException_Handler
+        RemoveHandler AppDomain.CurrentDomain.UnhandledException, AddressOf Global_UnhandledException_Handler
         Try
             If logger IsNot Nothing Then
                 logger.Term()
@@ -301,6 +303,7 @@ Public Class frmCueDMX
 #Region "Button Handlers"
     Private Sub btnboardsaveascue_Click(Sender As System.Object, e As System.EventArgs) Handles btnboardsaveascue.Click
         Dim cuename As String = modHelpers.PromptForString("Enter cue name", "Cue Name", "new", Nothing, True)
+        If cuename Is Nothing Then Return
         If TypeOf devicecue Is DMXCue Then
             Dim cueentry As ShowRepository.ShowEntry = ShowRepository.Current.NewDMXCueEntry
             Dim newcue As DMXCue = cueentry.GetTypedObject(Of DMXCue)()
@@ -474,7 +477,7 @@ Public Class frmCueDMX
             ' The preview is sent as a scene holding just this one device cue.
             Dim previewScene As New Scenes.ScenesEntry()
             previewScene.ShowCues.Devicecue_Update(newcue)
-            dmx.Request_Scene(previewScene, False)
+            If dmx IsNot Nothing Then dmx.Request_Scene(previewScene, False)
         End If
     End Sub
 #End Region

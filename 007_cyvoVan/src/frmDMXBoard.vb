@@ -125,6 +125,7 @@ Public Class frmDMXBoard
         Next i
 
         InitializeFormProperties()
+        AddHandler Disposed, Sub(s, e) _toolTip.Dispose()
         ConfigureModeButtons()
         modHelpers.ApplyTheme(Me)
         ' LoadPatch recolours the labels made here, so the grid has to be built first.
@@ -444,7 +445,12 @@ Public Class frmDMXBoard
         End If
 
         _pnlLegend.SuspendLayout()
+        Dim oldLegend As Control() = _pnlLegend.Controls.Cast(Of Control)().ToArray()
         _pnlLegend.Controls.Clear()
+        For Each oldControl As Control In oldLegend
+            _toolTip.SetToolTip(oldControl, Nothing)
+            oldControl.Dispose()
+        Next
         Dim colorIndex = 0
 
         For Each devicePatch In patchList
