@@ -307,7 +307,9 @@ Public Class clsContentManager
             Logit(ownerForm, $"[Offline Setup] Copying archive to backup folder: '{backupZipDest}'")
             ' The archive is copied into the backup folder before any folder is deleted, so it
             ' survives a failed extraction and Content_Current reads its version next time.
-            File.Copy(selectedZipPath, backupZipDest, True)
+            If Not String.Equals(Path.GetFullPath(selectedZipPath), Path.GetFullPath(backupZipDest), StringComparison.OrdinalIgnoreCase) Then
+                File.Copy(selectedZipPath, backupZipDest, True)
+            End If
 
             Logit(ownerForm, "[Offline Setup] Extracting show directories...")
             ' Deleting and extracting run off the UI thread so the form stays responsive.
