@@ -147,8 +147,8 @@ Public Class frmLogDetail
 
         AddHandler Me.Resize, Sub(s, e)
                                   ' The 110 is the 100 px button width plus a 10 px margin. A
-                                  ' client width of 668 gives 558, the starting x.
-                                  btnClose.Location = New Point(Me.ClientSize.Width - 110, 7)
+                                  ' panel width of 668 gives 558, the starting x.
+                                  btnClose.Location = New Point(panelBtn.ClientSize.Width - 110, 7)
                               End Sub
 
     End Sub
