@@ -33,4 +33,14 @@ Public Class RepositoryTests
         End Try
     End Sub
 
+    <Fact>
+    Public Sub ExtendingASongKeepsTheSceneAtItsOldLength()
+        Dim song As New Song()
+        song.Create("extend", 120)
+        song.Scenes.Scene_Update(New Scenes.ScenesEntry With {.Elapsed = 120, .EntityName = "last"})
+        song.AdjustLength(150)
+        Assert.Equal("last", song.Scenes.ScenesEntries(120).EntityName)
+        Assert.Equal(150.0, song.Scenes.ScenesEntries(32766).Value)
+    End Sub
+
 End Class

@@ -27,7 +27,7 @@ Public Class SwitchTests
         Dim cfgEntry = repo.NewSwitchConfigEntry()
         Dim cfg = cfgEntry.GetTypedObject(Of SwitchConfig)()
         cfg.EntityName = _name
-        For Each p In {(1, "lamps", "Show|1,0,1,0"), (2, "fans", "Show|0,1,1,0")}
+        For Each p In {(1, "lamps", "Show|1,0,1,0"), (2, "fans", "Show|0,1,1,0"), (3, "first four", "Show|1,1,1,1,0,0,0,0")}
             Dim scene = cfg.SceneList.Scenes.ScenesEntries(p.Item1)
             scene.EntityName = p.Item2
             scene.ShowCues.DeviceCues = {New USBRelay8Cue(p.Item3) With {.Slot = 1}}
@@ -145,6 +145,28 @@ Public Class SwitchTests
                       Ctl(Of Button)(form, "Buttonscene2").PerformClick()
                       Assert.Equal(6, Board())
                   End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub PresetOfTheFirstFourRelaysLeavesTheOtherFourOffOnAnEightRelayBoard()
+        Environment.SetEnvironmentVariable("HIDRELAY_BOARD", "USBRelay8")
+        Dim repo As New ShowRepository()
+        Dim devEntry = repo.NewDeviceEntry()
+        With devEntry.GetTypedObject(Of Device)()
+            .EntityName = _name & "8"
+            .DeviceType = Device.eDeviceType.usbrelay8
+        End With
+        Assert.True(repo.Commit(devEntry))
+        _files.Add(devEntry.FullPath)
+        Try
+            WithPanel(Sub(form)
+                          Ctl(Of Button)(form, "Buttonconfigload").PerformClick()
+                          Ctl(Of Button)(form, "Buttonscene3").PerformClick()
+                          Assert.Equal(15, Board())
+                      End Sub)
+        Finally
+            Environment.SetEnvironmentVariable("HIDRELAY_BOARD", "USBRelay4")
+        End Try
     End Sub
 
     <Fact>
