@@ -84,24 +84,24 @@ Imports System.Xml.Serialization
                     Dim tmptime As String = String.Empty
                     clsMusicShow.ShowTime(CDec(Elapsed), tmptime)
                     Select Case Elapsed
-                         Case -3
+                         Case SCENESLOTS
                               Return "Slots"
-                         Case -2
+                         Case SCENEPRE
                               Return $"{SCENEPRE_STR}"
                          ' Delay and END entries show their Value (the delay length), not their
                          ' key.
-                         Case -1
+                         Case SCENESTARTDELAY
                               clsMusicShow.ShowTime(CDec(Value), tmptime)
                               Return $"{SCENESTARTDELAY_STR} ({tmptime})"
-                         Case 0
+                         Case SCENESTART
                               Return $"{SCENESTART_STR} (0)"
-                         Case 32766
+                         Case SCENEEND
                               clsMusicShow.ShowTime(CDec(Value), tmptime)
                               Return $"{SCENEEND_STR} ({tmptime})"
-                         Case 32767
+                         Case SCENEENDDELAY
                               clsMusicShow.ShowTime(CDec(Value), tmptime)
                               Return $"{SCENEENDDELAY_STR} ({tmptime})"
-                         Case 32768
+                         Case SCENEPOST
                               Return $"{SCENEPOST_STR}"
                          Case Else
                               clsMusicShow.ShowTime(CDec(Elapsed), tmptime)
@@ -113,19 +113,19 @@ Imports System.Xml.Serialization
                Get
                     ' This is an exact match on the Double key: 0 is Start, but 0.25 is Interim.
                     Select Case Elapsed
-                         Case -3
+                         Case SCENESLOTS
                               Return eSceneType.Slots
-                         Case -2
+                         Case SCENEPRE
                               Return eSceneType.Pre
-                         Case -1
+                         Case SCENESTARTDELAY
                               Return eSceneType.DelayStart
-                         Case 0
+                         Case SCENESTART
                               Return eSceneType.Start
-                         Case 32766
+                         Case SCENEEND
                               Return eSceneType.End
-                         Case 32767
+                         Case SCENEENDDELAY
                               Return eSceneType.DelayEnd
-                         Case 32768
+                         Case SCENEPOST
                               Return eSceneType.Post
                          Case Else
                               Return eSceneType.Interim

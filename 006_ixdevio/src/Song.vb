@@ -92,12 +92,12 @@ Public Class Song
         Me.EntityName = entityname
 
         'setup begin/end song
-        Scenes.Scene_Update(New Scenes.ScenesEntry With {.Elapsed = -3}) 'tivo
+        Scenes.Scene_Update(New Scenes.ScenesEntry With {.Elapsed = Scenes.ScenesEntry.SCENESLOTS}) 'tivo
 
 
-        Scenes.Scene_Update(New Scenes.ScenesEntry With {.Elapsed = -2}) 'paintrak
-        Scenes.Scene_Update(New Scenes.ScenesEntry With {.Elapsed = -1, .value = 5})
-        Scenes.Scene_Update(New Scenes.ScenesEntry With {.Elapsed = 0}) 'start of scenes
+        Scenes.Scene_Update(New Scenes.ScenesEntry With {.Elapsed = Scenes.ScenesEntry.SCENEPRE}) 'paintrak
+        Scenes.Scene_Update(New Scenes.ScenesEntry With {.Elapsed = Scenes.ScenesEntry.SCENESTARTDELAY, .value = 5})
+        Scenes.Scene_Update(New Scenes.ScenesEntry With {.Elapsed = Scenes.ScenesEntry.SCENESTART}) 'start of scenes
 
         ' A zero or negative length still gets the begin and end markers, but no quarter markers.
         If length > 0 Then 'setup quarter positions
@@ -128,9 +128,9 @@ Public Class Song
 
         ' These marker times sit above any real elapsed time. AdjustLength_Shorten relies on this
         ' to leave them alone.
-        Scenes.Scene_Update(New Scenes.ScenesEntry With {.Elapsed = 32766, .value = length}) 'length
-        Scenes.Scene_Update(New Scenes.ScenesEntry With {.Elapsed = 32767, .value = 5})
-        Scenes.Scene_Update(New Scenes.ScenesEntry With {.Elapsed = 32768}) 'end of scenes
+        Scenes.Scene_Update(New Scenes.ScenesEntry With {.Elapsed = Scenes.ScenesEntry.SCENEEND, .value = length}) 'length
+        Scenes.Scene_Update(New Scenes.ScenesEntry With {.Elapsed = Scenes.ScenesEntry.SCENEENDDELAY, .value = 5})
+        Scenes.Scene_Update(New Scenes.ScenesEntry With {.Elapsed = Scenes.ScenesEntry.SCENEPOST}) 'end of scenes
 
         Me.Length = length
     End Sub
@@ -145,8 +145,8 @@ Public Class Song
         If newlength > Me.Length Then Me.AdjustLength_Extend(newlength)
     End Sub
     Private Sub AdjustLength_Extend(newlength As Double)
-        Scenes.Scene_Delete(32766)
-        Scenes.Scene_Update(New Scenes.ScenesEntry With {.Elapsed = 32766, .value = newlength}) 'length
+        Scenes.Scene_Delete(Scenes.ScenesEntry.SCENEEND)
+        Scenes.Scene_Update(New Scenes.ScenesEntry With {.Elapsed = Scenes.ScenesEntry.SCENEEND, .value = newlength}) 'length
         Me.Length = newlength
     End Sub
 
@@ -158,7 +158,7 @@ Public Class Song
         'easier just to delete those scenes that are past the new length
         Dim mark As Double
         ' Below 32766 keeps the length and end markers out of the deletion list.
-        Dim deleteut = (From s In Me.Scenes.ScenesArray Where s.Elapsed >= newlength AndAlso s.Elapsed < 32766).OrderBy(Function(s) s.Elapsed).ToList
+        Dim deleteut = (From s In Me.Scenes.ScenesArray Where s.Elapsed >= newlength AndAlso s.Elapsed < Scenes.ScenesEntry.SCENEEND).OrderBy(Function(s) s.Elapsed).ToList
 
         Do
             ' Each scene past the new length needs its own quarter-second slot just before it, so
@@ -193,7 +193,7 @@ Public Class Song
             Me.Scenes.Scene_Update(s)
             newmark += (1 / 4)
         Next
-        Scenes.Scene_Update(New Scenes.ScenesEntry With {.Elapsed = 32766, .value = newlength}) 'length
+        Scenes.Scene_Update(New Scenes.ScenesEntry With {.Elapsed = Scenes.ScenesEntry.SCENEEND, .value = newlength}) 'length
         Me.Length = newlength ' update new length; the 32766 will be the last and longest running scene
 
     End Sub

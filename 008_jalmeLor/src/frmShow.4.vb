@@ -550,13 +550,13 @@ Partial Public Class frmShow
                         ' When song time reaches Length, entry 32766 is sent first. Entry 32767
                         ' then supplies the pause in seconds, and entry 32768 is sent by
                         ' Song_PostDelay once that pause is over.
-                        _ScenesEntry = _Song.Scenes.Entry(32766)
+                        _ScenesEntry = _Song.Scenes.Entry(Scenes.ScenesEntry.SCENEEND)
                         Scene_Manage()
                         btnsongPlay.Visible = True
                         btnsongStop.Visible = False
                         btnsongRestart.Visible = False
                         btnsongResume.Visible = False
-                        pause = _scenes.Entry(32767).Value
+                        pause = _scenes.Entry(Scenes.ScenesEntry.SCENEENDDELAY).Value
                         ' A pause of zero or less goes straight to Song_PostDelay. A positive one
                         ' is left to the one-shot post-delay timer.
                         If pause > 0 Then
@@ -578,7 +578,7 @@ Partial Public Class frmShow
     End Sub
     Private Sub Song_PostDelay()
 
-        _sceneindex = 32768
+        _sceneindex = Scenes.ScenesEntry.SCENEPOST
         _ScenesEntry = _Song.Scenes.Entry(_sceneindex)
         Scene_Manage()
 
