@@ -12,7 +12,7 @@ Imports CA = ixdevio.lorvitroComm_Chord.eChordAction
 ''' </summary>
 Public Class SheetChordTests
 
-    Private Shared ReadOnly ShowData As String = IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", "008_jalmeLor", "Music Show")
+    Private Shared ReadOnly ShowData As String = IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", "jalmeLor", "Music Show")
 
     Private Shared Function DemoSong() As Song
         Dim song As New Song
