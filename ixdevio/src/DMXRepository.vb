@@ -118,9 +118,8 @@ Public Class DMXRepository
         ' ------------------ Find STart Of Needed Available Block ------------------
         For daddress As Integer = 0 To BusyChannels.Length - 1
             If BusyChannels(daddress) = 0 Then ' Not busy
-                Dim freeCount As Integer = 1
-                If freeCount >= neededchannels Then DMXAvailableAddress = daddress + 1
-                For nextAddress As Integer = daddress + 1 To BusyChannels.Length - 1
+                Dim freeCount As Integer = 0
+                For nextAddress As Integer = daddress To BusyChannels.Length - 1
                     If BusyChannels(nextAddress) <> 0 Then Exit For
                     freeCount += 1
                     If freeCount >= neededchannels Then
