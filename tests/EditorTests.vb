@@ -202,6 +202,22 @@ Public Class EditorTests
     End Sub
 
     <Fact>
+    Public Sub CameraCueForAllCamerasIsSavedAsCamera0AndReopensOnAllCameras()
+        Dim cameras As New Device
+        For i = 1 To 4 : cameras.Channels.AddChannel(New Device.clsChannels.clsChannel(i, "cam" & i)) : Next
+        Dim allChecked As Boolean
+        Using editor As New jalmeLor.frmCue(New CameraCue With {.DeviceName = "Cameras", .Slot = 1, .Action = ShowCue.eCueAction.Hide, .CameraName = "Camera0"}, cameras), script = New Script()
+            AddHandler editor.Shown, Sub()
+                                         allChecked = editor.rbcamera0.Checked
+                                         editor.btnsave.PerformClick()
+                                     End Sub
+            editor.ShowDialog()
+            Assert.True(allChecked)
+            Assert.Equal("Camera0", DirectCast(editor.ResultCue, CameraCue).CameraName)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub DMXCueEditorSetsABarSavesAsCueFileSelectsItPreviewsAndSaves()
         Dim dev As New Device
         dev.Create("edtest dmx " & Guid.NewGuid().ToString("N").Substring(0, 6), 4, Device.eDeviceType.dmx, 1)
@@ -285,6 +301,8 @@ Public Class EditorTests
                                                     End Sub).On("", Press(DialogResult.OK)),
               editor As New jalmeLor.frmdevice()
             AddHandler editor.Shown, Sub()
+                                         ' A right-click on the row header opens nothing.
+                                         Invoke(editor, "dgvChannels_CellMouseClick", editor.dgvChannels, New DataGridViewCellMouseEventArgs(-1, 0, 1, 1, right))
                                          Invoke(editor, "dgvChannels_CellMouseClick", editor.dgvChannels, New DataGridViewCellMouseEventArgs(1, 0, 1, 1, right))
                                          Invoke(editor, "dgvChannels_CellMouseClick", editor.dgvChannels, New DataGridViewCellMouseEventArgs(2, 0, 1, 1, right))
                                          Invoke(editor.tbAddress, "OnClick", EventArgs.Empty)

@@ -128,6 +128,11 @@ Public Class LogTests
             form.Show()
             Dim lines As Func(Of Integer) = Function() form.applog.Lines.Count(Function(l) l <> "")
             Assert.True(WaitFor(Function() lines() > 0, 5))
+            ' A message with a line break takes one line, so each line still maps to its message.
+            Dim flags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
+            GetType(renneFen.frmrenneFen).GetMethod("Logit", flags).Invoke(form, {"two" & vbLf & "lines", lorvitroMessage.eSeverity.msInfo, False, "", "", ""})
+            Assert.True(WaitFor(Function() form.applog.Text.Contains("two"), 5))
+            Assert.Equal(lines(), DirectCast(GetType(renneFen.frmrenneFen).GetField("_lineIndexToMessageMap", flags).GetValue(form), ICollection).Count)
             ' Its own lines come from application renneFen, source frmrenneFen.
             form.TextBoxFilter.Text = "rmrenne*"
             Assert.Equal(0, lines())

@@ -43,4 +43,18 @@ Public Class RepositoryTests
         Assert.Equal(150.0, song.Scenes.ScenesEntries(32766).Value)
     End Sub
 
+    ''' <summary>What frmSupport's Validate shows for a config whose scene names no device.</summary>
+    <Theory>
+    <InlineData(GetType(HeliosConfig))>
+    <InlineData(GetType(ShowConfig))>
+    <InlineData(GetType(SwitchConfig))>
+    Public Sub AConfigThatFailsValidationKeepsItsReasons(kind As Type)
+        Dim config = Activator.CreateInstance(kind)
+        Dim scene As New Scenes.ScenesEntry With {.Elapsed = 1}
+        scene.ShowCues.Devicecue_Update(New AudioCue With {.DeviceName = "no such device", .Slot = 1})
+        config.SceneList.Scenes.Scene_Update(scene)
+        Assert.False(config.Validate(lorvitroBase.eValidateType.Shallow))
+        Assert.Contains("no such device", String.Join("|", DirectCast(config.lorvitroMessages, lorvitroMessages).All.Select(Function(m) m.Content.Text)))
+    End Sub
+
 End Class

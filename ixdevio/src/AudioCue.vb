@@ -121,7 +121,7 @@ Public Class AudioCue
                     msgs.Store(lorvitroMessages)
                 End If
                 ' An empty File passes. A file name that is set must exist in the repository.
-                If Not String.IsNullOrEmpty(File) AndAlso Not ShowRepository.Current.ExistsAudioEntry(File) Then
+                If Not String.IsNullOrEmpty(File) AndAlso (ShowRepository.Current Is Nothing OrElse Not ShowRepository.Current.ExistsAudioEntry(File)) Then
                     valid = False
                     msgs.Store($"Audio file '{File}' failed shallow validation, does not exist.", lorvitroMessages.lorvitroMessage.eSeverity.msError)
                 End If

@@ -63,6 +63,7 @@ Public Class HeliosConfig
         End Select
         If Valid = False Then
             Me.lorvitroMessages.Clear()
+            Me.lorvitroMessages.Store(messages)
         End If
         Return Valid
     End Function

@@ -96,7 +96,7 @@ Public Class HeliosCue : Inherits ShowCue
         End If
         ' An empty config file skips the library check.
         If Not String.IsNullOrEmpty(ConfigFile) Then
-          If Not ShowRepository.Current.ExistsHeliosEntry(ConfigFile) Then
+          If ShowRepository.Current Is Nothing OrElse Not ShowRepository.Current.ExistsHeliosEntry(ConfigFile) Then
             result = False
             messages.Store($"Helios config file '{ConfigFile}' failed shallow validation, does not exist.", lorvitroMessages.lorvitroMessage.eSeverity.msError, $"Validate")
           End If

@@ -411,7 +411,7 @@ Public Class SetList
                 Case eValidateType.Shallow
                     Valid = True
                     If Valid AndAlso MyBase.Validate(eValidateType.Shallow) = False Then Valid = False : messages.Store(Me.lorvitroMessages)
-                    If ShowRepository.Current.ExistsSongEntry(Me.SongFile) = False Then Valid = False : messages.Store($"Song '{Me.SongFile}' does not exist.", ixdevio.lorvitroMessages.lorvitroMessage.eSeverity.msError, "Validate")
+                    If ShowRepository.Current Is Nothing OrElse ShowRepository.Current.ExistsSongEntry(Me.SongFile) = False Then Valid = False : messages.Store($"Song '{Me.SongFile}' does not exist.", ixdevio.lorvitroMessages.lorvitroMessage.eSeverity.msError, "Validate")
                 Case eValidateType.Deep
                     Valid = True
             End Select

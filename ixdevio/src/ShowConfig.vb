@@ -66,6 +66,7 @@ Public Class ShowConfig
         End Select
         If Valid = False Then
             Me.lorvitroMessages.Clear()
+            Me.lorvitroMessages.Store(messages)
         End If
         Return Valid
     End Function

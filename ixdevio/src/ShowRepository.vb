@@ -2286,7 +2286,8 @@ Public Class ShowRepository
             Dim group As ShowEntries = Current(type)
             If group Is Nothing Then Continue For
 
-            For Each entry In group.Values
+            ' A copy is walked, since Commit rewrites the group's index.
+            For Each entry In group.Values.ToList()
 
                 Raise_Msgs($"Checking entry: {entry.EntityName}")
 

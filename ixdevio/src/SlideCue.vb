@@ -120,7 +120,7 @@ Public Class SlideCue : Inherits ShowCue
         End If
         If Not String.IsNullOrEmpty(File) Then
           ' The file is looked up among the slideshow entries of the library.
-          If Not ShowRepository.Current.ExistsSlideShowEntry(File) Then
+          If ShowRepository.Current Is Nothing OrElse Not ShowRepository.Current.ExistsSlideShowEntry(File) Then
             result = False
             messages.Store($"Still image file '{File}' failed shallow validation, does not exist.", lorvitroMessages.lorvitroMessage.eSeverity.msError, $"Validate")
           End If

@@ -136,7 +136,7 @@ Public Class StillCue : Inherits ShowCue
         If Not String.IsNullOrEmpty(File) Then
           ' The file is looked up among the still image entries of the library. An empty file
           ' skips the check.
-          If Not ShowRepository.Current.ExistsStillImageEntry(File) Then
+          If ShowRepository.Current Is Nothing OrElse Not ShowRepository.Current.ExistsStillImageEntry(File) Then
             result = False
             messages.Store($"Still image file '{File}' failed shallow validation, does not exist.", lorvitroMessages.lorvitroMessage.eSeverity.msError, $"Validate")
           End If

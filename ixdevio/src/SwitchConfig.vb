@@ -55,6 +55,7 @@ Public Class SwitchConfig
         End Select
         If Valid = False Then
             Me.lorvitroMessages.Clear()
+            Me.lorvitroMessages.Store(messages)
         End If
         Return Valid
     End Function

@@ -122,7 +122,7 @@ Public Class WMPCue
                 ' An empty File skips the existence check, so a cue without a file can still pass
                 ' shallow validation.
                 If Not String.IsNullOrEmpty(Me.File) Then
-                    If Not ShowRepository.Current.ExistsWMPVideoEntry(Me.File) Then
+                    If ShowRepository.Current Is Nothing OrElse Not ShowRepository.Current.ExistsWMPVideoEntry(Me.File) Then
                         result = False
                         msgs.Store($"WMP video file '{Me.File}' failed shallow validation, does not exist.", ixdevio.lorvitroMessages.lorvitroMessage.eSeverity.msError, "Validate")
                     End If

@@ -2,7 +2,7 @@ Imports System.Xml.Serialization
 
 ''' <summary>
 ''' Shows each still of a slideshow in the given PictureBox in turn, moving on when the timer ticks
-''' and wrapping back to the first slide after the last.
+''' and, when looping, wrapping back to the first slide after the last.
 ''' </summary>
 Public Class clsSlideShowEngine
     Inherits djslBase
@@ -61,8 +61,8 @@ Public Class clsSlideShowEngine
         End If
 
         Dim imgpath = String.Empty
-        ' _currentIndex is always within range here because Play resets it to 0 and the wrap below
-        ' keeps it below Slides.Count.
+        ' _currentIndex is always within range here because Play resets it to 0, and the wrap below
+        ' keeps it below Slides.Count or stops the timer.
         Dim slide = _currentSlideshow.Slides(_currentIndex)
 
         If stillfiles.ContainsKey(slide.Still) Then
@@ -81,8 +81,15 @@ Public Class clsSlideShowEngine
         _timer.Start()
 
         _currentIndex += 1
-        ' The index always wraps to the first slide after the last one.
-        If _currentIndex >= _currentSlideshow.Slides.Count Then _currentIndex = 0
+        ' After the last slide the index wraps to the first when looping; otherwise the last slide
+        ' stays on screen and the timer stops.
+        If _currentIndex >= _currentSlideshow.Slides.Count Then
+            If _islooping Then
+                _currentIndex = 0
+            Else
+                _timer.Stop()
+            End If
+        End If
     End Sub
 
     Private Sub _timer_Tick(sender As Object, e As EventArgs) Handles _timer.Tick

@@ -189,7 +189,8 @@ Public Class frmBoard
 
     Private Sub bLoadboard_Click(sender As Object, e As EventArgs) Handles bLoadboard.Click
         Dim _isloaded As Boolean
-        DMXBoard = New clsDeviceControl.clsDMXBoard(CStr(_isloaded))
+        DMXBoard = New clsDeviceControl.clsDMXBoard(String.Empty)
+        _isloaded = DMXBoard.IsLoaded
         If _isloaded Then
             lblDMXDevice.Text = "DMX Board file: '" & DMXBoard.XMLFile & "'"
             lbladdress.Text = $"Device Address: n/a Channels: n/a"
@@ -330,6 +331,8 @@ Public Class frmBoard
         logit("initializing handlers")
         InitializeHandlers()
         logit("initializing NUD data")
+        DeviceControl = New clsDeviceControl
+        DMXBoard = New clsDeviceControl.clsDMXBoard(DeviceControl)
         NUDData_Update()
         ' Show help/welcome.
         lbdescription.Items.Clear()

@@ -361,6 +361,7 @@ Public Class frmDMXSD
         If Entity?.IsValid Then
             Ucilda1.LoadILDA(Entity.FullPath)
             ilda = CType(Entity.LoadedObject, clsILDA)
+            _holddmxsdcue = New clsDMXSDCue With {.ILDAFile = Entity.FullPath}
         End If
 
     End Sub

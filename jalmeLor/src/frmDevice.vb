@@ -108,7 +108,7 @@ Public Class frmdevice
     End Sub
     Private Sub dgvChannels_CellMouseClick(sender As Object, e As DataGridViewCellMouseEventArgs) Handles dgvChannels.CellMouseClick
         ' Check if the right mouse button was clicked and the click location is within a row
-        If e.Button = MouseButtons.Right AndAlso e.RowIndex >= 0 Then
+        If e.Button = MouseButtons.Right AndAlso e.RowIndex >= 0 AndAlso e.ColumnIndex >= 0 Then
 
             ' Crucial step: Ensure the grid's current cell and row are selected immediately on right-click
             dgvChannels.CurrentCell = dgvChannels.Rows(e.RowIndex).Cells(e.ColumnIndex)

@@ -646,7 +646,7 @@ Public Class frmHeliosConfig
 
         Dim request As New clsScenes.clsScenesEntry
         request.DeviceCues.Devicecue_Update(test)
-        helios.Request_Scene(request, False)
+        helios?.Request_Scene(request, False)
 
     End Sub
 

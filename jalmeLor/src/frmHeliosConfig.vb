@@ -174,8 +174,8 @@ Public Class frmHeliosConfig
         }
         Dim scene As New Scenes.ScenesEntry
         scene.ShowCues.Devicecue_Update(cue)
-        ' helios is Nothing when helios_init found no Helios support.
-        helios.Request_Scene(scene, False)
+        ' helios is Nothing when helios_init found no Helios support, and then nothing is sent.
+        helios?.Request_Scene(scene, False)
 
     End Sub
     Private Sub ButtonAnalyze_Click(sender As Object, e As EventArgs) Handles ButtonAnalyze.Click
@@ -353,19 +353,20 @@ Public Class frmHeliosConfig
     End Sub
 
     ''' <summary>
-    ''' Returns False for a Nothing entry or when the loaded object is not a Helios. In the second
-    ''' case, heliosentry has already been replaced and heliosfile is Nothing.
+    ''' Returns False for a Nothing entry or when the loaded object is not a Helios. Either way the
+    ''' form keeps its current config.
     ''' </summary>
     Private Function LoadHeliosConfig(entry As ShowRepository.ShowEntry) As Boolean
         If entry Is Nothing Then
             Return False
         End If
 
-        heliosentry = entry
-        heliosfile = TryCast(heliosentry.LoadedObject, clsILDA.Helios)
-        If heliosfile Is Nothing Then
+        Dim loaded As clsILDA.Helios = TryCast(entry.LoadedObject, clsILDA.Helios)
+        If loaded Is Nothing Then
             Return False
         End If
+        heliosentry = entry
+        heliosfile = loaded
 
         logit(heliosfile.Status, eSeverity.msInfo)
 

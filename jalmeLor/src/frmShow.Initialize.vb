@@ -70,7 +70,7 @@ Partial Public Class frmShow
         ' This runs after the wait, so a helper still in sTRa, or in any state other than sTRd,
         ' gets the prompt. OK continues without it and Cancel closes the form.
         For Each kvp In Me.servers
-            If kvp.Value.State <> lorvitroIPC.eState.Active Then
+            If kvp.Value Is Nothing OrElse kvp.Value.State <> lorvitroIPC.eState.Active Then
                 If MessageBox.Show(Me, $"{kvp.Key} failed to initialize, continue or cancel?", "Initialization Error", MessageBoxButtons.OKCancel) = DialogResult.Cancel Then
                     Me.Close()
                     Exit Function

@@ -419,11 +419,11 @@ Public Class frmCue
         rbcamera2.Text = Device.Channels.Channel(2).ChannelFunction
         rbcamera3.Text = Device.Channels.Channel(3).ChannelFunction
         rbcamera4.Text = Device.Channels.Channel(4).ChannelFunction
-        ' A stored name that matches none of the five captions selects camera1. The captions come
-        ' from the device's channel functions, so renaming a channel makes older cues fall back to
-        ' camera1.
+        ' All cameras is stored as Camera0, the name the player acts on. A stored name that matches
+        ' none of the other four captions selects camera1. The captions come from the device's
+        ' channel functions, so renaming a channel makes older cues fall back to camera1.
         Select Case CameraCue.CameraName
-            Case rbcamera0.Text
+            Case "Camera0"
                 rbcamera0.Checked = True
             Case rbcamera1.Text
                 rbcamera1.Checked = True
@@ -683,7 +683,7 @@ Public Class frmCue
             Case rbready.Checked : CameraCue.Action = ixdevio.ShowCue.eCueAction.Ready
         End Select
         Select Case True
-            Case rbcamera0.Checked : CameraCue.CameraName = "camera0"
+            Case rbcamera0.Checked : CameraCue.CameraName = "Camera0"
             Case rbcamera1.Checked : CameraCue.CameraName = rbcamera1.Text
             Case rbcamera2.Checked : CameraCue.CameraName = rbcamera2.Text
             Case rbcamera3.Checked : CameraCue.CameraName = rbcamera3.Text

@@ -473,11 +473,11 @@ Friend Class frmrenneFen
 
                 Dim hasextracontent = Me.HasExtraContent(msg)
                 Dim displayText As String = If(msg.Message(lorvitroMessage.eMessageFormat.mfMessage), "")
-                ' Messages with extra content show on one line, cut to APILOGMAXLEN. A
-                ' 200-character body shows as 122 characters plus "...", and a double-click opens
-                ' the full message.
+                ' Every message shows on one line, as each line has one map entry. Messages with
+                ' extra content are cut to APILOGMAXLEN: a 200-character body shows as 122
+                ' characters plus "...", and a double-click opens the full message.
+                displayText = displayText.Replace(vbCr, " ").Replace(vbLf, " ")
                 If hasextracontent Then
-                    displayText = displayText.Replace(vbCr, " ").Replace(vbLf, " ")
                     If displayText.Length > APILOGMAXLEN Then
                         displayText = displayText.Substring(0, APILOGMAXLEN) & "..."
                     End If

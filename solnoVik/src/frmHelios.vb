@@ -756,8 +756,11 @@ Public Class frmHelios
         scene = heliosconfig.SceneList.Scenes.ScenesEntries(CInt(sender.tag))
         logit(scene.Status)
         'notify server of scene change so that messages are forwarded to the dmx client.
-        dmx.Request_Scene(scene, False)
-        Await Service_Command_Helios(scene.ShowCues.DevicecueOfByDeviceName(Of HeliosCue)("Helios"))
+        dmx?.Request_Scene(scene, False)
+        ' A scene without a Helios cue leaves the current display running.
+        If scene.ShowCues.DevicecueExists(Of HeliosCue)() Then
+            Await Service_Command_Helios(scene.ShowCues.DevicecueOfByDeviceName(Of HeliosCue)("Helios"))
+        End If
 
     End Sub
     Private Async Function Service_Command_Helios(ByVal helioscue As HeliosCue, Optional ByVal optimize As Boolean = True) As Task

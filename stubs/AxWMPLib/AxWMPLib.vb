@@ -186,12 +186,6 @@ Namespace AxWMPLib
                     Return Count
                 End Get
             End Property
-            ''' <summary>Items are numbered from 1 here, as in the player's own list.</summary>
-            Default Public Shadows ReadOnly Property Item(index As Integer) As WMPLib.IWMPErrorItem
-                Get
-                    Return MyBase.Item(index - 1)
-                End Get
-            End Property
         End Class
 
         Private Class ErrorItem

@@ -934,7 +934,7 @@ Public Class frmAVPlayer
         Dim i As Integer
         With WMP
             ' Error items are indexed from 1.
-            For i = 1 To .Error.errorCount
+            For i = 0 To .Error.errorCount - 1
                 With .Error.Item(i)
                     logit("WMP_Error: Code(" & .errorCode & "),Desc(" & .errorDescription & "),Remedy(" & .remedy & ")", lorvitroMessage.eSeverity.Error)
                 End With

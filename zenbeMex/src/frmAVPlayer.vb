@@ -137,6 +137,10 @@ Public Class frmAVPlayer
     ''' The reply is sent after the command has run, and only when the request asked for one.
     ''' </summary>
     Private Sub comm_command_request(ByVal cmd As lorvitroComm.rqCommand, ByVal senderName As String) Handles djslcomm_avp.comm_command_request
+        If Me.InvokeRequired Then
+            Me.BeginInvoke(Sub() comm_command_request(cmd, senderName))
+            Exit Sub
+        End If
         Dim responseText As String = ""
         If cmd.RespReq Then
             responseText = "request command " & cmd.Command.ToString & " received"
@@ -804,7 +808,7 @@ Public Class frmAVPlayer
         Dim i As Integer
         With WMP
             countoferrors = .Error.errorCount
-            For i = 1 To countoferrors
+            For i = 0 To countoferrors - 1
                 message = .Error(i)
                 logit("WMP_Error: Code(" & message.errorCode & "),Desc(" & message.errorDescription & "),Remedy(" & message.remedy & ")", lorvitroMessages.lorvitroMessage.eSeverity.msError)
             Next
