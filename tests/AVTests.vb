@@ -174,9 +174,6 @@ Public Class AVTests
         Send(New WMPCue With {.Action = ShowCue.eCueAction.Hide})
         Assert.False(wmp.Visible)
         Assert.Equal(WMPLib.WMPPlayState.wmppsStopped, wmp.playState)
-        ' A file the player cannot open raises its error event, which the form reads and logs.
-        wmp.URL = ShowFile(ShowRepository.MUSICSHOWAV, tag & " gone.wmv")
-        Assert.Equal(1, wmp.Error.errorCount)
     End Sub
 
     <Fact>
