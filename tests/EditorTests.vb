@@ -417,21 +417,42 @@ Public Class EditorTests
         Dim name As String = IO.Path.GetFileNameWithoutExtension(ilda)
         Dim fps = clsILDA.IldaDefaultSettings.FPS
         Dim saved As String = Nothing
-        Using script = New Script().On("Select", Pick(name)).On(fps.Name, Type("25")).On("Helios ILDA", Press(DialogResult.OK)),
-              editor As New jalmeLor.frmHeliosConfig(New HeliosCue With {.DeviceName = ShowRepository.MUSICSHOWDEVICEHELIOS, .Slot = 2})
-            AddHandler editor.Shown, Sub()
-                                         editor.btnnewsingle.PerformClick()
-                                         Invoke(editor.tbfps, "OnClick", EventArgs.Empty)
-                                         editor.ButtonSave.PerformClick()
-                                         saved = editor.lblconfigfile.Text
-                                         made.Add(saved.Replace("\", "/"))
-                                         editor.ButtonExit.PerformClick()
-                                     End Sub
-            Assert.Equal(DialogResult.OK, editor.ShowDialog())
-            Dim cue = Assert.IsType(Of HeliosCue)(DirectCast(editor, IDeviceCueEditor).ResultCue)
-            Assert.Equal(2, cue.Slot)
-            Assert.Contains(name, cue.ConfigFile)
-        End Using
+        Dim beforeFile As String = Nothing
+        ' In a culture with a decimal comma the boxes still save the values they show.
+        Dim culture = Threading.Thread.CurrentThread.CurrentCulture
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("de-DE")
+        Try
+            Using script = New Script().On("Select", Pick(name)).On(fps.Name, Type("25")).On("Helios ILDA", Press(DialogResult.OK)),
+                  editor As New jalmeLor.frmHeliosConfig(New HeliosCue With {.DeviceName = ShowRepository.MUSICSHOWDEVICEHELIOS, .Slot = 2})
+                AddHandler editor.Shown, Sub()
+                                             ' Analyze before an ILDA file is chosen says so, and the form stays.
+                                             editor.ButtonAnalyze.PerformClick()
+                                             beforeFile = editor.tbrecommend.Text
+                                             editor.btnnewsingle.PerformClick()
+                                             Invoke(editor.tbfps, "OnClick", EventArgs.Empty)
+                                             ' d on: Save also writes the diagnostic reports.
+                                             editor.Buttond.PerformClick()
+                                             editor.ButtonSave.PerformClick()
+                                             saved = editor.lblconfigfile.Text
+                                             made.Add(saved.Replace("\", "/"))
+                                             editor.ButtonExit.PerformClick()
+                                         End Sub
+                Assert.Equal(DialogResult.OK, editor.ShowDialog())
+                Dim cue = Assert.IsType(Of HeliosCue)(DirectCast(editor, IDeviceCueEditor).ResultCue)
+                Assert.Equal(2, cue.Slot)
+                Assert.Contains(name, cue.ConfigFile)
+            End Using
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = culture
+        End Try
+        Assert.Contains("no ILDA file", beforeFile)
         Assert.Contains("<FPS>25</FPS>", IO.File.ReadAllText(saved.Replace("\", "/")))
+        Assert.Contains("<RdpEpsilon>1.5</RdpEpsilon>", IO.File.ReadAllText(saved.Replace("\", "/")))
+        Dim reports = IO.Directory.GetFiles(ShowRepository.MUSICSHOWSUPPORTREPORTS.Replace("\", "/"), name & "_*report_*.txt")
+        made.AddRange(reports)
+        ' The diagnostic analysis holds every report section.
+        Dim analysis As String = IO.File.ReadAllText(reports.Single(Function(r) r.Contains("_analysisreport_")))
+        Assert.Contains("TotalFramesInFile", analysis)
+        Assert.Contains("RecommendedScanRate", analysis)
     End Sub
 End Class

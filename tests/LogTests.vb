@@ -133,8 +133,15 @@ Public Class LogTests
             GetType(renneFen.frmrenneFen).GetMethod("Logit", flags).Invoke(form, {"two" & vbLf & "lines", lorvitroMessage.eSeverity.msInfo, False, "", "", ""})
             Assert.True(WaitFor(Function() form.applog.Text.Contains("two"), 5))
             Assert.Equal(lines(), DirectCast(GetType(renneFen.frmrenneFen).GetField("_lineIndexToMessageMap", flags).GetValue(form), ICollection).Count)
+            ' A message picked in the log is let go when the filter changes, as its place was in the old list.
+            Dim picked As Func(Of Integer) = Function() CInt(GetType(renneFen.frmrenneFen).GetField("_selectionStartMsgIndex", flags).GetValue(form))
+            For Each press In {"OnMouseDown", "OnMouseUp"}
+                GetType(Control).GetMethod(press, flags).Invoke(form.applog, {New MouseEventArgs(MouseButtons.Left, 1, 5, 5, 0)})
+            Next
+            Assert.True(picked() >= 0)
             ' Its own lines come from application renneFen, source frmrenneFen.
             form.TextBoxFilter.Text = "rmrenne*"
+            Assert.Equal(-1, picked())
             Assert.Equal(0, lines())
             form.TextBoxFilter.Text = "rmrenne"
             Assert.True(lines() > 0)

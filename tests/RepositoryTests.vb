@@ -8,7 +8,8 @@ Public Class RepositoryTests
 
     <Fact>
     Public Sub SongAndSetListRoundTripThroughANewRepository()
-        Dim name As String = "test_" & Guid.NewGuid().ToString("N").Substring(0, 8)
+        ' A dot in a name is part of it; only DMX cue names are device-qualified.
+        Dim name As String = "test.v2_" & Guid.NewGuid().ToString("N").Substring(0, 8)
         Dim repo As New ShowRepository()
 
         Dim songEntry = repo.NewSongEntry()
@@ -30,6 +31,28 @@ Public Class RepositoryTests
         Finally
             IO.File.Delete(songEntry.FullPath)
             IO.File.Delete(setEntry.FullPath)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub BuiltInDevicesOutliveARefreshAndACueGivenAnotherDeviceIsSavedUnderIt()
+        Dim repo As New ShowRepository()
+        Assert.Contains(ShowRepository.MUSICSHOWDEVICEAUDIO, repo.GetEntityNames(ShowRepository.eEntryType.Device))
+        Assert.True(repo.ExistsDeviceEntry(ShowRepository.MUSICSHOWDEVICEAUDIO))
+
+        Dim cueEntry = repo.NewDMXCueEntry()
+        Dim cue = cueEntry.GetTypedObject(Of DMXCue)()
+        cue.EntityName = "test_" & Guid.NewGuid().ToString("N").Substring(0, 8)
+        cue.DeviceName = "example_par"
+        Assert.True(repo.Commit(cueEntry))
+        Dim first As String = cueEntry.FullPath
+        Try
+            cue.DeviceName = "example_spot"
+            Assert.True(repo.Commit(cueEntry))
+            Assert.StartsWith($"example_spot.{cue.EntityName}.", IO.Path.GetFileName(cueEntry.FullPath))
+        Finally
+            IO.File.Delete(first)
+            IO.File.Delete(cueEntry.FullPath)
         End Try
     End Sub
 

@@ -32,12 +32,25 @@ Public Class SwitchTests
             scene.EntityName = p.Item2
             scene.ShowCues.DeviceCues = {New USBRelay8Cue(p.Item3) With {.Slot = 1}}
         Next
+        cfg.SceneList.Scenes.ScenesEntries(4).ShowCues.DeviceCues = {New USBRelay4Cue("Show|0,0,1,1") With {.Slot = 1}}
         Assert.True(repo.Commit(devEntry) AndAlso repo.Commit(cfgEntry))
         _files.AddRange({devEntry.FullPath, cfgEntry.FullPath, _state})
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
         _files.ForEach(Sub(f) File.Delete(f))
+    End Sub
+
+    ''' <summary>Puts one more device of the kind in the show data, for this test only.</summary>
+    Private Sub AddDevice(suffix As String, kind As Device.eDeviceType)
+        Dim repo As New ShowRepository()
+        Dim devEntry = repo.NewDeviceEntry()
+        With devEntry.GetTypedObject(Of Device)()
+            .EntityName = _name & suffix
+            .DeviceType = kind
+        End With
+        Assert.True(repo.Commit(devEntry))
+        _files.Add(devEntry.FullPath)
     End Sub
 
     ''' <summary>The board's relay states as the stand-in keeps them.</summary>
@@ -139,25 +152,23 @@ Public Class SwitchTests
 
     <Fact>
     Public Sub LoadThenPresetSwitchesTheBoard()
+        ' A second device of the board's type is in the show data too.
+        AddDevice("b", Device.eDeviceType.usbrelay4)
         WithPanel(Sub(form)
                       Ctl(Of Button)(form, "Buttonconfigload").PerformClick()
                       Assert.Equal("fans", Ctl(Of Button)(form, "Buttonscene2").Text)
                       Ctl(Of Button)(form, "Buttonscene2").PerformClick()
                       Assert.Equal(6, Board())
+                      ' A 4-channel cue switches the board as an 8-channel one does.
+                      Ctl(Of Button)(form, "Buttonscene4").PerformClick()
+                      Assert.Equal(12, Board())
                   End Sub)
     End Sub
 
     <Fact>
     Public Sub PresetOfTheFirstFourRelaysLeavesTheOtherFourOffOnAnEightRelayBoard()
         Environment.SetEnvironmentVariable("HIDRELAY_BOARD", "USBRelay8")
-        Dim repo As New ShowRepository()
-        Dim devEntry = repo.NewDeviceEntry()
-        With devEntry.GetTypedObject(Of Device)()
-            .EntityName = _name & "8"
-            .DeviceType = Device.eDeviceType.usbrelay8
-        End With
-        Assert.True(repo.Commit(devEntry))
-        _files.Add(devEntry.FullPath)
+        AddDevice("8", Device.eDeviceType.usbrelay8)
         Try
             WithPanel(Sub(form)
                           Ctl(Of Button)(form, "Buttonconfigload").PerformClick()

@@ -576,9 +576,9 @@ Public Class frmelneTor
 
         For Each switchDevice In (ShowRepository.Current.GetAllDevices())
             If switchDevice.DeviceType = Device.eDeviceType.usbrelay4 OrElse switchDevice.DeviceType = Device.eDeviceType.usbrelay8 Then
-                ' Devices are keyed by lower-case type name; a second device of the same type
-                ' makes Dictionary.Add throw.
-                wrk.Add(switchDevice.DeviceType.ToString.ToLower, switchDevice)
+                ' Devices are keyed by lower-case type name; a later device of the same type
+                ' takes the place of an earlier one.
+                wrk(switchDevice.DeviceType.ToString.ToLower) = switchDevice
             End If
         Next
 
@@ -720,8 +720,8 @@ Public Class frmelneTor
         Dim entry As Scenes.ScenesEntry = currentConfig.SceneList.Scenes.ScenesEntries(CInt(sender.tag))
         logit(entry.Status)
 
-        ' Slot 1 must hold an 8-channel cue, or CType throws.
-        Dim biux As USBRelay8Cue = CType(entry.ShowCues.DevicecueBySlot(1), USBRelay8Cue)
+        ' Slot 1 holds a 4- or 8-channel cue; Service_Switch takes either.
+        Dim biux As ShowCue = entry.ShowCues.DevicecueBySlot(1)
 
         ' Only cues whose action is Show are sent to the relay.
         If biux.Action = ShowCue.eCueAction.Show Then Service_Switch(biux) 'generic handler for all mods to bypass 

@@ -637,12 +637,12 @@ Public Class ShowRepository
                 Dim cue As ShowCue
 
                 ' Precondition: the object is a ShowCue. Otherwise the cast yields Nothing and
-                ' reading DeviceName throws.
-                If String.IsNullOrEmpty(DeviceName) Then
-                    cue = Me.GetTypedObject(Of ShowCue)
+                ' reading DeviceName throws. The device name is re-read from the cue, so a cue
+                ' given another device is saved under that device; a cue naming none keeps the
+                ' indexed device name.
+                cue = Me.GetTypedObject(Of ShowCue)
+                If Not String.IsNullOrEmpty(cue.DeviceName) Then
                     _deviceName = cue.DeviceName
-                Else
-                    _deviceName = DeviceName
                 End If
 
                 ' For example, device "Spot1" and entity "Intro" give
@@ -2002,10 +2002,10 @@ Public Class ShowRepository
     End Function
 
     ''' <summary>
-    ''' A dot marks a device-qualified name "device.item"; for example "Spot1.Intro" searches the
-    ''' Spot1 device's entries for "Intro". This holds for every type, so an entity name that itself
-    ''' contains a dot is split the same way. Parts past the second are ignored. entryName must not
-    ''' be Nothing.
+    ''' For DMX and DMX SD cues a dot marks a device-qualified name "device.item", as their files
+    ''' are named; for example "Spot1.Intro" searches the Spot1 device's entries for "Intro". Parts
+    ''' past the second are ignored. Any other type is looked up by its whole name, dots and all.
+    ''' entryName must not be Nothing.
     ''' </summary>
     Private Function ExistsEntry(type As eEntryType, entryName As String) As Boolean
 
@@ -2013,7 +2013,7 @@ Public Class ShowRepository
 
         Dim found As Boolean = False
 
-        If entryName.Contains("."c) Then
+        If entryName.Contains("."c) AndAlso (type = eEntryType.DMXCue OrElse type = eEntryType.DMXSDCue) Then
 
             Dim parts() As String = entryName.Split("."c)
             Dim devicePart As String = parts(0)
@@ -2041,7 +2041,7 @@ Public Class ShowRepository
 
         Dim item As ShowEntry = Nothing
 
-        If entryName.Contains("."c) Then
+        If entryName.Contains("."c) AndAlso (type = eEntryType.DMXCue OrElse type = eEntryType.DMXSDCue) Then
 
             Dim parts() As String = entryName.Split("."c)
             Dim devicePart As String = parts(0)
@@ -2262,12 +2262,13 @@ Public Class ShowRepository
 
     ''' <summary>
     ''' Replaces the group with a fresh scan from disk. Entry objects handed out earlier are no
-    ''' longer in the index, along with any unsaved changes in them. The built-in devices are not
-    ''' re-added, so after refreshing the Device group only file devices remain until Rebuild.
+    ''' longer in the index, along with any unsaved changes in them. The Device group gets the
+    ''' built-in devices back, as BuildGroups adds them.
     ''' </summary>
     Public Sub RefreshGroup(type As eEntryType)
         _groups(type) = New ShowEntries(type)
         BuildType(type)
+        If type = eEntryType.Device Then LoadDefaultDevices()
     End Sub
 
     ''' <summary>
@@ -2291,10 +2292,9 @@ Public Class ShowRepository
 
                 Raise_Msgs($"Checking entry: {entry.EntityName}")
 
-                ' Exit For leaves the whole group at the first NotApplicable entry, so entries
-                ' after it in that group are not visited. In groups of types without an object,
-                ' every entry is NotApplicable.
-                If entry.EntryState = ShowEntry.eEntryState.NotApplicable Then Exit For
+                ' A NotApplicable entry (a virtual device, or a type without an object) is
+                ' skipped, and the rest of its group is still visited.
+                If entry.EntryState = ShowEntry.eEntryState.NotApplicable Then Continue For
 
                 Raise_Msgs($"Synchronizing {entry.EntityName} ({entry.File})")
 
@@ -2522,7 +2522,7 @@ Public Class ShowRepository
 
     ''' <summary>
     ''' With refresh, the default, the group is rebuilt from disk on every call, with all
-    ''' RefreshGroup effects, including dropping the built-in devices for the Device type. Names
+    ''' RefreshGroup effects. Names
     ''' sort ignoring case unless a comparer is given.
     ''' </summary>
     Public Function GetEntityNames(type As eEntryType,

@@ -3021,9 +3021,9 @@ Public Class clsILDA
     End Class
 
     ''' <summary>
-    ''' Each mode is a single bit, so modes combine with Or and are tested with HasFlag. amAll
-    ''' is a bit of its own (16), not the Or of the others, so HasFlag(amFileSummary) is false
-    ''' when only amAll is set.
+    ''' Each report mode is a single bit, so modes combine with Or and are tested with HasFlag.
+    ''' amAll is the Or of the four report modes, so every report section is written; it does
+    ''' not include amApply.
     ''' </summary>
     Public Enum AnalysisMode
         amNone = 0
@@ -3031,7 +3031,7 @@ Public Class clsILDA
         amFileSummary = 2
         amRecommends = 4
         amNotes = 8
-        amAll = 16
+        amAll = amFrameSummary Or amFileSummary Or amRecommends Or amNotes
         amApply = 32
     End Enum
 

@@ -672,7 +672,7 @@ Public Class lorvitroIPC
             Else
                 Raise_Message("instantiating pipeclient", lorvitroMessages.lorvitroMessage.eSeverity.msInfo, lorvitroMessages.lorvitroMessage.eMessageType.Trace)
                 Sender = New lorvitroIPC.PipeOut()
-                Raise_Message("sending pipe packet, " & packet.AppXML.Length & " appxml bytes", lorvitroMessages.lorvitroMessage.eSeverity.msInfo, lorvitroMessages.lorvitroMessage.eMessageType.Trace)
+                Raise_Message("sending pipe packet, " & Len(packet.AppXML) & " appxml bytes", lorvitroMessages.lorvitroMessage.eSeverity.msInfo, lorvitroMessages.lorvitroMessage.eMessageType.Trace)
                 Sender.SendPacket(packet)
             End If
         Else
@@ -1521,8 +1521,9 @@ Public Class lorvitroIPC
             With worker
                 .WorkerSupportsCancellation = True
                 .WorkerReportsProgress = True
-                .RunWorkerAsync()
+                ' running is set before the worker starts, so its loop never sees it False.
                 running = True
+                .RunWorkerAsync()
             End With
             Raise_Messages("worker instantiated")
         End Sub

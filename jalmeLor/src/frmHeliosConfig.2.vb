@@ -541,15 +541,16 @@ Public Class frmHeliosConfig
             tbcolorchangedwellpointcount.Text = .ColorChangeDwellPointCount.ToString
             tbcornerdwellpointcount.Text = .CornerDwellPointCount.ToString
 
-            tbmaxinterpointsdistance.Text = .MaxInterPointDistance.ToString
-            tbrdpepsilon.Text = .RdpEpsilon.ToString
-            tbfps.Text = .FPS.ToString
+            ' Decimal boxes show invariant text, as UpdateAndLogDouble reads it.
+            tbmaxinterpointsdistance.Text = .MaxInterPointDistance.ToString(Globalization.CultureInfo.InvariantCulture)
+            tbrdpepsilon.Text = .RdpEpsilon.ToString(Globalization.CultureInfo.InvariantCulture)
+            tbfps.Text = .FPS.ToString(Globalization.CultureInfo.InvariantCulture)
 
-            tbljt.Text = .LongJumpThreshold.ToString
+            tbljt.Text = .LongJumpThreshold.ToString(Globalization.CultureInfo.InvariantCulture)
             tbljd.Text = .LongJumpDepartureDwellPoints.ToString
             tblja.Text = .LongJumpArrivalDwellPoints.ToString
 
-            tbminangle.Text = .MinAngleForCornerDwellDegrees.ToString
+            tbminangle.Text = .MinAngleForCornerDwellDegrees.ToString(Globalization.CultureInfo.InvariantCulture)
             tbintensity.Text = .MasterIntensity.ToString
 
         End With

@@ -188,6 +188,13 @@ Public Class frmHeliosConfig
         If cbrecommends.Checked Or cball.Checked Then mode = mode Or AnalysisMode.amRecommends
         If cbapply.Checked Then mode = mode Or AnalysisMode.amApply
 
+        ' Before an ILDA file is chosen, or when its entry is gone, there is nothing to analyze.
+        Dim target As ILDATarget = heliosfile.ILDATarget
+        If target Is Nothing OrElse Not If(target.ILDAType = ILDATarget.eILDAType.Multi, ShowRepository.Current.ExistsILDAMultiEntry(target.ILDAFile), ShowRepository.Current.ExistsILDASingleEntry(target.ILDAFile)) Then
+            tbrecommend.Text = "no ILDA file to analyze: choose one with New"
+            Exit Sub
+        End If
+
         tbrecommend.Text = "analyzing ilda...."
         ' This repaints the box before Analyze runs on the UI thread.
         tbrecommend.Refresh()
@@ -541,13 +548,14 @@ Public Class frmHeliosConfig
             tbscanrate.Text = .TargetScannerPpsRate.ToString
             tbcolorchangedwellpointcount.Text = .ColorChangeDwellPointCount.ToString
             tbcornerdwellpointcount.Text = .CornerDwellPointCount.ToString
-            tbmaxinterpointsdistance.Text = .MaxInterPointDistance.ToString
-            tbrdpepsilon.Text = .RdpEpsilon.ToString
-            tbfps.Text = .FPS.ToString
-            tbljt.Text = .LongJumpThreshold.ToString
+            ' Decimal boxes show invariant text, as the number editor writes and Save reads it.
+            tbmaxinterpointsdistance.Text = .MaxInterPointDistance.ToString(CultureInfo.InvariantCulture)
+            tbrdpepsilon.Text = .RdpEpsilon.ToString(CultureInfo.InvariantCulture)
+            tbfps.Text = .FPS.ToString(CultureInfo.InvariantCulture)
+            tbljt.Text = .LongJumpThreshold.ToString(CultureInfo.InvariantCulture)
             tbljd.Text = .LongJumpDepartureDwellPoints.ToString
             tblja.Text = .LongJumpArrivalDwellPoints.ToString
-            tbminangle.Text = .MinAngleForCornerDwellDegrees.ToString
+            tbminangle.Text = .MinAngleForCornerDwellDegrees.ToString(CultureInfo.InvariantCulture)
             tbintensity.Text = .MasterIntensity.ToString
         End With
 

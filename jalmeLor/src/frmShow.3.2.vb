@@ -153,6 +153,9 @@ Partial Public Class frmShow
         _scene = clsShowSupport.Current.GetScene("", Nothing)
         If _scene.IsLoaded Then
             lblscenefile.Text = "file:" & _djslData.filepart(_scene.XMLFile, True)
+            ' A single scene's cues are its entry at 0 (its start), the one Scene_Manage sends.
+            _sceneindex = 0
+            _ScenesEntry = _scene.Scenes.ScenesEntry(_sceneindex)
             _active = eActive.eScene
             Scene_Manage()
         End If

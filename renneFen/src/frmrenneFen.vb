@@ -638,7 +638,13 @@ Friend Class frmrenneFen
         End If
 
     End Sub
+    ''' <summary>
+    ''' Called when a filter changes. The selection is reset, as its positions are in the old
+    ''' filtered list.
+    ''' </summary>
     Private Sub applog_Refresh()
+        _selectionStartMsgIndex = -1
+        _selectionEndMsgIndex = -1
         UpdateVirtualLog()
     End Sub
     Private Sub applog_VScroll(sender As Object, e As EventArgs) Handles applog.VScroll
@@ -717,7 +723,7 @@ Friend Class frmrenneFen
                 ButtonPause.Text = "Pause"
                 ButtonPause.BackColor = btnSave.BackColor
                 ButtonPause.ForeColor = SystemColors.ControlText
-                applog_Refresh()
+                UpdateVirtualLog()
             Else
                 _pause = True
                 ButtonPause.Text = "Resume"

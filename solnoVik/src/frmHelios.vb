@@ -766,24 +766,28 @@ Public Class frmHelios
     Private Async Function Service_Command_Helios(ByVal helioscue As HeliosCue, Optional ByVal optimize As Boolean = True) As Task
         ' Only one display may drive the device at a time, so a running display is cancelled and
         ' awaited before any new frames are built. Its Finally block closes the shutter and stops
-        ' output before this continues.
-        If HeliosTask IsNot Nothing AndAlso Not HeliosTask.IsCompleted Then
+        ' output before this continues. A cue that arrived meanwhile may have started another
+        ' display; that one is cancelled in turn, and its references are left to it until then.
+        While HeliosTask IsNot Nothing AndAlso Not HeliosTask.IsCompleted
+            Dim running As Task = HeliosTask
             logit("Service_Command_Helios cancelling heliostask")
             HeliosTaskCts.Cancel()
             'wait for the running display to stop
             Try
-                Await HeliosTask
+                Await running
             Catch ex As OperationCanceledException
                 logit("Service_Command_Helios" & $" Cancelled Message: {ex.Message}")
             Catch ex As Exception
                 logit("Service_Command_Helios" & $" Ex Message: {ex.Message}")
             Finally
-                HeliosTaskCts?.Dispose()
-                HeliosTaskCts = Nothing
-                HeliosTaskCt = Nothing
-                HeliosTask = Nothing
+                If HeliosTask Is running Then
+                    HeliosTaskCts?.Dispose()
+                    HeliosTaskCts = Nothing
+                    HeliosTaskCt = Nothing
+                    HeliosTask = Nothing
+                End If
             End Try
-        End If
+        End While
 
         ' End only stops the running display. No frames are built and nothing new starts.
         If helioscue.Action = ShowCue.eCueAction.Stop Then GoTo HeliosExit
