@@ -933,7 +933,7 @@ Public Class frmAVPlayer
     Private Sub WMP_ErrorEvent(eventSender As Object, eventArgs As System.EventArgs)
         Dim i As Integer
         With WMP
-            ' Error items are indexed from 1.
+            ' Error items are indexed from 0.
             For i = 0 To .Error.errorCount - 1
                 With .Error.Item(i)
                     logit("WMP_Error: Code(" & .errorCode & "),Desc(" & .errorDescription & "),Remedy(" & .remedy & ")", lorvitroMessage.eSeverity.Error)
